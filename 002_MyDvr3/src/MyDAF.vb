@@ -1,4 +1,4 @@
-Imports System.Runtime.InteropServices
+﻿Imports System.Runtime.InteropServices
 Imports System.ServiceProcess
 Imports MySql.Data.MySqlClient
 Imports Microsoft.VisualBasic
@@ -13,6 +13,8 @@ Partial Public Class MyDAF
 #Region " Eventos Nuevos "
     Public Event onOpenWinGoDAF As onOpenWinGoDAFEventHandler
     Public Event onCloseWinGODAF As onCloseWinGODAFEventHandler
+    Public Delegate Sub onOpenWinGoDAFEventHandler(ByVal e As IeGoDAF.eWinGoDaf)
+    Public Delegate Sub onCloseWinGODAFEventHandler(ByVal e As IeGoDAF.eWinGoDaf)
 
     ''' <summary>
     ''' Hidden from COM; the handle and modal flag are copied into an eWinGoDaf value, which is

@@ -8,9 +8,6 @@ Imports System.Drawing.Printing
 Partial Public Module MyPrint
 
     Partial Public Class zView
-        Private xID As Integer
-        Private xIF As Integer
-        Private xIP As Integer
 
         ''' <summary>
         ''' Returns the number of lines the view will produce for output type T, counting enabled

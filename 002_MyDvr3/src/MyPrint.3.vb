@@ -2,7 +2,6 @@ Imports System.Xml
 Partial Public Module MyPrint
     
     Partial Public Class zView
-        Private xContCol As Integer
 
         
         ''' <summary>

@@ -3,7 +3,6 @@ Imports System.IO
 
 Partial Public Module MyPrint
     Partial Public Class zView
-        Private xN As Integer
 
         'crea el documento PDF con sus filtros, título y notas
         Private Function iniciaPDF() As zToPdf

@@ -392,10 +392,6 @@ Partial Public Module MyPrint
             XML
         End Enum
 
-        'Delegados de los eventos que lanza este objeto
-        Public Delegate Sub onIniProgressEventHandler(ByVal e As tEventoProgress)
-        Public Delegate Sub onProgressEventHandler(ByVal e As tEventoProgress)
-        Public Delegate Sub onFinProgressEventHandler(ByVal e As tEventoProgress)
 
 
         'PROPIEDADES PARA ACCEDER A LAS PROPIEDADES DEL OBJETO

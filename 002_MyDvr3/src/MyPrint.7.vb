@@ -591,7 +591,8 @@ Partial Public Module MyPrint
         Public Sub addImg(ByVal img As System.Drawing.Image, ByVal x As Double, Optional ByVal y As Double = -1, Optional ByVal ancho As Integer = -1)
             Dim xAncho As Double
             Dim xAlto As Double
-            Dim iI As XImage = XImage.FromGdiPlusImage(img)
+            Dim iMs As New System.IO.MemoryStream : img.Save(iMs, System.Drawing.Imaging.ImageFormat.Png)
+            Dim iI As XImage = XImage.FromStream(iMs)
 
             Dim aI As System.Windows.Forms.PictureBox = New System.Windows.Forms.PictureBox
             aI.Image = img

@@ -51,6 +51,40 @@ Partial Public Module MyPrint
                 End If
             End If
         End Sub
+        ''' <summary>
+        ''' Prints the line buffered by addToLine once the page has room for its tallest entry, records
+        ''' that height for addSalto, then empties the buffer; salto moves down after it by InterLin.
+        ''' </summary>
+        Public Sub impLine(ByVal salto As Boolean, ByVal InterLin As Double)
+            Dim xAlto As Double = 0
+            For i As Integer = 0 To IL - 1
+                Dim xDato As Object() = Line(i)
+                If TypeOf xDato(0) Is WordsProp Then
+                    MyFont = xDato(2)
+                    xAlto = Math.Max(xAlto, AltoTxt(CType(xDato(0), WordsProp).Text))
+                ElseIf TypeOf xDato(0) Is String Then
+                    xAlto = Math.Max(xAlto, AltoImg(xDato(0), Nothing, xDato(2)))
+                Else
+                    xAlto = Math.Max(xAlto, CDbl(xDato(3)))
+                End If
+            Next
+            ComprobarPag(xAlto)
+            For i As Integer = 0 To IL - 1
+                Dim xDato As Object() = Line(i)
+                If TypeOf xDato(0) Is WordsProp Then
+                    addText(xDato(0), xDato(1), -1, xDato(2))
+                ElseIf TypeOf xDato(0) Is String Then
+                    addImg(CStr(xDato(0)), CDbl(xDato(1)), -1, CInt(xDato(2)))
+                Else
+                    DrawLineVLin(xDato(0), xDato(2), xDato(3), xDato(1))
+                End If
+            Next
+            ReDim Line(0)
+            IL = 0
+            ReDim Preserve AnchosLin(UBound(AnchosLin) + 1)
+            AnchosLin.SetValue(xAlto, UBound(AnchosLin))
+            If salto Then addSalto(InterLin)
+        End Sub
 
 
         Public WriteOnly Property unidad As MyEnums.Uni
@@ -183,7 +217,7 @@ Partial Public Module MyPrint
             End If
 
             For i = 0 To docs.Length - 1
-                If IO.File.Exists(docs(i)) Then
+                If System.IO.File.Exists(docs(i)) Then
 
                     ' Pages can only be added to another document from a file opened in Import
                     ' mode. Paths that do not exist are skipped without error.
@@ -211,7 +245,7 @@ Partial Public Module MyPrint
 
             ' An existing output file is never overwritten. In that case the merged document is
             ' discarded without error.
-            If Not IO.File.Exists(PathSalida) Then
+            If Not System.IO.File.Exists(PathSalida) Then
                 d.Save(PathSalida)
             End If
 
@@ -338,7 +372,7 @@ Partial Public Module MyPrint
 
 #Region "< CARGA XML >"
         Public Sub CargaXml(path As String)
-            If IO.File.Exists(path) Then
+            If System.IO.File.Exists(path) Then
                 m = New Xml.XmlDocument
                 ' Rebuilding the element table lets a second load start without clashing with keys
                 ' from the first.

@@ -49,7 +49,7 @@ Partial Public Module MyPrint
 #End Region
 
 
-        Public Function AlinearTexto(ByVal Texto As Object, ByVal ancho As Integer, ByVal Align As Integer, Optional ByVal Mascara As String = "", Optional ByVal Puntitos As Boolean = False, Optional ByVal FormatoF As decimales = decimales.Ninguno) As String
+        Public Function AlinearTexto(ByVal Texto As Object, ByVal ancho As Integer, Optional ByVal Align As Integer = 0, Optional ByVal Mascara As String = "", Optional ByVal Puntitos As Boolean = False, Optional ByVal FormatoF As decimales = decimales.Ninguno) As String
             Dim tmp As String = "", ret As String, v As Integer
             tmp = formatTo(Texto, Mascara, FormatoF)
             If Len(tmp) >= ancho Then

@@ -1,0 +1,17 @@
+#!/usr/bin/env bash
+# Installs, starts the local MariaDB, builds both parts and runs the tests under Xvfb.
+set -euo pipefail
+cd "$(dirname "$0")/.."
+export MONO_IOMAP=all LANG=C.UTF-8 LC_ALL=C.UTF-8
+bash scripts/install.sh
+bash db/mariadb.sh start
+trap 'bash db/mariadb.sh stop' EXIT
+dotnet build tests/Tests.vbproj -nologo -v q
+set +e
+xvfb-run -a dotnet test tests/Tests.vbproj --no-build -nologo 2>&1 | tee /tmp/auditoriaiva-test.log
+rc=${PIPESTATUS[0]}
+set -e
+sum=$(grep -E "(Passed|Failed)!" /tmp/auditoriaiva-test.log | tail -1)
+p=$(echo "$sum" | sed -nE 's/.*Passed: *([0-9]+).*/\1/p'); f=$(echo "$sum" | sed -nE 's/.*Failed: *([0-9]+).*/\1/p')
+echo "${p:-0} passed, ${f:-0} failed"
+exit $rc

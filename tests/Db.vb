@@ -1,0 +1,18 @@
+Imports MyDvr3
+
+' Opens a MyDVR on the local MariaDB the way AuditoriaIVA's IniciarConexion does.
+Public Module Db
+
+    Public Function Abrir() As MyDVR
+        Dim oCone As New MyDVR
+        With oCone.cnx.aDatosCnx
+            .cnx_Host = "127.0.0.1"
+            .cnx_Port = 3306
+            .cnx_UserDATO = "app"
+            .cnx_PassUserDATO = "secret"
+        End With
+        oCone.aOpenCnx()
+        Return oCone
+    End Function
+
+End Module
