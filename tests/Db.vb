@@ -7,7 +7,7 @@ Public Module Db
         Dim oCone As New MyDVR
         With oCone.cnx.aDatosCnx
             .cnx_Host = "127.0.0.1"
-            .cnx_Port = 3306
+            .cnx_Port = If(Environment.GetEnvironmentVariable("DBPORT"), "3306")
             .cnx_UserDATO = "app"
             .cnx_PassUserDATO = "secret"
         End With
