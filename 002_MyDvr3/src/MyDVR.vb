@@ -933,6 +933,8 @@ Public Class MyDVR
                 xConsulta = "INSERT INTO " & xBD & xNT & " SELECT "
                 For i = 0 To xDT.Columns.Count - 1
                     Select Case xDT.Columns.Item(i).DataType.ToString
+                        Case "System.Boolean"
+                            xConsulta &= "'" & Convert.ToInt32(xDT.Rows(j).Item(i)) & "',"
                         Case "System.DateTime", "MySql.Data.Types.MySqlDateTime"
                             xConsulta &= "'" & Convert.ToDateTime(xDT.Rows(j).Item(i).ToString).ToString("yyyy-MM-dd HH:mm:ss") & "',"
                         Case "System.Date", "MySql.Data.Types.MySqlDateTime"
@@ -945,7 +947,7 @@ Public Class MyDVR
                 Next
                 ESql(xConsulta.Substring(0, xConsulta.Length - 1))
             Next
-
+            Return True
 
         Catch ex As Exception
 
@@ -1367,8 +1369,8 @@ Public Class MyDVR
                     Leer = Strm.Length - Suma
                 End If
 
-                ReDim xAlFCom((Leer))
-                Strm.Read(xAlFCom, 0, Leer + 1)
+                ReDim xAlFCom((Leer) - 1)
+                Strm.Read(xAlFCom, 0, Leer)
 
                 cmd.Parameters.Clear()
                 cmd.CommandText = "INSERT INTO agente.partesdb (oid_file,pos,registro) values (?oid_file,?pos,?registro)"
@@ -1406,7 +1408,7 @@ Public Class MyDVR
             End If
             SQL = SQL & " nombre = '" & MySqlHelper.EscapeString(NombreArchivo) & "',"
             SQL = SQL & " fecha = '" & Format(Now, "yyyy-MM-d hh:mm:ss") & "',"
-            SQL = SQL & " tamano = '" & bytesTotal & "'"
+            SQL = SQL & " tamano = '" & Suma & "'"
             cmd.CommandText = SQL
             cmd.ExecuteNonQuery()
             cmd.Dispose()
@@ -1471,8 +1473,8 @@ Public Class MyDVR
                         Leer = f.Length - Suma
                     End If
 
-                    ReDim xAlFCom((Leer))
-                    f.Read(xAlFCom, 0, Leer + 1)
+                    ReDim xAlFCom((Leer) - 1)
+                    f.Read(xAlFCom, 0, Leer)
 
                     cmd.Parameters.Clear()
                     cmd.CommandText = "INSERT INTO agente.partesdb (oid_file,pos,registro) values (?oid_file,?pos,?registro)"
@@ -1612,8 +1614,8 @@ Public Class MyDVR
                         Leer = f.Length - Suma
                     End If
 
-                    ReDim xAlFCom((Leer))
-                    f.Read(xAlFCom, 0, Leer + 1)
+                    ReDim xAlFCom((Leer) - 1)
+                    f.Read(xAlFCom, 0, Leer)
 
                     cmd.Parameters.Clear()
                     cmd.CommandText = "INSERT INTO agente.partesdb (oid_file,pos,registro) values (?oid_file,?pos,?registro)"
@@ -1722,8 +1724,8 @@ Public Class MyDVR
                     Leer = Stream.Length - Suma
                 End If
 
-                ReDim xAlFCom((Leer))
-                Stream.Read(xAlFCom, 0, Leer + 1)
+                ReDim xAlFCom((Leer) - 1)
+                Stream.Read(xAlFCom, 0, Leer)
 
                 cmd.Parameters.Clear()
                 cmd.CommandText = "INSERT INTO agente.partesdb (oid_file,pos,registro) values (?oid_file,?pos,?registro)"
@@ -2063,8 +2065,8 @@ Public Class MyDVR
                     Leer = f.Length - Suma
                 End If
 
-                ReDim xAlFCom((Leer))
-                f.Read(xAlFCom, 0, Leer + 1)
+                ReDim xAlFCom((Leer) - 1)
+                f.Read(xAlFCom, 0, Leer)
 
                 cmd.Parameters.Clear()
                 cmd.CommandText = "INSERT INTO agusfile." & xNameTbl & " (oid_file,pos,registro) values (?oid_file,?pos,?registro)"
@@ -2190,8 +2192,7 @@ Public Class MyDVR
 
         xNameTmpCsv = My.Computer.FileSystem.SpecialDirectories.Temp & "\Tmp" & Date.Now.Minute.ToString & Date.Now.Millisecond.ToString & Date.Now.Second.ToString & ".csv"
 
-        Dim XLType As Type = Type.GetTypeFromProgID("Excel.Application")
-        Dim XLApl As Object = Activator.CreateInstance(XLType)
+        Dim XLApl As Object = CreateObject("Excel.Application")
         XLApl.Workbooks.Open(xPathFileXls)
         XLApl.ActiveWorkbook.SaveAs(xNameTmpCsv, 6) 'Delimitado por Comas
         XLApl.ActiveWorkbook.Close(1)
