@@ -247,7 +247,11 @@ Public Class MyDvrFileTests
         Dim dir As String = IO.Path.GetDirectoryName(Fichero("x", {}))
         Assert.False(o.getFile(oid).ToPath(dir))
         Assert.Equal(datos, IO.File.ReadAllBytes(IO.Path.Combine(dir, "datos.bin")))
-        Assert.Equal(datos, Leer(o.getFile(oid).ToStream()))
+        Dim fin As Long = -1
+        fp = o.getFile(oid)
+        AddHandler fp.finProgress, Sub(e) fin = e.bytesAct
+        Assert.Equal(datos, Leer(fp.ToStream()))
+        Assert.Equal(20000L, fin)
         Assert.Equal(datos, Leer(o.GetOfOIDToStream(oid)))
 
         o.delFile(oid)

@@ -906,7 +906,7 @@ Public Class MyDVR
 
             ESql("DROP TABLE IF EXISTS " & xBD & xNT)
 
-            xConsulta = "CREATE TABLE " & xBD & xNT & " ( "
+            xConsulta = "CREATE" & NT & "TABLE " & xBD & xNT & " ( "
 
             For i = 0 To xDT.Columns.Count - 1
                 Select Case xDT.Columns.Item(i).DataType.ToString
@@ -926,7 +926,7 @@ Public Class MyDVR
                         xConsulta &= xDT.Columns.Item(i).ColumnName & " varchar(250) NOT NULL DEFAULT '',"
                 End Select
             Next
-            ESql(xConsulta.Substring(0, xConsulta.Length - 1) & ")")
+            ESql(xConsulta.Substring(0, xConsulta.Length - 1) & ")" & MT)
 
 
             For j = 0 To xDT.Rows.Count - 1
