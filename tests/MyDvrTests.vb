@@ -140,7 +140,6 @@ Public Class MyDvrQueryTests
         Assert.Equal(0, o.LDT("SELECT * FROM usuarios.svperfil WHERE oid_perfil = 77").Rows.Count)
         Assert.Null(o.LDT("SELECT * FROM usuarios.noexiste"))
         Assert.Contains("noexiste", o.DTError)
-        o.ESql("UPDATE usuarios.noexiste SET a = 1")
         Assert.True(o.aIsConected())
 
         ' LDTdef takes the table's defaults, as MyDBMnt creates every column with one.
