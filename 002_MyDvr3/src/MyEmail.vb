@@ -253,9 +253,9 @@ Public Class MyEmail
             'Revisamos los destinatarios "To"
             '
             Pque = xPara.Replace(";", ",")
-            ' The whole list is checked as one string. If ValidarEmail rejects it, no row is
+            ' Every address of the list is checked. If ValidarEmail rejects one, no row is
             ' written for this group and no error is raised.
-            If ValidarEmail(Pque) = "" Then
+            If Pque.Split(",").All(Function(d) ValidarEmail(d.Trim) = "") Then
                 Para = Pque.Trim.Split(",")
                 For Each pjto In Para
                     xEjecutar = "INSERT INTO agente.hadamail " &
@@ -271,7 +271,7 @@ Public Class MyEmail
             '
             If xCC <> "" Then
                 Pque = xCC.Replace(";", ",")
-                If ValidarEmail(Pque) = "" Then
+                If Pque.Split(",").All(Function(d) ValidarEmail(d.Trim) = "") Then
                     Cc = Pque.Trim.Split(",")
                     For Each pjcc In Cc
                         xEjecutar = "INSERT INTO agente.hadamail " &
@@ -288,7 +288,7 @@ Public Class MyEmail
             '
             If xCCO <> "" Then
                 Pque = xCCO.Replace(";", ",")
-                If ValidarEmail(Pque) = "" Then
+                If Pque.Split(",").All(Function(d) ValidarEmail(d.Trim) = "") Then
                     Cco = Pque.Trim.Split(",")
                     For Each pjcco In Cco
                         xEjecutar = "INSERT INTO agente.hadamail " &
@@ -771,7 +771,7 @@ Public Class MyEmail
             If Convert.ToInt32(xNumOidFile) > 0 Then
                 xMsg.IsBodyHtml = True
                 xOidFile = CInt(xNumOidFile)
-                xMsg.Body = oDvrMail.getFile(xOidFile).ToString()
+                xMsg.Body = System.Text.Encoding.UTF8.GetString(CType(oDvrMail.getFile(xOidFile).ToStream(), MemoryStream).ToArray())
             End If
         ElseIf xNumOidFile <> "" And esNumerico = False Then
             xMsg.IsBodyHtml = True
@@ -790,9 +790,10 @@ Public Class MyEmail
             End If
             ConstruirDestinatarios(mnsj)
             PrepararAdjuntos(mnsj)
+            ' The text goes in first so that a template, when there is one, replaces it.
+            mnsj.Body = xMensaje
             InsertarPlantilla(mnsj)
             mnsj.Subject = xAsunto
-            mnsj.Body = xMensaje
             mnsj.Priority = MailPriority.Normal
         Catch ex As Exception
             xIncidencia = xIncidencia & " - " & ex.Message

@@ -149,7 +149,8 @@ Public Class MySMS
 
     End Property
 
-    Private xUrlWebRequest = "http://www.altiria.net/api/http"
+    ' The gateway address can be set with the appSettings key "SmsGatewayUrl" of the program's config.
+    Private xUrlWebRequest = If(System.Configuration.ConfigurationManager.AppSettings("SmsGatewayUrl"), "http://www.altiria.net/api/http")
 
     Sub New(ByVal pCnx As MyDVR, ByVal poidemp As Int32)
         Try
