@@ -30,7 +30,8 @@ Public Module MailFtpZipComun
         Using t As New Timer With {.Interval = 50}
             AddHandler t.Tick, Sub()
                                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList()
-                                       textos.Add(String.Join("|", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+                                       Dim texto = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+                                       textos.Add(f.Text & "|" & texto?.GetValue(f))
                                        f.Close()
                                    Next
                                End Sub
@@ -85,6 +86,103 @@ Public Class MailFtpZipEmail
         Assert.All(Filas(oid).Rows.Cast(Of DataRow), Sub(r) Assert.Equal("1", r("mstatus").ToString))
         Dim doc = oCone.LDT("SELECT oid_mail, estado_mail FROM emp1.svdoc WHERE oid_doc = 880001").Rows(0)
         Assert.Equal(oid, doc("oid_mail").ToString) : Assert.Equal("1", doc("estado_mail").ToString)
+    End Sub
+
+    <Fact>
+    Public Sub CargarSMTP_y_GuardarSMTP_guardan_la_clave_con_Encripta()
+        Dim m As New MyEmail(oCone)
+        Assert.True(m.CargarSMTP("1"))
+        Assert.Equal("127.0.0.1", m._Host) : Assert.Equal("2525", m._Port) : Assert.Equal("secret", m._Pass)
+        oCone.ESql("DELETE FROM agente.hadacom WHERE oid_serv = 7")
+        m._Alias = "Otro" : m._User = "otro@localhost" : m._Pass = "clave" : m._Host = "localhost" : m._Port = "25" : m._SSL = True : m._TimeOut = 30
+        m.GuardarSMTP("A", "7")
+        Assert.Equal(oCone.Encripta("clave"), oCone.LDT("SELECT pass FROM agente.hadacom WHERE oid_serv = 7").Rows(0)(0).ToString)
+        m._Host = "smtp.local" : m._SSL = False
+        m.GuardarSMTP("M", "7")
+        Dim l As New MyEmail(oCone)
+        l.CargarSMTP("7")
+        Assert.Equal({"Otro", "otro@localhost", "clave", "smtp.local", "25"}, {l._Alias, l._User, l._Pass, l._Host, l._Port})
+        Assert.False(l._SSL) : Assert.Equal(30, l._TimeOut)
+        l.CargarSMTP("99")
+        Assert.Equal("", l._Host) : Assert.Equal(10, l._TimeOut)
+    End Sub
+
+    <Fact>
+    Public Sub RegistrarEmail_una_fila_por_destinatario_valido()
+        Dim m As New MyEmail(oCone)
+        Dim oid = m.RegistrarEmail("auditoria@localhost", "uno@example.com;dos@example.com", "Asunto", "Texto", "",
+                                   xCC:="no valido", xCCO:="oculto@example.com", xAdjunto:="\tmp\a.pdf")
+        Dim t = Filas(oid)
+        Assert.Equal({"cco:oculto@example.com", "to:dos@example.com", "to:uno@example.com"},
+                     t.Rows.Cast(Of DataRow).Select(Function(r) r("mtype") & ":" & r("mdest")).ToArray())
+        Assert.All(t.Rows.Cast(Of DataRow), Sub(r) Assert.Equal("/tmp/a.pdf", r("oid_attach").ToString))
+        Assert.All(t.Rows.Cast(Of DataRow), Sub(r) Assert.Equal("0", r("mstatus").ToString))
+        Assert.Equal("", m.ValidarEmail("uno@example.com"))
+        Assert.NotEqual("", m.ValidarEmail("uno@example.com,dos@example.com"))
+    End Sub
+
+    <Fact>
+    Public Sub EnviarMail_sin_servidor_marca_error_y_DelEmail_suelta_el_documento()
+        Dim m As New MyEmail(oCone)
+        NuevoDoc(880002)
+        Dim oid = m.RegistrarEmail("auditoria@localhost", "uno@example.com", "Sin servidor", "Texto",
+                                   m.DeterminarOrigenEnvio("F", "emp1.", "880002", "18"), xOid_serv:="99")
+        Assert.NotEqual("", m.EnviarMail(oid))
+        Dim r = Filas(oid).Rows(0)
+        Assert.Equal("2", r("mstatus").ToString) : Assert.NotEqual("", r("minci").ToString)
+        Assert.Equal(oid, oCone.LDT("SELECT oid_mail FROM emp1.svdoc WHERE oid_doc = 880002").Rows(0)(0).ToString)
+        m.DelEmail(oid)
+        Assert.Equal(0, Filas(oid).Rows.Count)
+        Dim doc = oCone.LDT("SELECT oid_mail, estado_mail, fecha_mail FROM emp1.svdoc WHERE oid_doc = 880002").Rows(0)
+        Assert.Equal({"0", "-1", "1980"}, {doc(0).ToString, doc(1).ToString, CDate(doc(2)).Year.ToString})
+    End Sub
+
+    <Fact>
+    Public Sub EnviaMailing_escribe_el_log_y_avisa_de_los_no_enviados()
+        Dim m As New MyEmail(oCone)
+        Dim carpetaLog = Path.GetFullPath("C:/ArchivosDRARITEC")   ' where Mono puts C:\ArchivosDRARITEC
+        Directory.CreateDirectory(carpetaLog)
+        Dim antes = Directory.GetFiles(carpetaLog, "EnvioMailing*.log")
+        NuevoDoc(880003) : NuevoDoc(880004)
+        oCone.ESql("CREATE TABLE IF NOT EXISTS emp1.tmpmailing (oid_cue INT, oid_mail INT, num_doc VARCHAR(20), oid_empresa INT, oid_doc INT)")
+        oCone.ESql("DELETE FROM emp1.tmpmailing")
+        Dim origen = m.DeterminarOrigenEnvio("M", "emp1.tmpmailing")
+        Dim asunto = "Mailing " & Guid.NewGuid.ToString("N")
+        Dim bueno = m.RegistrarEmail("auditoria@localhost", "cliente@example.com", asunto, "Texto", origen, xOid_serv:="1")
+        Dim malo = m.RegistrarEmail("auditoria@localhost", "otro@example.com", asunto, "Texto", origen, xOid_serv:="99")
+        oCone.ESql("INSERT INTO emp1.tmpmailing VALUES (607, " & bueno & ", 'A-3', 1, 880003), (608, " & malo & ", 'A-4', 1, 880004)")
+        Dim avisos = CerrandoMensajes(Sub() m.EnviaMailing("emp1.tmpmailing"))
+        Assert.NotNull(Recibido(asunto))
+        Assert.Contains("Información mailing|Han habido problemas", Assert.Single(avisos))
+        Assert.Contains("A-4", avisos(0))
+        Dim log = File.ReadAllText(Directory.GetFiles(carpetaLog, "EnvioMailing*.log").Except(antes).Single())
+        Assert.Contains("OK       " & bueno, log) : Assert.Contains("ERROR    " & malo, log)
+        Assert.Contains("TOTAL MAILS ENVIADOS: 1", log) : Assert.Contains("DOCUMENTOS NO ENVIADOS: A-4", log)
+        Assert.Equal(0, oCone.LDT("SHOW TABLES FROM emp1 LIKE 'tmpmailing'").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Determinar_origen_texto_asunto_y_fecha()
+        Dim m As New MyEmail(oCone)
+        NuevoDoc(880005)
+        Assert.Equal("F,emp1.,880005,17", m.DeterminarOrigenEnvio("F", "emp1.", "880005", "17"))
+        Assert.Equal("", m.DeterminarOrigenEnvio("", "emp1.", "880005", "17"))
+        Assert.Equal("M,emp1.lista", m.DeterminarOrigenEnvio("M", "emp1.lista"))
+        Assert.Equal("DAFWin: Envio de la factura 17", m.DeterminarAsuntoMail("F", "17"))
+        Dim texto = m.DeterminarTextoMail("F", "emp1.", "880005", "17")
+        Assert.Contains("Factura número: 17", texto) : Assert.EndsWith("Empresa Demo Uno S.L.", texto)
+        Assert.Equal("", m.DeterminarTextoMail("A", "emp1.", "880005", "17"))
+        ' The days are read as dd/MM/yyyy, as on the Spanish machines the program runs on.
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Try
+            Dim hoy = Date.Today
+            Dim esperado = If(hoy.Day <= 20, New Date(hoy.Year, hoy.Month, 20), New Date(hoy.Year, hoy.Month, 5).AddMonths(1))
+            Assert.Equal(esperado.AddSeconds(86399), m.DeterminarFechaEnvio("20,5"))
+            Assert.Equal(hoy.AddSeconds(86399), m.DeterminarFechaEnvio())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
     End Sub
 
 End Class
