@@ -186,3 +186,57 @@ Public Class MailFtpZipEmail
     End Sub
 
 End Class
+
+Public Class MailFtpZipSms
+
+    Private ReadOnly oCone As MyDVR = Db.Abrir()
+
+    Public Sub New()
+        oCone.cnx.aDatosSession.OidEmpr = 1
+        oCone.aLoadObjDB()
+        ' No request may reach the public gateway: the tests' config points MySMS at the stand-in.
+        Assert.Equal("http://127.0.0.1:2580/api/http", Configuration.ConfigurationManager.AppSettings("SmsGatewayUrl"))
+    End Sub
+
+    Private Function Guardada() As MySMS
+        Dim s As New MySMS(oCone, 1)
+        s._dominio = "dom1" : s._login = "usuario" : s._password = "clave" : s._remitente = "Demo"
+        s._creditoEmpresa = 50
+        CType(s._dtMensajesGuardados, DataTable).Rows.Add("Su cita es mañana")
+        s.SaveDatSMS()
+        Return New MySMS(oCone, 1)
+    End Function
+
+    <Fact>
+    Public Sub SendSMS_llega_a_la_pasarela_y_queda_el_historico()
+        Dim s = Guardada()
+        Assert.Equal({"dom1", "usuario", "clave", "Demo"}, {s._dominio, s._login, s._password, s._remitente})
+        Assert.Equal(50, s._creditoEmpresa)
+        Assert.Equal("Su cita es mañana", CType(s._dtMensajesGuardados, DataTable).Rows(0)("mensaje"))
+        Assert.Equal(oCone.Encripta("clave"), oCone.LDT("SELECT valor FROM usuarios.syscnfempresa WHERE oid_empr = 1 AND opcion = 'AgUsSMSPwrd'").Rows(0)(0))
+        Using g As New SmsGateway(2580, "dom1", "usuario", "clave", 10)
+            Assert.True(s.SendSMS("34600111222", "Cita mañana a las 10:00 & gracias"))
+            Dim p = g.Peticiones(0)
+            Assert.Equal({"sendsms", "34600111222", "Cita mañana a las 10:00 & gracias", "Demo"}, {p("cmd"), p("dest"), p("msg"), p("senderId")})
+            Assert.Equal("getcredit", g.Peticiones(1)("cmd"))
+            Assert.Equal(9, s._creditoPdteConsumo)
+        End Using
+        oCone.ESql("DELETE FROM agente.agentfs WHERE idperuser = 77")
+        s.registrarHistorico(77, "34600111222", "Cita mañana")
+        Dim h = oCone.LDT("SELECT std, medio, txtntfs, rlts, fhntfs FROM agente.agentfs WHERE idperuser = 77").Rows(0)
+        Assert.Equal({"1", "34600111222", "Cita mañana", "procesado"}, {h(0).ToString, h(1), h(2), h(3)})
+        Assert.Equal(Date.Today, CDate(h(4)).Date)
+    End Sub
+
+    <Fact>
+    Public Sub SendSMS_con_cuenta_rechazada_da_False_y_credito_0()
+        Dim s = Guardada()
+        Using g As New SmsGateway(2580, "dom1", "usuario", "otra", 10)
+            Assert.False(s.SendSMS("34600111222", "Hola"))
+            Assert.StartsWith("ERROR", s._respuestaSMS)
+            Assert.Equal(0, s._creditoPdteConsumo)
+            Assert.Equal(10, g.Credito)
+        End Using
+    End Sub
+
+End Class

@@ -16,7 +16,7 @@ Public Class SmsGateway
 
     ' Serves one account (domain, login, password) holding the given credit, one credit per number sent.
     Public Sub New(port As Integer, dominio As String, login As String, passwd As String, credito As Integer)
-        xDominio = dominio : xLogin = login : xPasswd = passwd : Credito = credito
+        xDominio = dominio : xLogin = login : xPasswd = passwd : Me.Credito = credito
         Url = "http://127.0.0.1:" & port & "/api/http"
         oL.Prefixes.Add("http://127.0.0.1:" & port & "/api/")
         oL.Start()
@@ -35,7 +35,11 @@ Public Class SmsGateway
         Using r As New IO.StreamReader(ctx.Request.InputStream, Text.Encoding.UTF8)
             cuerpo = r.ReadToEnd()
         End Using
-        Dim f = Web.HttpUtility.ParseQueryString(cuerpo, Text.Encoding.UTF8)
+        Dim f As New NameValueCollection
+        For Each par In cuerpo.Split("&"c).Where(Function(x) x <> "")
+            Dim kv = (par & "=").Split("="c)
+            f.Add(Uri.UnescapeDataString(kv(0).Replace("+", " ")), Uri.UnescapeDataString(kv(1).Replace("+", " ")))
+        Next
         Dim resp As String
         SyncLock Peticiones
             Peticiones.Add(f)
