@@ -240,3 +240,70 @@ Public Class MailFtpZipSms
     End Sub
 
 End Class
+
+Public Class MailFtpZipFtp
+
+    Private Const Url As String = "ftp://127.0.0.1:2121/pub/"
+    Private ReadOnly Raiz As String = Path.Combine(Srv, "ftp", "pub")
+
+    Private Function Nuevo(Optional activa As Boolean = False) As MyFTP
+        Dim d = "t" & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim f As New MyFTP("127.0.0.1:2121/pub/" & d & "/", "anonymous", "test@localhost", activa, "2121")
+        Assert.Equal("", New MyFTP(Url, "anonymous", "x", False).CreateFTPDirectory(d))
+        Return f
+    End Function
+
+    <Fact>
+    Public Sub Subir_listar_bajar_renombrar_y_borrar()
+        Dim f = Nuevo()
+        Dim local = Carpeta("ftp")
+        Dim bytes = Enumerable.Range(0, 512).Select(Function(i) CByte(i Mod 256)).ToArray()
+        File.WriteAllBytes(Path.Combine(local, "datos.bin"), bytes)
+        Assert.Equal("", f.UploadFile(Path.Combine(local, "datos.bin"), "datos.bin"))
+        Assert.Equal("", f.CreateFTPDirectory("sub"))
+        Assert.Equal("", f.UploadFile(Path.Combine(local, "datos.bin"), "copia.bin", f.xUrlOrIP & "sub/"))
+        Assert.Equal(bytes, File.ReadAllBytes(Path.Combine(Raiz, f.xUrlOrIP.Substring(Url.Length), "sub", "copia.bin")))
+
+        Dim arbol = f.ReadFolders("")
+        Assert.Equal("datos.bin", Assert.Single(arbol.Files).NameFile)
+        Assert.Equal(512, arbol.Files(0).SizeBytes) : Assert.Equal(0.5, arbol.Files(0).SizeKb)
+        Assert.Equal("sub", Assert.Single(arbol.Folders).NameFolder)
+        Assert.Equal("copia.bin", Assert.Single(arbol.Folders(0).Files).NameFile)
+        Dim ficheros() As MyFTP.MyFTPFiles = Nothing
+        f.TakeFiles("sub/", ficheros)
+        Assert.Equal(f.xUrlOrIP & "sub/" & "/copia.bin", Assert.Single(ficheros).PathFile)
+        Dim tv As New TreeView
+        f.LoadTreeView("", tv)
+        Assert.Equal("Root", tv.Nodes(0).Text)
+        Assert.Equal({"sub", "datos.bin"}, tv.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray())
+        Assert.True(f.CompruebaConexionFTP()) : Assert.True(f.CompruebaUserFTP())
+
+        Assert.Equal("", f.DownloadFile(local, "copia.bin", f.xUrlOrIP & "sub"))
+        Assert.Equal(bytes, File.ReadAllBytes(Path.Combine(local, "copia.bin")))
+
+        Assert.Equal("", f.RenameFTPDirectory(f.xUrlOrIP & "sub", "otro"))
+        Assert.Equal("", f.DeleteFileFTP(f.xUrlOrIP & "otro/copia.bin"))
+        Assert.Equal("", f.DeleteFTPDirectory(f.xUrlOrIP & "otro"))
+        Assert.Equal("", f.DeleteFileFTP(f.xUrlOrIP & "datos.bin"))
+        Assert.Equal(0L, f.ReadFolders("").NroFileds)
+    End Sub
+
+    <Fact>
+    Public Sub Modo_activo_y_errores()
+        Dim f = Nuevo(True)
+        Dim local = Carpeta("ftpa")
+        File.WriteAllText(Path.Combine(local, "a.txt"), "activo")
+        Assert.Equal("", f.UploadFile(Path.Combine(local, "a.txt"), "a.txt"))
+        Assert.Equal("a.txt", Assert.Single(f.ReadFolders("").Files).NameFile)
+        Assert.Equal("El fichero no existe", f.UploadFile(Path.Combine(local, "no.txt"), "no.txt"))
+        Assert.Equal("Err, El directorio local no existe", f.DownloadFile(Path.Combine(local, "no"), "a.txt"))
+        Dim avisos = CerrandoMensajes(Sub() Assert.Equal("Err, No existe el fichero en el servidor FTP", f.DownloadFile(local, "no.txt")))
+        Assert.Single(avisos)
+        Assert.Equal("No es posible borrar el Root", f.DeleteFTPDirectory(" "))
+        Assert.NotEqual("", f.DeleteFTPDirectory(f.xUrlOrIP & "no"))
+        Dim cerrado As New MyFTP("ftp://127.0.0.1:2199/", "anonymous", "x", False, "2199")
+        Assert.False(cerrado.CompruebaConexionFTP()) : Assert.False(cerrado.CompruebaUserFTP())
+        Assert.Null(cerrado.ReadFolders("")) : Assert.NotEqual("", cerrado.xLastErr)
+    End Sub
+
+End Class

@@ -425,11 +425,10 @@ Public Class MyFTP
                 ' GetFileName drops any folder part of xNameFile, so the file lands directly in
                 ' xPathLocal. An existing local file with that name is overwritten.
                 Dim ffl As String = Path.Combine(xPathLocal, Path.GetFileName(xNameFile))
-                Dim writeFL As New StreamWriter(ffl, False, System.Text.Encoding.Default)
-                Dim reqStreamFL As New StreamReader(request.GetResponse.GetResponseStream)
+                Dim writeFL As New FileStream(ffl, FileMode.Create)
+                Dim reqStreamFL As Stream = request.GetResponse.GetResponseStream
                 Try
-                    Dim Query As String = reqStreamFL.ReadToEnd()
-                    writeFL.Write(Query)
+                    reqStreamFL.CopyTo(writeFL)
                     writeFL.Close()
                     reqStreamFL.Close()
                     Return ""
@@ -450,10 +449,11 @@ Public Class MyFTP
         Dim client As System.Net.Sockets.TcpClient = New System.Net.Sockets.TcpClient()
         Try
             Dim xUrlOrIPreal As String
-            ' Removes the scheme without regard to case so the host name can go to TcpClient. A
-            ' non-numeric xPort or any connect failure ends in False.
+            ' Removes the scheme without regard to case, and any port or path after the host, so
+            ' the host name can go to TcpClient. A non-numeric xPort or any connect failure ends in
+            ' False.
             If Me.xUrlOrIP.Substring(0, 6).ToLower = "ftp://" Then
-                xUrlOrIPreal = Me.xUrlOrIP.Substring(6)
+                xUrlOrIPreal = Me.xUrlOrIP.Substring(6).Split(":"c, "/"c)(0)
             Else
                 xUrlOrIPreal = Me.xUrlOrIP
             End If
