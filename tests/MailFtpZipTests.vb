@@ -307,3 +307,101 @@ Public Class MailFtpZipFtp
     End Sub
 
 End Class
+
+Public Class MailFtpZipZip
+
+    Private ReadOnly d As String = Carpeta("zip")
+    Private ReadOnly eventos As New List(Of String)
+
+    Private Function Fich(nombre As String, texto As String) As String
+        Dim p = Path.Combine(d, nombre)
+        Directory.CreateDirectory(Path.GetDirectoryName(p))
+        File.WriteAllText(p, texto)
+        Return p
+    End Function
+
+    Private Function Zip(nombre As String) As MyZipIonic
+        Dim z As New MyZipIonic(Path.Combine(d, nombre))
+        AddHandler z.Comprimiendo, Sub(n) eventos.Add("Comprimiendo " & n)
+        AddHandler z.InicioGuardado, Sub(f, n) eventos.Add("InicioGuardado " & Path.GetFileName(f) & " " & n)
+        AddHandler z.FinalGuardado, Sub(f, n) eventos.Add("FinalGuardado " & Path.GetFileName(f) & " " & n)
+        AddHandler z.Descomprimiendo, Sub() eventos.Add("Descomprimiendo")
+        Return z
+    End Function
+
+    Private Function Entradas(nombre As String) As String()
+        Using z = Ionic.Zip.ZipFile.Read(Path.Combine(d, nombre))
+            Return z.EntryFileNames.OrderBy(Function(x) x).ToArray()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub Comprimir_eliminar_y_extraer()
+        Dim z = Zip("a.zip")
+        Assert.Equal("", z.añadeEnZip(New List(Of String) From {Fich("a.txt", "uno"), Fich("b.txt", "dos"), Fich("c.txt", "tres")}))
+        z.salvarFile()
+        Assert.Equal({"a.txt", "b.txt", "c.txt"}, Entradas("a.zip"))
+        Assert.Equal({"Comprimiendo 0", "InicioGuardado a.zip 3", "FinalGuardado a.zip 3"}, eventos)
+
+        Dim z2 = Zip("a.zip")
+        Assert.Equal(3, z2._NumFiles)
+        Assert.Equal("", z2.eliminadeFichero(New List(Of String) From {"b.txt"}))
+        z2.salvarFile()   ' like every change, the removal is kept by salvarFile
+        Assert.Equal({"a.txt", "c.txt"}, Entradas("a.zip"))
+
+        Dim sal = Path.Combine(d, "sal")
+        eventos.Clear()
+        Assert.Equal("", Zip("a.zip").extraeFile(New List(Of String) From {"c.txt"}, MyZipIonic.TExtratZip.Sobreescribe, sal))
+        Assert.Equal({"c.txt"}, Directory.GetFiles(sal).Select(Function(f) Path.GetFileName(f)).ToArray())
+        Assert.Equal(2, eventos.Count)
+
+        File.WriteAllText(Path.Combine(sal, "c.txt"), "cambiado")
+        Dim z3 = Zip("a.zip")
+        Assert.Equal("", z3.descomprimir(MyZipIonic.TExtratZip.NOSobreescribe, sal))
+        Assert.Equal({"uno", "cambiado"}, {File.ReadAllText(Path.Combine(sal, "a.txt")), File.ReadAllText(Path.Combine(sal, "c.txt"))})
+        Assert.Equal("", z3.descomprimir(MyZipIonic.TExtratZip.Sobreescribe, sal))
+        Assert.Equal("tres", File.ReadAllText(Path.Combine(sal, "c.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub Carpetas_clave_nivel_actualizar_y_autoextraible()
+        Fich("docs/x.txt", "equis") : Fich("docs/sub/y.txt", "ye")
+        Dim z = Zip("c.zip")
+        z._PasswordFile = "clave" : z._NivelCompresion = 0
+        Assert.Equal("", z.añadeEnZip(Path.Combine(d, "docs"), "carpeta"))
+        z.salvarFile()
+        Assert.Equal({"carpeta/", "carpeta/sub/", "carpeta/sub/y.txt", "carpeta/x.txt"}, Entradas("c.zip"))
+        Using l = Ionic.Zip.ZipFile.Read(Path.Combine(d, "c.zip"))
+            Dim e = l("carpeta/sub/y.txt")
+            Assert.True(e.UsesEncryption) : Assert.Equal(e.UncompressedSize, e.CompressedSize - 12)
+        End Using
+        Dim sal = Path.Combine(d, "sal")
+        Dim z1 = Zip("c.zip") : z1._PasswordFile = "clave"
+        Assert.Equal("", z1.descomprimir(MyZipIonic.TExtratZip.Sobreescribe, sal))
+        Assert.Equal("ye", File.ReadAllText(Path.Combine(sal, "carpeta", "sub", "y.txt")))
+        Assert.StartsWith("Ya existe el fichero", Zip("c.zip").añadeEnZip(New List(Of String) From {Fich("z.txt", "zeta")}, "otra"))
+
+        Dim z2 = Zip("d.zip")
+        Assert.Equal("", z2.añadeEnZip(New List(Of String) From {Fich("z.txt", "zeta")}, "otra"))
+        z2.salvarFile()
+        Assert.Equal({"otra/z.txt"}, Entradas("d.zip"))
+        Dim cwd = Environment.CurrentDirectory
+        Try
+            Environment.CurrentDirectory = d
+            Fich("otra/z.txt", "zeta nueva")
+            Dim z3 = Zip("d.zip")
+            Assert.Equal("", z3.actualizadeFichero(New List(Of String) From {"otra/z.txt"}))
+            z3.salvarFile()
+        Finally
+            Environment.CurrentDirectory = cwd
+        End Try
+        Zip("d.zip").descomprimir(MyZipIonic.TExtratZip.Sobreescribe, sal)
+        Assert.Equal("zeta nueva", File.ReadAllText(Path.Combine(sal, "otra", "z.txt")))
+
+        Zip("d.zip").salvarFile(Path.Combine(d, "d.exe"), True)
+        Assert.Equal({"otra/z.txt"}, Entradas("d.exe"))
+        Assert.True(New FileInfo(Path.Combine(d, "d.zip")).Length < 1000)   ' the zip itself stays a plain zip
+        Assert.Contains("FinalGuardado d.exe 1", eventos)
+    End Sub
+
+End Class

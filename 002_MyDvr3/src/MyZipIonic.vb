@@ -67,7 +67,8 @@ Public Class MyZipIonic
                     ' them to entries as they are added.
                     oZ.CompressionLevel = IndicaCompresion()
                     oZ.Password = _PasswordFile
-                    oZ.AddItem(xNF(i).ToString.Trim)
+                    ' "" puts the entry at the archive's root, under its bare file name.
+                    oZ.AddItem(xNF(i).ToString.Trim, "")
                 Next
 
                 Return ""
@@ -156,6 +157,8 @@ Public Class MyZipIonic
     ''' <param name="creaAutoExe">Indica sí se desea crear un file AutoExtraible. Por defecto es No</param>
     ''' <remarks></remarks>
     Public Sub salvarFile(xNFZ As String, Optional creaAutoExe As Boolean = False)
+        ' The file is saved under xNFZ (the setter also renames oZ).
+        _NameFileZip = xNFZ
         'Si al enviar un nombre de fichero zip para generar un EXE, ha enviado una extensión que no sea .EXE le cambiamos el sufijo y lo ponemos EXE
         If Path.GetExtension(xNFZ).Substring(1) <> "exe" And creaAutoExe Then
             ' Assumes a dot plus a three-letter extension: "C:\a\b.zip" becomes "C:\a\b" and then
@@ -166,8 +169,7 @@ Public Class MyZipIonic
         End If
         Try
             Using oZ
-                ' A plain ZIP is saved under the current _NameFileZip. xNFZ only takes part in the
-                ' extension test above.
+                ' A plain ZIP is saved under _NameFileZip, which is now xNFZ.
                 If creaAutoExe = False Then salvarFile() : Exit Sub
                 RaiseEvent InicioGuardado(oZ.Name, oZ.Count)
                 oZ.SaveSelfExtractor(_NameFileZip, SelfExtractorFlavor.WinFormsApplication)
@@ -290,6 +292,8 @@ Public Class MyZipIonic
                 If xPswFichero IsNot Nothing Then oZR.Password = xPswFichero
 
                 For Each lExr In oZR
+                    ' Only the entries named in xNF are extracted.
+                    If Not xNF.Contains(lExr.FileName) Then Continue For
                     RaiseEvent Descomprimiendo()
                     If Not RutaDentroDe(xExtratRuta, lExr.FileName) Then
                         Throw New Exception("Entrada no válida en el fichero: " & lExr.FileName)
