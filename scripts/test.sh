@@ -5,7 +5,8 @@ cd "$(dirname "$0")/.."
 export MONO_IOMAP=all LANG=C.UTF-8 LC_ALL=C.UTF-8
 bash scripts/install.sh
 bash db/mariadb.sh start
-trap 'bash db/mariadb.sh stop' EXIT
+trap 'bash scripts/servers.sh stop; bash db/mariadb.sh stop' EXIT
+bash scripts/servers.sh start
 dotnet build tests/Tests.vbproj -nologo -v q
 set +e
 xvfb-run -a dotnet test tests/Tests.vbproj --no-build -nologo 2>&1 | tee /tmp/auditoriaiva-test.log
