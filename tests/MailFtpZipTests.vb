@@ -398,6 +398,14 @@ Public Class MailFtpZipZip
         Zip("d.zip").descomprimir(MyZipIonic.TExtratZip.Sobreescribe, sal)
         Assert.Equal("zeta nueva", File.ReadAllText(Path.Combine(sal, "otra", "z.txt")))
 
+        Dim bytes(150000) As Byte : Call New Random(1).NextBytes(bytes)
+        File.WriteAllBytes(Path.Combine(d, "g.bin"), bytes)
+        Dim z4 = Zip("g.zip")
+        z4._SizeFile = 65536
+        Assert.Equal("", z4.añadeEnZip(New List(Of String) From {Path.Combine(d, "g.bin")}))
+        z4.salvarFile()
+        Assert.Equal({"g.z01", "g.z02", "g.zip"}, Directory.GetFiles(d, "g.z*").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
+
         Zip("d.zip").salvarFile(Path.Combine(d, "d.exe"), True)
         Assert.Equal({"otra/z.txt"}, Entradas("d.exe"))
         Assert.True(New FileInfo(Path.Combine(d, "d.zip")).Length < 1000)   ' the zip itself stays a plain zip
