@@ -323,6 +323,7 @@ Partial Public Class AuditaIVA
 
     Private Sub cboEmpImp_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboEmpImp.SelectedIndexChanged
         Call RefrescarDatosGblEmpActual()
+        Call CargarCombosCuentas()
         Call CargarComboRetenciones()
         Call ConfigurarListaRetenciones()
         Call CargarListaRetenciones()

@@ -157,44 +157,44 @@ Partial Public Class AuditaIVA
     Private Sub txtPorIVAGeneralCli_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtPorIVAGeneralCli.Validated
         ' The text itself is the format string, so "##0.00" is ignored and no mask is applied. The
         ' effect is parsing to Double and writing back, which drops trailing zeros (21.00 becomes
-        ' 21). Empty or non-numeric text throws.
-        txtPorIVAGeneralCli.Text = Convert.ToDouble(String.Format(Me.txtPorIVAGeneralCli.Text, "##0.00"))
+        ' 21). Empty or non-numeric text becomes 0, which the checks before saving report.
+        txtPorIVAGeneralCli.Text = xNum(String.Format(Me.txtPorIVAGeneralCli.Text, "##0.00"))
     End Sub
     Private Sub txtRecargoGralCli_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtRecargoGralCli.Validated
         ' The text is the format string and "{0:N}" is only a leftover argument, so no thousands
         ' grouping is added. The value is parsed to Double in the current culture and written
-        ' back, so 5.20 becomes 5.2. Empty or non-numeric text throws.
-        txtRecargoGralCli.Text = Convert.ToDouble(String.Format(Me.txtRecargoGralCli.Text, "{0:N}"))
+        ' back, so 5.20 becomes 5.2. Empty or non-numeric text becomes 0.
+        txtRecargoGralCli.Text = xNum(String.Format(Me.txtRecargoGralCli.Text, "{0:N}"))
     End Sub
     Private Sub txtPorIVAReducidoCli_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtPorIVAReducidoCli.Validated
-        txtPorIVAReducidoCli.Text = Convert.ToDouble(String.Format(Me.txtPorIVAReducidoCli.Text, "{0:N}"))
+        txtPorIVAReducidoCli.Text = xNum(String.Format(Me.txtPorIVAReducidoCli.Text, "{0:N}"))
     End Sub
     Private Sub txtRecargoReducidoCli_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtRecargoReducidoCli.Validated
-        txtRecargoReducidoCli.Text = Convert.ToDouble(String.Format(Me.txtRecargoReducidoCli.Text, "{0:N}"))
+        txtRecargoReducidoCli.Text = xNum(String.Format(Me.txtRecargoReducidoCli.Text, "{0:N}"))
     End Sub
     Private Sub txtPorIVASReducidoCli_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtPorIVASReducidoCli.Validated
-        txtPorIVASReducidoCli.Text = Convert.ToDouble(String.Format(Me.txtPorIVASReducidoCli.Text, "{0:N}"))
+        txtPorIVASReducidoCli.Text = xNum(String.Format(Me.txtPorIVASReducidoCli.Text, "{0:N}"))
     End Sub
     Private Sub txtRecargoSReducidoCli_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtRecargoSReducidoCli.Validated
-        txtRecargoSReducidoCli.Text = Convert.ToDouble(String.Format(Me.txtRecargoSReducidoCli.Text, "{0:N}"))
+        txtRecargoSReducidoCli.Text = xNum(String.Format(Me.txtRecargoSReducidoCli.Text, "{0:N}"))
     End Sub
     Private Sub txtPorIVAGeneralPro_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtPorIVAGeneralPro.Validated
-        txtPorIVAGeneralPro.Text = Convert.ToDouble(String.Format(Me.txtPorIVAGeneralPro.Text, "{0:N}"))
+        txtPorIVAGeneralPro.Text = xNum(String.Format(Me.txtPorIVAGeneralPro.Text, "{0:N}"))
     End Sub
     Private Sub txtRecargoGralPro_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtRecargoGralPro.Validated
-        txtRecargoGralPro.Text = Convert.ToDouble(String.Format(Me.txtRecargoGralPro.Text, "{0:N}"))
+        txtRecargoGralPro.Text = xNum(String.Format(Me.txtRecargoGralPro.Text, "{0:N}"))
     End Sub
     Private Sub txtPorIVAReducidoPro_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtPorIVAReducidoPro.Validated
-        txtPorIVAReducidoPro.Text = Convert.ToDouble(String.Format(Me.txtPorIVAReducidoPro.Text, "{0:N}"))
+        txtPorIVAReducidoPro.Text = xNum(String.Format(Me.txtPorIVAReducidoPro.Text, "{0:N}"))
     End Sub
     Private Sub txtRecargoReducidoPro_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtRecargoReducidoPro.Validated
-        txtRecargoReducidoPro.Text = Convert.ToDouble(String.Format(Me.txtRecargoReducidoPro.Text, "{0:N}"))
+        txtRecargoReducidoPro.Text = xNum(String.Format(Me.txtRecargoReducidoPro.Text, "{0:N}"))
     End Sub
     Private Sub txtPorIVASReducidoPro_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtPorIVASReducidoPro.Validated
-        txtPorIVASReducidoPro.Text = Convert.ToDouble(String.Format(Me.txtPorIVASReducidoPro.Text, "{0:N}"))
+        txtPorIVASReducidoPro.Text = xNum(String.Format(Me.txtPorIVASReducidoPro.Text, "{0:N}"))
     End Sub
     Private Sub txtRecargoSReducidoPro_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtRecargoSReducidoPro.Validated
-        txtRecargoSReducidoPro.Text = Convert.ToDouble(String.Format(Me.txtRecargoSReducidoPro.Text, "{0:N}"))
+        txtRecargoSReducidoPro.Text = xNum(String.Format(Me.txtRecargoSReducidoPro.Text, "{0:N}"))
     End Sub
 #End Region
 
@@ -206,6 +206,51 @@ Partial Public Class AuditaIVA
         Mensaje = Mensaje & "Seleccione los nuevos IVA's por defecto y pulse el botón de aplicar cambios." & Environment.NewLine & Environment.NewLine
         Mensaje = Mensaje & "Recuerde que este proceso deberá aplicarlo a todas las empresas que tenga" & Environment.NewLine
         Mensaje = Mensaje & "activas en su sistema."
+        MessageBox.Show(Mensaje, " Autoayuda", MessageBoxButtons.OK, MessageBoxIcon.Information)
+    End Sub
+    Private Sub btnInfoRepercutido_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnInfoRepercutido.Click
+        Dim Mensaje As String
+        Mensaje = "Paso 1. Generacion de los IVA's repercutidos (clientes)" & Environment.NewLine & Environment.NewLine
+        Mensaje = Mensaje & "Pulse el botón de carga por defecto para rellenar automáticamente los impuestos repercutidos" & Environment.NewLine
+        Mensaje = Mensaje & "(general 21% - recargo 5,2%, reducido 10% - 1,4%, super reducido 4% - 0,5%)," & Environment.NewLine
+        Mensaje = Mensaje & "o marque cada IVA a generar e introduzca su descripción, porcentaje y recargo." & Environment.NewLine & Environment.NewLine
+        Mensaje = Mensaje & "Seleccione las cuentas (477) del IVA y del recargo para la empresa seleccionada, o marque" & Environment.NewLine
+        Mensaje = Mensaje & """Aplicar misma cuenta IVA anterior"" para asignar al nuevo impuesto la cuenta utilizada hasta ahora." & Environment.NewLine & Environment.NewLine
+        Mensaje = Mensaje & "Pulse el botón Generar para dar de alta los impuestos repercutidos seleccionados" & Environment.NewLine
+        Mensaje = Mensaje & "y sus relaciones con las cuentas."
+        MessageBox.Show(Mensaje, " Autoayuda", MessageBoxButtons.OK, MessageBoxIcon.Information)
+    End Sub
+    Private Sub btnInfoSoportado_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnInfoSoportado.Click
+        Dim Mensaje As String
+        Mensaje = "Paso 1. Generacion de los IVA's soportados (proveedores)" & Environment.NewLine & Environment.NewLine
+        Mensaje = Mensaje & "Pulse el botón de carga por defecto para rellenar automáticamente los impuestos soportados" & Environment.NewLine
+        Mensaje = Mensaje & "(general 21% - recargo 5,2%, reducido 10% - 1,4%, super reducido 4% - 0,5%)," & Environment.NewLine
+        Mensaje = Mensaje & "o marque cada IVA a generar e introduzca su descripción, porcentaje y recargo." & Environment.NewLine & Environment.NewLine
+        Mensaje = Mensaje & "Seleccione las cuentas (472) del IVA y del recargo para la empresa seleccionada, o marque" & Environment.NewLine
+        Mensaje = Mensaje & """Aplicar misma cuenta IVA anterior"" para asignar al nuevo impuesto la cuenta utilizada hasta ahora." & Environment.NewLine & Environment.NewLine
+        Mensaje = Mensaje & "Pulse el botón Generar para dar de alta los impuestos soportados seleccionados" & Environment.NewLine
+        Mensaje = Mensaje & "y sus relaciones con las cuentas."
+        MessageBox.Show(Mensaje, " Autoayuda", MessageBoxButtons.OK, MessageBoxIcon.Information)
+    End Sub
+    Private Sub btnAyudaArt_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAyudaArt.Click
+        Dim Mensaje As String
+        Mensaje = "Paso 3. Cambio de los IVA's en los artículos" & Environment.NewLine & Environment.NewLine
+        Mensaje = Mensaje & "Marque los IVA's a cambiar en los artículos para la venta (clientes) y para la compra (proveedores)." & Environment.NewLine
+        Mensaje = Mensaje & "Seleccione en cada uno el impuesto actual del artículo y el nuevo impuesto." & Environment.NewLine
+        Mensaje = Mensaje & "Marque ""Mantener el mismo precio de venta actual"" para cambiar la base imponible de modo" & Environment.NewLine
+        Mensaje = Mensaje & "que el PVP se mantenga aplicando el nuevo impuesto (solo ventas)." & Environment.NewLine & Environment.NewLine
+        Mensaje = Mensaje & "Pulse el botón de aplicar cambios: se cambian los artículos de la empresa seleccionada." & Environment.NewLine & Environment.NewLine
+        Mensaje = Mensaje & "Recuerde que este proceso deberá aplicarlo a todas las empresas que tenga" & Environment.NewLine
+        Mensaje = Mensaje & "activas en su sistema."
+        MessageBox.Show(Mensaje, " Autoayuda", MessageBoxButtons.OK, MessageBoxIcon.Information)
+    End Sub
+    Private Sub btnAyudaRet_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAyudaRet.Click
+        Dim Mensaje As String
+        Mensaje = "Paso 4. Generacion de retenciones nuevas" & Environment.NewLine & Environment.NewLine
+        Mensaje = Mensaje & "Introduzca el código, el concepto y el porcentaje de la nueva retención." & Environment.NewLine
+        Mensaje = Mensaje & "Seleccione la cuenta a asignar a la retención en la empresa seleccionada." & Environment.NewLine & Environment.NewLine
+        Mensaje = Mensaje & "Pulse el botón Generar: si ya existe una retención con el mismo concepto, sólo se le asigna la cuenta." & Environment.NewLine
+        Mensaje = Mensaje & "La lista muestra las retenciones activas con su cuenta en la empresa seleccionada."
         MessageBox.Show(Mensaje, " Autoayuda", MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
     Private Sub cmdCargaDefectoRep_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCargaDefectoRep.Click
@@ -250,9 +295,9 @@ Partial Public Class AuditaIVA
     End Sub
     Private Sub cmdAplicarRep_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAplicarRep.Click
         Dim Mensaje As String = ""
-        ' The surcharge text is normalised through Double before validation, so non-numeric text
-        ' throws here before ValidarGrabacionIVA can report it.
-        txtRecargoGralCli.Text = Convert.ToDouble(txtRecargoGralCli.Text)
+        ' The surcharge text is normalised through Double before validation; non-numeric text
+        ' becomes 0, which ValidarGrabacionIVA reports.
+        txtRecargoGralCli.Text = xNum(txtRecargoGralCli.Text)
         Mensaje = ValidarGrabacionIVA(False)
         If Mensaje = "" Then
             If chkIVAGeneralCli.Checked = True Then
@@ -371,7 +416,7 @@ Partial Public Class AuditaIVA
             MessageBox.Show("Introduzca una descripción para la nueva retencíon.", "Retenciones", MessageBoxButtons.OK, MessageBoxIcon.Information)
             txtDesRetencion.Focus()
             Exit Sub
-        ElseIf Convert.ToDouble(txtPorcentajeRetencion.Text) = 0 Then
+        ElseIf xNum(txtPorcentajeRetencion.Text) = 0 Then
             MessageBox.Show("Introduzca un porcentaje de retención.", "Retenciones", MessageBoxButtons.OK, MessageBoxIcon.Information)
             txtPorcentajeRetencion.Focus()
             Exit Sub
@@ -406,9 +451,9 @@ Partial Public Class AuditaIVA
             OIDlimp = oCone.ObtenerOid(1)
             InsertarLineaImpuesto(False, OIDRet, OIDlimp, Convert.ToDouble(txtPorcentajeRetencion.Text))
         End If
-        ' Only the first xLenCuenta characters of the selected item are kept, which drops the
-        ' description shown after the account code.
-        CuentaRetencion = Microsoft.VisualBasic.Left(cboCuentaRetencion.SelectedItem.ToString.Trim, xLenCuenta)
+        ' Only the first xLenCuenta characters of the combo's text (the picked item or a typed
+        ' code) are kept, which drops the description shown after the account code.
+        CuentaRetencion = Microsoft.VisualBasic.Left(cboCuentaRetencion.Text.Trim, xLenCuenta)
         OIDCuenta = BuscarOIDCuentaRet(CuentaRetencion)
         ' The account is linked whether the withholding was found or created. Repeating the action
         ' for an existing description only relinks it.

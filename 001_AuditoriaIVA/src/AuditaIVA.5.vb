@@ -51,7 +51,7 @@ Partial Public Class AuditaIVA
         If EsSoportado = False Then
             If chkIVAGeneralCli.Checked = True Then
                 'Compruebo si el porcentaje de IVA general es mayor que cero.
-                If Convert.ToDouble(txtPorIVAGeneralCli.Text) <= 0 Then
+                If xNum(txtPorIVAGeneralCli.Text) <= 0 Then
                     xCadena = "El porcentaje de IVA general repercutido no puede ser menor o igual a cero."
                     ' Focus goes to the description box, while the surcharge check below focuses
                     ' the surcharge box.
@@ -59,7 +59,7 @@ Partial Public Class AuditaIVA
                     Return xCadena
                 End If
                 'Compruebo si el porcentaje del Recargo general es mayor que cero.
-                If Convert.ToDouble(txtRecargoGralCli.Text) <= 0 Then
+                If xNum(txtRecargoGralCli.Text) <= 0 Then
                     xCadena = "El porcentaje recargo de equivalencia del IVA general repercutido" + Environment.NewLine + "no puede ser menor o igual a cero."
                     txtRecargoGralCli.Focus()
                     Return xCadena
@@ -123,7 +123,7 @@ Partial Public Class AuditaIVA
                 Else
                     ' An item that is blank after trimming counts as no selection. The manual path
                     ' requires both accounts: the rate account and the surcharge account.
-                    If cboCtaIVAGRepercutido.SelectedItem.ToString.Trim <> "" Then
+                    If Convert.ToString(cboCtaIVAGRepercutido.SelectedItem).Trim <> "" Then
                         ' Only the first xLenCuenta characters of the trimmed item text are used
                         ' as the account code. For example, with xLenCuenta = 9, an item reading
                         ' "477000001 IVA repercutido" gives the code "477000001". If the item is
@@ -151,7 +151,7 @@ Partial Public Class AuditaIVA
                     ' The surcharge account is validated only after the rate account has been
                     ' resolved. A missing surcharge selection therefore returns without any later
                     ' checks running.
-                    If cboCtaIVAGRERepercutido.SelectedItem.ToString.Trim <> "" Then
+                    If Convert.ToString(cboCtaIVAGRERepercutido.SelectedItem).Trim <> "" Then
                         xTodo = Microsoft.VisualBasic.Left(cboCtaIVAGRERepercutido.SelectedItem.ToString.Trim, xLenCuenta)
                         sSql = "SELECT svcue.oid_cue "
                         sSql += "FROM EMP" + Convert.ToString(xOIDEmpActual) + ".svcue "
@@ -301,13 +301,13 @@ Partial Public Class AuditaIVA
             ' not return.
             If chkIVAReducidoCli.Checked = True Then
                 'Compruebo si el porcentaje de IVA reducido es mayor que cero.
-                If Convert.ToDouble(txtPorIVAReducidoCli.Text) <= 0 Then
+                If xNum(txtPorIVAReducidoCli.Text) <= 0 Then
                     xCadena = "El porcentaje de IVA reducido repercutido no puede ser menor o igual a cero."
                     txtIVAReducidoRep.Focus()
                     Return xCadena
                 End If
                 'Compruebo si el porcentaje del Recargo reducido es mayor que cero.
-                If Convert.ToDouble(txtRecargoReducidoCli.Text) <= 0 Then
+                If xNum(txtRecargoReducidoCli.Text) <= 0 Then
                     xCadena = "El porcentaje recargo de equivalencia del IVA reducido repercutido" + Environment.NewLine + "no puede ser menor o igual a cero."
                     txtRecargoReducidoCli.Focus()
                     Return xCadena
@@ -353,7 +353,7 @@ Partial Public Class AuditaIVA
                         xOIDCtaIVAR = 603 : xOIDCtaRecR = 603
                     End If
                 Else
-                    If cboCtaIVARRepercutido.SelectedItem.ToString.Trim <> "" Then
+                    If Convert.ToString(cboCtaIVARRepercutido.SelectedItem).Trim <> "" Then
                         xTodo = Microsoft.VisualBasic.Left(cboCtaIVARRepercutido.SelectedItem.ToString.Trim, xLenCuenta)
                         sSql = "SELECT svcue.oid_cue "
                         sSql += "FROM EMP" + Convert.ToString(xOIDEmpActual) + ".svcue "
@@ -371,7 +371,7 @@ Partial Public Class AuditaIVA
                         Return xCadena
                     End If
 
-                    If cboCtaIVARReRepercutido.SelectedItem.ToString.Trim <> "" Then
+                    If Convert.ToString(cboCtaIVARReRepercutido.SelectedItem).Trim <> "" Then
                         xTodo = Microsoft.VisualBasic.Left(cboCtaIVARReRepercutido.SelectedItem.ToString.Trim, xLenCuenta)
                         sSql = "SELECT svcue.oid_cue "
                         sSql += "FROM EMP" + Convert.ToString(xOIDEmpActual) + ".svcue "
@@ -488,13 +488,13 @@ Partial Public Class AuditaIVA
             ' copied accounts and the SR fields.
             If chkIVASReducidoCli.Checked = True Then
                 'Compruebo si el porcentaje de IVA super reducido es mayor que cero.
-                If Convert.ToDouble(txtPorIVASReducidoCli.Text) <= 0 Then
+                If xNum(txtPorIVASReducidoCli.Text) <= 0 Then
                     xCadena = "El porcentaje de IVA super reducido repercutido no puede ser menor o igual a cero."
                     txtIVASReducidoRep.Focus()
                     Return xCadena
                 End If
                 'Compruebo si el porcentaje del Recargo super reducido es mayor que cero.
-                If Convert.ToDouble(txtRecargoSReducidoCli.Text) <= 0 Then
+                If xNum(txtRecargoSReducidoCli.Text) <= 0 Then
                     xCadena = "El porcentaje recargo de equivalencia del IVA super reducido repercutido" + Environment.NewLine + "no puede ser menor o igual a cero."
                     txtRecargoSReducidoCli.Focus()
                     Return xCadena
@@ -539,7 +539,7 @@ Partial Public Class AuditaIVA
                         xOIDCtaIVASR = 603 : xOIDCtaRecSR = 603
                     End If
                 Else
-                    If cboCtaIVASRRepercutido.SelectedItem.ToString.Trim <> "" Then
+                    If Convert.ToString(cboCtaIVASRRepercutido.SelectedItem).Trim <> "" Then
                         xTodo = Microsoft.VisualBasic.Left(cboCtaIVASRRepercutido.SelectedItem.ToString.Trim, xLenCuenta)
                         sSql = "SELECT svcue.oid_cue "
                         sSql += "FROM EMP" + Convert.ToString(xOIDEmpActual) + ".svcue "
@@ -557,7 +557,7 @@ Partial Public Class AuditaIVA
                         Return xCadena
                     End If
 
-                    If cboCtaIVASRReRepercutido.SelectedItem.ToString.Trim <> "" Then
+                    If Convert.ToString(cboCtaIVASRReRepercutido.SelectedItem).Trim <> "" Then
                         xTodo = Microsoft.VisualBasic.Left(cboCtaIVASRReRepercutido.SelectedItem.ToString.Trim, xLenCuenta)
                         sSql = "SELECT svcue.oid_cue "
                         sSql += "FROM EMP" + Convert.ToString(xOIDEmpActual) + ".svcue "
@@ -672,13 +672,13 @@ Partial Public Class AuditaIVA
             ' every query, and its defaults and fallbacks use 601 instead of 603.
             If chkIVAGeneralPro.Checked = True Then
                 'Compruebo si el porcentaje de IVA general es mayor que cero.
-                If Convert.ToDouble(txtPorIVAGeneralPro.Text) <= 0 Then
+                If xNum(txtPorIVAGeneralPro.Text) <= 0 Then
                     xCadena = "El porcentaje de IVA general soportado no puede ser menor o igual a cero."
                     txtIVAGeneralSop.Focus()
                     Return xCadena
                 End If
                 'Compruebo si el porcentaje del Recargo general es mayor que cero.
-                If Convert.ToDouble(txtRecargoGralPro.Text) <= 0 Then
+                If xNum(txtRecargoGralPro.Text) <= 0 Then
                     xCadena = "El porcentaje recargo de equivalencia del IVA general soportado" + Environment.NewLine + "no puede ser menor o igual a cero."
                     txtRecargoGralPro.Focus()
                     Return xCadena
@@ -728,7 +728,7 @@ Partial Public Class AuditaIVA
                         xOIDCtaIVAG = 601 : xOIDCtaRecG = 601
                     End If
                 Else
-                    If cboCtaIVAGSoportado.SelectedItem.ToString.Trim <> "" Then
+                    If Convert.ToString(cboCtaIVAGSoportado.SelectedItem).Trim <> "" Then
                         xTodo = Microsoft.VisualBasic.Left(cboCtaIVAGSoportado.SelectedItem.ToString.Trim, xLenCuenta)
                         sSql = "SELECT svcue.oid_cue "
                         sSql += "FROM EMP" + Convert.ToString(xOIDEmpActual) + ".svcue "
@@ -746,7 +746,7 @@ Partial Public Class AuditaIVA
                         Return xCadena
                     End If
 
-                    If cboCtaIVAGRESoportado.SelectedItem.ToString.Trim <> "" Then
+                    If Convert.ToString(cboCtaIVAGRESoportado.SelectedItem).Trim <> "" Then
                         xTodo = Microsoft.VisualBasic.Left(cboCtaIVAGRESoportado.SelectedItem.ToString.Trim, xLenCuenta)
                         sSql = "SELECT svcue.oid_cue "
                         sSql += "FROM EMP" + Convert.ToString(xOIDEmpActual) + ".svcue "
@@ -868,13 +868,13 @@ Partial Public Class AuditaIVA
 
             If chkIVAReducidoPro.Checked = True Then
                 'Compruebo si el porcentaje de IVA reducido es mayor que cero.
-                If Convert.ToDouble(txtPorIVAReducidoPro.Text) <= 0 Then
+                If xNum(txtPorIVAReducidoPro.Text) <= 0 Then
                     xCadena = "El porcentaje de IVA reducido soportado no puede ser menor o igual a cero."
                     txtIVAReducidoSop.Focus()
                     Return xCadena
                 End If
                 'Compruebo si el porcentaje del Recargo reducido es mayor que cero.
-                If Convert.ToDouble(txtRecargoReducidoPro.Text) <= 0 Then
+                If xNum(txtRecargoReducidoPro.Text) <= 0 Then
                     xCadena = "El porcentaje recargo de equivalencia del IVA reducido soportado." + Environment.NewLine + "no puede ser menor o igual a cero."
                     txtRecargoReducidoPro.Focus()
                     Return xCadena
@@ -917,7 +917,7 @@ Partial Public Class AuditaIVA
                         xOIDCtaIVAR = 601 : xOIDCtaRecR = 601
                     End If
                 Else
-                    If cboCtaIVARSoportado.SelectedItem.ToString.Trim <> "" Then
+                    If Convert.ToString(cboCtaIVARSoportado.SelectedItem).Trim <> "" Then
                         xTodo = Microsoft.VisualBasic.Left(cboCtaIVARSoportado.SelectedItem.ToString.Trim, xLenCuenta)
                         sSql = "SELECT svcue.oid_cue "
                         sSql += "FROM EMP" + Convert.ToString(xOIDEmpActual) + ".svcue "
@@ -935,7 +935,7 @@ Partial Public Class AuditaIVA
                         Return xCadena
                     End If
 
-                    If cboCtaIVARReSoportado.SelectedItem.ToString.Trim <> "" Then
+                    If Convert.ToString(cboCtaIVARReSoportado.SelectedItem).Trim <> "" Then
                         xTodo = Microsoft.VisualBasic.Left(cboCtaIVARReSoportado.SelectedItem.ToString.Trim, xLenCuenta)
                         sSql = "SELECT svcue.oid_cue "
                         sSql += "FROM EMP" + Convert.ToString(xOIDEmpActual) + ".svcue "
@@ -1050,13 +1050,13 @@ Partial Public Class AuditaIVA
 
             If chkIVASReducidoPro.Checked = True Then
                 'Compruebo si el porcentaje de IVA super reducido es mayor que cero.
-                If Convert.ToDouble(txtPorIVASReducidoPro.Text) <= 0 Then
+                If xNum(txtPorIVASReducidoPro.Text) <= 0 Then
                     xCadena = "El porcentaje de IVA super reducido soportado no puede ser menor o igual a cero."
                     txtIVASReducidoSop.Focus()
                     Return xCadena
                 End If
                 'Compruebo si el porcentaje del Recargo super reducido es mayor que cero.
-                If Convert.ToDouble(txtRecargoSReducidoPro.Text) <= 0 Then
+                If xNum(txtRecargoSReducidoPro.Text) <= 0 Then
                     xCadena = "El porcentaje recargo de equivalencia del IVA super reducido soportado" + Environment.NewLine + "no puede ser menor o igual a cero."
                     txtRecargoSReducidoPro.Focus()
                     Return xCadena
@@ -1099,7 +1099,7 @@ Partial Public Class AuditaIVA
                         xOIDCtaIVASR = 601 : xOIDCtaRecSR = 601
                     End If
                 Else
-                    If cboCtaIVASRSoportado.SelectedItem.ToString.Trim <> "" Then
+                    If Convert.ToString(cboCtaIVASRSoportado.SelectedItem).Trim <> "" Then
                         xTodo = Microsoft.VisualBasic.Left(cboCtaIVASRSoportado.SelectedItem.ToString.Trim, xLenCuenta)
                         sSql = "SELECT svcue.oid_cue "
                         sSql += "FROM EMP" + Convert.ToString(xOIDEmpActual) + ".svcue "
@@ -1117,7 +1117,7 @@ Partial Public Class AuditaIVA
                         Return xCadena
                     End If
 
-                    If cboCtaIVASRReSoportado.SelectedItem.ToString.Trim <> "" Then
+                    If Convert.ToString(cboCtaIVASRReSoportado.SelectedItem).Trim <> "" Then
                         xTodo = Microsoft.VisualBasic.Left(cboCtaIVASRReSoportado.SelectedItem.ToString.Trim, xLenCuenta)
                         sSql = "SELECT svcue.oid_cue "
                         sSql += "FROM EMP" + Convert.ToString(xOIDEmpActual) + ".svcue "

@@ -438,7 +438,7 @@ Partial Public Class AuditaIVA
         If xTipo = xTipoImpuesto.eTipoRetencion Then cad = "540"
 
         ' The caller must supply an unused oid_imp, because this method does not generate one.
-        sSql = "INSERT INTO DraritecComun.svimp SET "
+        sSql = "INSERT INTO dticomun.svimp SET "
         sSql = sSql & "oid_imp      = " & cVt.ToDB(xOIDImp) & ", "
         sSql = sSql & "oid_timp     = " & cVt.ToDB(cad) & ", "
         sSql = sSql & "cod_imp      = " & cVt.ToDB(xCodigo) & ", "
@@ -460,7 +460,7 @@ Partial Public Class AuditaIVA
         If lRecargo = True Then Orden = 1
 
 
-        sSql = "INSERT INTO DraritecComun.svlimp SET oid_limp      = " & cVt.ToDB(xOIDlImp) & ", "
+        sSql = "INSERT INTO dticomun.svlimp SET oid_limp      = " & cVt.ToDB(xOIDlImp) & ", "
         sSql = sSql & "oid_imp       = " & cVt.ToDB(xOIDImp) & ", "
         sSql = sSql & "factor        = " & cVt.ToDB(xFactor) & ", "
         ' cargo_abono and tipo_impuesto are always written as 1 by this method.
