@@ -28,30 +28,29 @@ Public Module AuditaIVADatos
         Next
     End Sub
 
-    ' Texts of the message boxes (title|message), read when they come up, before Ui closes them.
+    ' Texts of the message boxes (title|message). Ui's closer only keeps the title and buttons (Mono's
+    ' message box paints its text), so the text is read on the same tick of Ui's timer, just before it
+    ' closes the box.
     Public Textos As New List(Of String)
-    Private Vistos As New HashSet(Of Form)
 
-    Private Sub EnEspera(sender As Object, e As EventArgs)
+    Private Sub Capturar(sender As Object, e As EventArgs)
         For Each m As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If m.Modal AndAlso Vistos.Add(m) Then
-                Dim c = m.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-                Textos.Add(m.Text & "|" & If(c Is Nothing, "", CStr(c.GetValue(m))))
-            End If
+            Dim c = m.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+            If m.Modal AndAlso c IsNot Nothing Then Textos.Add(m.Text & "|" & CStr(c.GetValue(m)))
         Next
     End Sub
 
-    Private WithEvents Lector As Timer
-
-    Private Sub Lector_Tick(sender As Object, e As EventArgs) Handles Lector.Tick
-        EnEspera(sender, e)
-    End Sub
-
     Public Function Formulario(Optional borrar As Boolean = True) As AuditoriaIVA.AuditaIVA
-        If Lector Is Nothing Then
-            Lector = New Timer With {.Interval = 1}
-            Lector.Start()
-            AddHandler Application.EnterThreadModal, AddressOf EnEspera
+        Static enganchado As Boolean
+        If Not enganchado Then
+            Ui.CerrarMensajes()
+            Dim np = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
+            Dim t As Timer = GetType(Ui).GetProperty("Cerrador", np).GetValue(Nothing)
+            Dim cerrar = CType([Delegate].CreateDelegate(GetType(EventHandler), GetType(Ui).GetMethod("Cerrador_Tick", np)), EventHandler)
+            RemoveHandler t.Tick, cerrar
+            AddHandler t.Tick, AddressOf Capturar
+            AddHandler t.Tick, cerrar
+            enganchado = True
         End If
         Dim f As AuditoriaIVA.AuditaIVA = Ui.Abrir()
         If borrar Then Textos.Clear()
