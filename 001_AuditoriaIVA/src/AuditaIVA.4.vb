@@ -237,8 +237,8 @@ Partial Public Class AuditaIVA
         Mensaje = "Paso 3. Cambio de los IVA's en los artículos" & Environment.NewLine & Environment.NewLine
         Mensaje = Mensaje & "Marque los IVA's a cambiar en los artículos para la venta (clientes) y para la compra (proveedores)." & Environment.NewLine
         Mensaje = Mensaje & "Seleccione en cada uno el impuesto actual del artículo y el nuevo impuesto." & Environment.NewLine
-        Mensaje = Mensaje & "Marque ""Mantener el mismo precio de venta actual"" para cambiar la base imponible de modo" & Environment.NewLine
-        Mensaje = Mensaje & "que el PVP se mantenga aplicando el nuevo impuesto (solo ventas)." & Environment.NewLine & Environment.NewLine
+        Mensaje = Mensaje & "Marque ""Mantener el mismo precio de venta actual"" para cambiar la base imponible" & Environment.NewLine
+        Mensaje = Mensaje & "de modo que el PVP se mantenga aplicando el nuevo impuesto (solo ventas)." & Environment.NewLine & Environment.NewLine
         Mensaje = Mensaje & "Pulse el botón de aplicar cambios: se cambian los artículos de la empresa seleccionada." & Environment.NewLine & Environment.NewLine
         Mensaje = Mensaje & "Recuerde que este proceso deberá aplicarlo a todas las empresas que tenga" & Environment.NewLine
         Mensaje = Mensaje & "activas en su sistema."

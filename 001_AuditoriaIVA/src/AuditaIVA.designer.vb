@@ -1825,7 +1825,7 @@ Partial Class AuditaIVA
         Me.tblImpArt.Controls.Add(Me.Label30, 4, 14)
         Me.tblImpArt.Controls.Add(Me.chkAplicaRPro, 1, 16)
         Me.tblImpArt.Controls.Add(Me.Label33, 2, 12)
-        Me.tblImpArt.Controls.Add(Me.cboIVARProOrigen, 3, 15)
+        Me.tblImpArt.Controls.Add(Me.cboIVARProOrigen, 3, 16)
         Me.tblImpArt.Controls.Add(Me.Label24, 4, 10)
         Me.tblImpArt.Controls.Add(Me.Label29, 2, 16)
         Me.tblImpArt.Controls.Add(Me.cboIVARCliDestino, 5, 8)
