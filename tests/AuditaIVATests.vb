@@ -3,26 +3,26 @@ Imports MyDvr3
 ' The AuditaIVA form's jobs, run on the real form under Xvfb against the local MariaDB (sample data of
 ' db/sample.sql): set the controls, call the handlers the controls raise, read the rows back. Every test
 ' puts back the rows it changed.
-Public Module AuditaIVADatos
+Public MustInherit Class AuditaIVABase
 
-    Private oDb As MyDVR
+    Private Shared oDb As MyDVR
 
-    Public Function Leer(sql As String) As String
+    Protected Shared Function Leer(sql As String) As String
         If oDb Is Nothing Then oDb = Db.Abrir()
         Return String.Join("|", oDb.LDT(sql).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)))
     End Function
 
-    Public Sub Ejecutar(sql As String)
+    Protected Shared Sub Ejecutar(sql As String)
         If oDb Is Nothing Then oDb = Db.Abrir()
         oDb.ESql(sql)
     End Sub
 
     ' The next oid the program will hand out: rows from here on are the test's own.
-    Public Function Marca() As Long
+    Protected Shared Function Marca() As Long
         Return CLng(Leer("SELECT numero FROM dticomun.oids"))
     End Function
 
-    Public Sub Limpiar(marca As Long)
+    Protected Shared Sub Limpiar(marca As Long)
         For Each t As String In {"dticomun.svimp WHERE oid_imp", "dticomun.svlimp WHERE oid_limp", "emp1.svlicu WHERE oid_licu", "emp2.svlicu WHERE oid_licu"}
             Ejecutar("DELETE FROM " & t & " >= " & marca)
         Next
@@ -31,18 +31,19 @@ Public Module AuditaIVADatos
     ' Texts of the message boxes (title|message). Ui's closer only keeps the title and buttons (Mono's
     ' message box paints its text), so the text is read on the same tick of Ui's timer, just before it
     ' closes the box.
-    Public Textos As New List(Of String)
+    Protected Shared Textos As New List(Of String)
 
-    Private Sub Capturar(sender As Object, e As EventArgs)
+    Private Shared Sub Capturar(sender As Object, e As EventArgs)
         For Each m As Form In Application.OpenForms.Cast(Of Form).ToList()
             Dim c = m.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
             If m.Modal AndAlso c IsNot Nothing Then Textos.Add(m.Text & "|" & CStr(c.GetValue(m)))
         Next
     End Sub
 
-    Public Function Formulario(Optional borrar As Boolean = True) As AuditoriaIVA.AuditaIVA
-        Static enganchado As Boolean
-        If Not enganchado Then
+    Private Shared Enganchado As Boolean
+
+    Protected Shared Function Formulario(Optional borrar As Boolean = True) As AuditoriaIVA.AuditaIVA
+        If Not Enganchado Then
             Ui.CerrarMensajes()
             Dim np = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
             Dim t As Timer = GetType(Ui).GetProperty("Cerrador", np).GetValue(Nothing)
@@ -50,52 +51,53 @@ Public Module AuditaIVADatos
             RemoveHandler t.Tick, cerrar
             AddHandler t.Tick, AddressOf Capturar
             AddHandler t.Tick, cerrar
-            enganchado = True
+            Enganchado = True
         End If
         Dim f As AuditoriaIVA.AuditaIVA = Ui.Abrir()
         If borrar Then Textos.Clear()
         Return f
     End Function
 
-    Public Sub Clic(f As Object, handler As String)
+    Protected Shared Sub Clic(f As Object, handler As String)
         Ui.Llamar(f, handler, Nothing, EventArgs.Empty)
         Application.DoEvents()
     End Sub
 
     ' Selects a tab as the user does, with the Selected event the form listens to.
-    Public Sub Pestana(f As Object, i As Integer)
+    Protected Shared Sub Pestana(f As Object, i As Integer)
         Dim tab As TabControl = Ui.Control(Of TabControl)(f, "tabIVA")
         tab.SelectedIndex = i
         Ui.Llamar(f, "tabIVA_Selected", tab, New TabControlEventArgs(tab.TabPages(i), i, TabControlAction.Selected))
     End Sub
 
-    Public Sub Elegir(f As Object, combo As String, inicio As String)
+    Protected Shared Sub Elegir(f As Object, combo As String, inicio As String)
         Dim c As ComboBox = Ui.Control(Of ComboBox)(f, combo)
         c.SelectedIndex = c.Items.Cast(Of Object).ToList().FindIndex(Function(o) o.ToString().StartsWith(inicio))
         Assert.True(c.SelectedIndex >= 0, combo & ": " & inicio)
     End Sub
 
-    Public Function Chk(f As Object, nombre As String) As CheckBox
+    Protected Shared Function Chk(f As Object, nombre As String) As CheckBox
         Return Ui.Control(Of CheckBox)(f, nombre)
     End Function
 
-    Public Function Txt(f As Object, nombre As String) As Control
+    Protected Shared Function Txt(f As Object, nombre As String) As Control
         Return Ui.Control(Of Control)(f, nombre)
     End Function
 
-    Public Function Cbo(f As Object, nombre As String) As ComboBox
+    Protected Shared Function Cbo(f As Object, nombre As String) As ComboBox
         Return Ui.Control(Of ComboBox)(f, nombre)
     End Function
 
     ' Each new tax of the type: code, factor, recargo and the account its line is linked to in the company.
-    Public Function Impuestos(tipo As Integer, marca As Long, emp As Integer) As String
+    Protected Shared Function Impuestos(tipo As Integer, marca As Long, emp As Integer) As String
         Return Leer("SELECT i.cod_imp, l.factor, l.recargo, c.oid_cue FROM dticomun.svimp i JOIN dticomun.svlimp l ON l.oid_imp = i.oid_imp " &
                     "LEFT JOIN emp" & emp & ".svlicu c ON c.oid_limp = l.oid_limp WHERE i.oid_timp = " & tipo & " AND i.oid_imp >= " & marca & " ORDER BY i.oid_imp, l.orden")
     End Function
 
-End Module
+End Class
 
 Public Class AuditaIVAInicioTests
+    Inherits AuditaIVABase
 
     <Fact>
     Public Sub StartFillsTheCombosAndAnotherCompanyReloadsItsAccounts()
@@ -127,10 +129,11 @@ Public Class AuditaIVAInicioTests
 End Class
 
 Public Class AuditaIVARepercutidoTests
+    Inherits AuditaIVABase
 
     <Fact>
     Public Sub DefaultsGenerateTheNewOutputRatesLinkedToTheOldAccounts()
-        Dim marca = AuditaIVADatos.Marca()
+        Dim inicio As Long = Marca()
         Dim f = Formulario()
         Try
             Chk(f, "chkIVAGeneralCli").Checked = True
@@ -143,23 +146,23 @@ Public Class AuditaIVARepercutidoTests
             Assert.Equal("5.2", Txt(f, "txtRecargoGralCli").Text)
             Clic(f, "cmdAplicarRep_Click")
             Assert.Contains(Textos, Function(m) m.Contains("(IVA REPERCUTIDO) generados"))
-            Assert.Equal("21REP 21 0 603|21REP 5.2 -1 604|10REP 10 0 603|10REP 1.4 -1 604|4REP 4 0 603|4REP 0.5 -1 604", Impuestos(539, marca, 1))
+            Assert.Equal("21REP 21 0 603|21REP 5.2 -1 604|10REP 10 0 603|10REP 1.4 -1 604|4REP 4 0 603|4REP 0.5 -1 604", Impuestos(539, inicio, 1))
             Pestana(f, 1)
             Assert.Contains("21%   IVA Repercutido", Cbo(f, "cboIVARepercutidoEmp").Items.Cast(Of String))
 
             ' A second run finds the rate already there and writes nothing.
             Clic(f, "cmdAplicarRep_Click")
             Assert.Contains(Textos, Function(m) m.Contains("El IVA general repercutido ya esta dado de alta."))
-            Assert.Equal(6, Impuestos(539, marca, 1).Split("|"c).Length)
+            Assert.Equal(6, Impuestos(539, inicio, 1).Split("|"c).Length)
         Finally
             f.Close()
-            Limpiar(marca)
+            Limpiar(inicio)
         End Try
     End Sub
 
     <Fact>
     Public Sub ARateLeftEmptyGivesTheFormsMessage()
-        Dim marca = AuditaIVADatos.Marca()
+        Dim inicio As Long = Marca()
         Dim f = Formulario()
         Try
             Chk(f, "chkIVAReducidoCli").Checked = True
@@ -168,7 +171,7 @@ Public Class AuditaIVARepercutidoTests
             Clic(f, "txtPorIVAReducidoCli_Validated")
             Clic(f, "cmdAplicarRep_Click")
             Assert.Contains(Textos, Function(m) m.Contains("El porcentaje de IVA reducido repercutido no puede ser menor o igual a cero."))
-            Assert.Equal("", Impuestos(539, marca, 1))
+            Assert.Equal("", Impuestos(539, inicio, 1))
         Finally
             f.Close()
         End Try
@@ -177,10 +180,11 @@ Public Class AuditaIVARepercutidoTests
 End Class
 
 Public Class AuditaIVASoportadoTests
+    Inherits AuditaIVABase
 
     <Fact>
     Public Sub SecondCompanyGetsTheNewInputRatesWithThePickedAndTheOldAccounts()
-        Dim marca = AuditaIVADatos.Marca()
+        Dim inicio As Long = Marca()
         Dim f = Formulario()
         Try
             Cbo(f, "cboEmpImp").SelectedIndex = 1
@@ -191,16 +195,17 @@ Public Class AuditaIVASoportadoTests
             Elegir(f, "cboCtaIVAGRESoportado", "472000100")
             Clic(f, "cmdAplicarSoportado_Click")
             Assert.Contains(Textos, Function(m) m.Contains("(IVA SOPORTADO) generados"))
-            Assert.Equal("21SOP 21 0 611|21SOP 5.2 -1 612|10SOP 10 0 611|10SOP 1.4 -1 612|4SOP 4 0 611|4SOP 0.5 -1 612", Impuestos(538, marca, 2))
+            Assert.Equal("21SOP 21 0 611|21SOP 5.2 -1 612|10SOP 10 0 611|10SOP 1.4 -1 612|4SOP 4 0 611|4SOP 0.5 -1 612", Impuestos(538, inicio, 2))
         Finally
             f.Close()
-            Limpiar(marca)
+            Limpiar(inicio)
         End Try
     End Sub
 
 End Class
 
 Public Class AuditaIVAValidarTests
+    Inherits AuditaIVABase
 
     <Theory>
     <InlineData("", "5.2", "21% IVA", True, "El porcentaje de IVA general repercutido no puede ser menor o igual a cero.")>
@@ -244,6 +249,7 @@ Public Class AuditaIVAValidarTests
 End Class
 
 Public Class AuditaIVAEmpresaTests
+    Inherits AuditaIVABase
 
     <Fact>
     Public Sub TabShowsTheCompanyTaxesAndSavesTheNewOnes()
@@ -258,9 +264,18 @@ Public Class AuditaIVAEmpresaTests
             Assert.Contains(Textos, Function(m) m.Contains("aplicados satisfactoriamente"))
             Assert.Equal("102 104 111 114", Leer("SELECT oid_imp_cli, oid_imp_cli_exp, oid_imp_pro, oid_imp_pro_exp FROM usuarios.svcoem WHERE oid_empr = 1"))
             Assert.Equal("tipoivacli 101|tipoivapro 112", Leer("SELECT opcion, valor FROM usuarios.syscnfempresa WHERE oid_empr = 1 AND opcion LIKE 'tipoiva%' ORDER BY opcion"))
+
+            ' Company 2 has no shipping VAT (no aplicaiva row): only svcoem changes.
+            Cbo(f, "cboEmpImp").SelectedIndex = 1
+            Pestana(f, 1)
+            Elegir(f, "cboIVASoportadoEmp", "IVA Soportado Reducido 8%")
+            Clic(f, "btnCambioEmp_Click")
+            Assert.Equal("101 112", Leer("SELECT oid_imp_cli, oid_imp_pro FROM usuarios.svcoem WHERE oid_empr = 2"))
+            Assert.Equal("", Leer("SELECT valor FROM usuarios.syscnfempresa WHERE oid_empr = 2 AND clave = 'CnfEmprPortes'"))
         Finally
             f.Close()
             Ejecutar("UPDATE usuarios.svcoem SET oid_imp_cli = 101 WHERE oid_empr = 1")
+            Ejecutar("UPDATE usuarios.svcoem SET oid_imp_pro = 111 WHERE oid_empr = 2")
             Ejecutar("UPDATE usuarios.syscnfempresa SET valor = '111' WHERE oid_empr = 1 AND opcion = 'tipoivapro'")
         End Try
     End Sub
@@ -268,6 +283,7 @@ Public Class AuditaIVAEmpresaTests
 End Class
 
 Public Class AuditaIVAArticulosTests
+    Inherits AuditaIVABase
 
     <Fact>
     Public Sub TickedTaxesAreReplacedOnceAndTheSalesPriceKeepsItsVat()
@@ -304,10 +320,11 @@ Public Class AuditaIVAArticulosTests
 End Class
 
 Public Class AuditaIVARetencionTests
+    Inherits AuditaIVABase
 
     <Fact>
     Public Sub NewRetentionIsCreatedLinkedAndListed()
-        Dim marca = AuditaIVADatos.Marca()
+        Dim inicio As Long = Marca()
         Dim f = Formulario()
         Try
             Pestana(f, 3)
@@ -318,19 +335,20 @@ Public Class AuditaIVARetencionTests
             Txt(f, "txtPorcentajeRetencion").Text = "7"
             Elegir(f, "cboCuentaRetencion", "4751100")
             Clic(f, "cmdGeneraRet_Click")
-            Assert.Equal("IRPF7 7 0 606", Impuestos(540, marca, 1))
+            Assert.Equal("IRPF7 7 0 606", Impuestos(540, inicio, 1))
             Dim lst As ListView = Ui.Control(Of ListView)(f, "lstRetenciones")
             Assert.Equal(2, lst.Items.Count)
             Assert.Contains(lst.Items.Cast(Of ListViewItem), Function(i) i.SubItems(4).Text = "4751100-H.P. acreedora por retenciones IRPF profesionales")
         Finally
             f.Close()
-            Limpiar(marca)
+            Limpiar(inicio)
         End Try
     End Sub
 
 End Class
 
 Public Class AuditaIVAAyudaTests
+    Inherits AuditaIVABase
 
     <Fact>
     Public Sub EachHelpButtonShowsTheStepsOfItsTab()
