@@ -28,31 +28,13 @@ Public MustInherit Class AuditaIVABase
         Next
     End Sub
 
-    ' Texts of the message boxes (title|message). Ui's closer only keeps the title and buttons (Mono's
-    ' message box paints its text), so the text is read on the same tick of Ui's timer, just before it
-    ' closes the box.
-    Protected Shared Textos As New List(Of String)
-
-    Private Shared Sub Capturar(sender As Object, e As EventArgs)
-        For Each m As Form In Application.OpenForms.Cast(Of Form).ToList()
-            Dim c = m.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-            If m.Modal AndAlso c IsNot Nothing Then Textos.Add(m.Text & "|" & CStr(c.GetValue(m)))
-        Next
-    End Sub
-
-    Private Shared Enganchado As Boolean
+    Protected Shared ReadOnly Property Textos As List(Of String)
+        Get
+            Return Ui.Mensajes
+        End Get
+    End Property
 
     Protected Shared Function Formulario(Optional borrar As Boolean = True) As AuditoriaIVA.AuditaIVA
-        If Not Enganchado Then
-            Ui.CerrarMensajes()
-            Dim np = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
-            Dim t As Timer = GetType(Ui).GetProperty("Cerrador", np).GetValue(Nothing)
-            Dim cerrar = CType([Delegate].CreateDelegate(GetType(EventHandler), GetType(Ui).GetMethod("Cerrador_Tick", np)), EventHandler)
-            RemoveHandler t.Tick, cerrar
-            AddHandler t.Tick, AddressOf Capturar
-            AddHandler t.Tick, cerrar
-            Enganchado = True
-        End If
         Dim f As AuditoriaIVA.AuditaIVA = Ui.Abrir()
         If borrar Then Textos.Clear()
         Return f

@@ -26,19 +26,10 @@ Public Module MailFtpZipComun
 
     ' Closes the message boxes the library shows on this thread, keeping their texts.
     Public Function CerrandoMensajes(accion As Action) As List(Of String)
-        Dim textos As New List(Of String)
-        Using t As New Timer With {.Interval = 50}
-            AddHandler t.Tick, Sub()
-                                   For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList()
-                                       Dim texto = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-                                       textos.Add(f.Text & "|" & texto?.GetValue(f))
-                                       f.Close()
-                                   Next
-                               End Sub
-            t.Start()
-            accion()
-        End Using
-        Return textos
+        Ui.CerrarMensajes()
+        Ui.Mensajes.Clear()
+        accion()
+        Return New List(Of String)(Ui.Mensajes)
     End Function
 End Module
 

@@ -5,19 +5,23 @@ Imports System.Reflection
 Public Module Ui
 
     Public Mensajes As New List(Of String)
-    Private WithEvents Cerrador As Timer
+    <ThreadStatic> Private Cerrador As Timer
 
+    ' A timer of the calling thread, so it ticks in the modal loops of that thread's message boxes.
     Public Sub CerrarMensajes()
         If Cerrador Is Nothing Then
             Cerrador = New Timer With {.Interval = 50}
+            AddHandler Cerrador.Tick, AddressOf Cerrador_Tick
             Cerrador.Start()
         End If
     End Sub
 
-    Private Sub Cerrador_Tick(sender As Object, e As EventArgs) Handles Cerrador.Tick
+    Private Sub Cerrador_Tick(sender As Object, e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If f.Modal Then
-                Mensajes.Add(f.Text & "|" & String.Join("|", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+                ' Mono's message box paints its text: it is kept in its field msgbox_text.
+                Dim aTexto As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                Mensajes.Add(f.Text & "|" & If(aTexto Is Nothing, "", CStr(aTexto.GetValue(f))))
                 f.Close()
             End If
         Next
