@@ -374,7 +374,7 @@ Partial Public Class MyDAF
     End Sub
 
     Public Sub aLoadAssemblysAgUs(ByRef pCone As MyDVR)
-        oCnx = pCone
+        oCnx = pCone : xConeMyDvr = pCone
         oCnx.aLoadObjDB() 'By Default
         oCnx.aBeginsCNET() 'By Default
         oCnx.aBeginsGblAgUs() 'By Default 
@@ -422,23 +422,22 @@ Partial Public Class MyDAF
         oEmpresa = New cL_Company(pCone)
         oUsuario = New cL_User(pCone)
 
-        If sms Then xConeMyDvr.oSMSDAF = New MySMS(pCone, pCone.cnx.aDatosSession.OidEmpr)
-
         xConeMyDvr = pCone
+        If sms Then xConeMyDvr.oSMSDAF = New MySMS(pCone, pCone.cnx.aDatosSession.OidEmpr)
     End Sub
     '#EndReg
 
     Public Function aGetObjDlls(ByVal pNamObj As String) As Object
 
-        ' Searches slots 0 to 15 in order and stops at the first library that returns an object.
-        ' xPos keeps the index of the matching slot.
+        ' Searches slots 0 to 17 in order, skipping empty ones, and stops at the first library that
+        ' returns an object. xPos keeps the index of the matching slot.
         Dim mO As Object = Nothing : xPos = 0
 
         Do
-            mO = aColl(xPos).oGetObj(pNamObj)
+            If aColl(xPos) IsNot Nothing Then mO = aColl(xPos).oGetObj(pNamObj)
             If mO IsNot Nothing Then Exit Do
             xPos += 1
-        Loop While xPos <= 15
+        Loop While xPos <= 17
 
         Return mO
 

@@ -6,10 +6,17 @@ Public Class AgAccObj
         oCnx = pCone
     End Sub
 End Class
-Public Class AgIntroPrev : Inherits Form : End Class
-Public Class AgIntroApuntes : Inherits Form : End Class
-Public Class AgTraspAccount : Inherits Form : End Class
-Public Class AgMntClave : Inherits Form : End Class
-Public Class AgAperturaCierre : Inherits Form : End Class
-Public Class AgMntApProg : Inherits Form : End Class
-Public Class AggDiario : Inherits Form : End Class
+Public Class AgIntroPrev : Inherits Frm : End Class
+Public Class AgIntroApuntes : Inherits Frm : End Class
+Public Class AgTraspAccount : Inherits Frm : End Class
+Public Class AgMntClave : Inherits Frm : End Class
+Public Class AgAperturaCierre : Inherits Frm : End Class
+Public Class AgMntApProg : Inherits Frm : End Class
+Public Class AggDiario : Inherits Frm : End Class
+
+' A form of the module, named as its class (as the designer names a form).
+Public Class Frm : Inherits Form
+    Public Sub New()
+        Name = Me.GetType().Name
+    End Sub
+End Class

@@ -9,7 +9,7 @@ Public Class AgCmdObj
 End Class
 
 ' Edits one dictionary entry (aUdpLanDict).
-Public Class AgLang : Inherits Form
+Public Class AgLang : Inherits Frm
     Public aDType As Integer, aPKey As String = "", aSKey As String = ""
     Public Sub aUdpLan(ByVal pDType As Integer, ByVal pPKey As String, ByVal pSKey As String)
         aDType = pDType : aPKey = pPKey : aSKey = pSKey
@@ -18,7 +18,7 @@ Public Class AgLang : Inherits Form
 End Class
 
 ' Basic notice (aNtfBasic): aRta is the button the user chose (the DialogResult's value).
-Public Class AgNtfsBasic : Inherits Form
+Public Class AgNtfsBasic : Inherits Frm
     Public aNtfsBasic As Object, aNtfsAsk As Object
     Public Function aRta() As Integer
         Return CInt(DialogResult)
@@ -27,7 +27,7 @@ End Class
 
 ' Search box (aFndQry): runs xQry on the connection and answers the first row whose shown column
 ' holds the text searched, when the user accepts.
-Public Class tblfnd : Inherits Form
+Public Class tblfnd : Inherits Frm
     Public xQry As String = "", aQryFndColShow As String = "", aQryFndColShowName As String = "", xTxtToFnd As String = ""
     Public xDT As DataTable
     Public Sub aLoadQry()
@@ -45,7 +45,7 @@ Public Class tblfnd : Inherits Form
 End Class
 
 ' Password check (aValidatePassUs): valid when the user accepts it.
-Public Class AgChkPass : Inherits Form
+Public Class AgChkPass : Inherits Frm
     Public aOidUs As Long, aNameUs As String = "", aNameEmpr As String = ""
     Public ReadOnly Property aValidateOk As Boolean
         Get
@@ -55,7 +55,7 @@ Public Class AgChkPass : Inherits Form
 End Class
 
 ' Login (aValidateEmpUserPass): offers the session's user and company.
-Public Class AgSession : Inherits Form
+Public Class AgSession : Inherits Frm
     Public aOidUserSel As Long = AgCmdObj.oCnx.cnx.aDatosSession.OidUser
     Public aOidEmpSel As Long = AgCmdObj.oCnx.cnx.aDatosSession.OidEmpr
     Public ReadOnly Property aPushValidate As Boolean
@@ -63,4 +63,11 @@ Public Class AgSession : Inherits Form
             Return DialogResult = DialogResult.OK
         End Get
     End Property
+End Class
+
+' A form of the module, named as its class (as the designer names a form).
+Public Class Frm : Inherits Form
+    Public Sub New()
+        Name = Me.GetType().Name
+    End Sub
 End Class

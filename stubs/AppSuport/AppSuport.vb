@@ -74,9 +74,9 @@ Public Class appGMail
     End Function
 End Class
 
-Public Class AgGMCnf : Inherits Form : End Class
-Public Class TestMail : Inherits Form : End Class
-Public Class TestPop3 : Inherits Form : End Class
+Public Class AgGMCnf : Inherits Frm : End Class
+Public Class TestMail : Inherits Frm : End Class
+Public Class TestPop3 : Inherits Frm : End Class
 
 ' Runs the plug-in's own SQL on the connection it was given, values as parameters @p0, @p1, ...
 Friend Module Sql
@@ -94,3 +94,10 @@ Friend Module Sql
         Return dt
     End Function
 End Module
+
+' A form of the module, named as its class (as the designer names a form).
+Public Class Frm : Inherits Form
+    Public Sub New()
+        Name = Me.GetType().Name
+    End Sub
+End Class

@@ -7,7 +7,7 @@ Public Class ObjAgUs
     End Sub
 End Class
 ' Task reminder of a document: saved when the user accepts it.
-Public Class TaskDoc : Inherits Form
+Public Class TaskDoc : Inherits Frm
     Public aDRTaskDoc As DataRow
     Public ReadOnly Property aPushSave As Boolean
         Get
@@ -15,42 +15,49 @@ Public Class TaskDoc : Inherits Form
         End Get
     End Property
 End Class
-Public Class GestorAgUs : Inherits Form
+Public Class GestorAgUs : Inherits Frm
     Public xTipo As Byte, xFExterna As Date, xOid_user As Long, xNNUser As String = ""
 End Class
-Public Class AgScnFeed : Inherits Form
+Public Class AgScnFeed : Inherits Frm
     Public xOidSnc As Long
     Public Sub aLoadSnc(ByVal pOid As Long)
         xOidSnc = pOid
     End Sub
 End Class
-Public Class AgMsg : Inherits Form
+Public Class AgMsg : Inherits Frm
     Public aTpOid As Byte, aOidSend As Long
 End Class
-Public Class AgMsgRead : Inherits Form
+Public Class AgMsgRead : Inherits Frm
     Public aStrMsg As String = "", aOidUserOrg As Long, aTxtUserOrg As String = "", aMsgGuardar As Boolean
 End Class
-Public Class AgendaTel : Inherits Form
+Public Class AgendaTel : Inherits Frm
     Public xOidAgePass As Long
 End Class
 Public Class AgGestorMsg : Inherits AgendaTel : End Class
-Public Class AgendaGrp : Inherits Form
+Public Class AgendaGrp : Inherits Frm
     Public xType As Integer, xOid As String = "", xFechaIni As Date
 End Class
-Public Class CitaGrp : Inherits Form
+Public Class CitaGrp : Inherits Frm
     Public xOidCita As Long
 End Class
-Public Class ConsultaCorreoOutCtas : Inherits Form
+Public Class ConsultaCorreoOutCtas : Inherits Frm
     Public xTipo As Byte, xOidPerUser As Long, xTitulo As String = ""
 End Class
-Public Class SendMailOut : Inherits Form
+Public Class SendMailOut : Inherits Frm
     Public xOid_perUser As Long, xEsUser As Boolean, xVerCtas As Boolean, xmascara As String = ""
 End Class
-Public Class IETpvFlash : Inherits Form : End Class
-Public Class AgCnfSms : Inherits Form : End Class
-Public Class AgCnfs : Inherits Form : End Class
-Public Class AgCnfCould : Inherits Form : End Class
-Public Class CnfPerfilesAgUs : Inherits Form : End Class
-Public Class AgScnOut : Inherits Form : End Class
-Public Class GruposA : Inherits Form : End Class
-Public Class LisAgeCitas : Inherits Form : End Class
+Public Class IETpvFlash : Inherits Frm : End Class
+Public Class AgCnfSms : Inherits Frm : End Class
+Public Class AgCnfs : Inherits Frm : End Class
+Public Class AgCnfCould : Inherits Frm : End Class
+Public Class CnfPerfilesAgUs : Inherits Frm : End Class
+Public Class AgScnOut : Inherits Frm : End Class
+Public Class GruposA : Inherits Frm : End Class
+Public Class LisAgeCitas : Inherits Frm : End Class
+
+' A form of the module, named as its class (as the designer names a form).
+Public Class Frm : Inherits Form
+    Public Sub New()
+        Name = Me.GetType().Name
+    End Sub
+End Class

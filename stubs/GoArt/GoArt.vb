@@ -24,22 +24,22 @@ Public Class ControlStock
     End Sub
 End Class
 
-Public Class ArtCaracteristicas : Inherits Form
+Public Class ArtCaracteristicas : Inherits Frm
     Public xTabla As String = "", EsAddNew As Short
 End Class
-Public Class ReferenciaProv : Inherits Form
+Public Class ReferenciaProv : Inherits Frm
     Public xTabla As String = "", EsModifica As Boolean, xTipoRefProv As Short
 End Class
-Public Class ArticuloHtml : Inherits Form
+Public Class ArticuloHtml : Inherits Frm
     Public xoidempresa As Integer, xoidart As String = ""
 End Class
 Public Class DescripcionHtmlArticulo : Inherits ArticuloHtml : End Class
 Public Class ArticulosRelacionados : Inherits ArticuloHtml : End Class
 Public Class ArticulosAtributos : Inherits ArticuloHtml : End Class
-Public Class AlmaSel : Inherits Form
+Public Class AlmaSel : Inherits Frm
     Public xNomTabla As String = ""
 End Class
-Public Class ArtAsignaAlmacen : Inherits Form
+Public Class ArtAsignaAlmacen : Inherits Frm
     Public oidAlmacen, oidArticulo, oidFormaFac, oidConceFac As Integer
     Public TituloAlma As String = "", TituloArt As String = "", TituloFFCF As String = "", TieneSeries As Byte
 End Class
@@ -60,3 +60,10 @@ Friend Module Sql
         Return dt
     End Function
 End Module
+
+' A form of the module, named as its class (as the designer names a form).
+Public Class Frm : Inherits Form
+    Public Sub New()
+        Name = Me.GetType().Name
+    End Sub
+End Class

@@ -7,7 +7,7 @@ Public Class ToCat
     End Sub
 End Class
 ' New town: when the user accepts, the town gets a new oid and keeps the code given.
-Public Class PoblacionesMnt : Inherits Form
+Public Class PoblacionesMnt : Inherits Frm
     Public AddTitulo As String = "", AddCod_pobl As String = "", xEsAddNew As Boolean, AddOid_pobl As Long
     Public ReadOnly Property addAcepto As Boolean
         Get
@@ -16,6 +16,13 @@ Public Class PoblacionesMnt : Inherits Form
         End Get
     End Property
 End Class
-Public Class SeanTexto : Inherits Form
+Public Class SeanTexto : Inherits Frm
     Public _xTipoCons As Byte, _OidSean As Integer
+End Class
+
+' A form of the module, named as its class (as the designer names a form).
+Public Class Frm : Inherits Form
+    Public Sub New()
+        Name = Me.GetType().Name
+    End Sub
 End Class

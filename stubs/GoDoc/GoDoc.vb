@@ -66,22 +66,22 @@ Public Class ExpLinsDocExcel
     End Sub
 End Class
 
-Public Class ProcImpDocXls : Inherits Form
+Public Class ProcImpDocXls : Inherits Frm
     Public xtipo As String = ""
 End Class
-Public Class IntroDescuentos : Inherits Form
+Public Class IntroDescuentos : Inherits Frm
     Public sNomTabla As String = "", MiTipoPantalla As Integer
 End Class
-Public Class SelCrit : Inherits Form
+Public Class SelCrit : Inherits Frm
     Public xTipo As String = "", xTabla As String = ""
 End Class
-Public Class DescripCab : Inherits Form
+Public Class DescripCab : Inherits Frm
     Public xdescrip As String = "", xnum_doc As Long
 End Class
-Public Class IntroductorDoc : Inherits Form
+Public Class IntroductorDoc : Inherits Frm
     Public _BaseDatos As String = "", _TipoDoc As Char
 End Class
-Public Class EditPrevisionDoc : Inherits Form
+Public Class EditPrevisionDoc : Inherits Frm
     Public _Canal As Boolean, _OidDoc As Integer
 End Class
 Public Class EditContabDoc : Inherits EditPrevisionDoc : End Class
@@ -102,3 +102,10 @@ Friend Module Sql
         Return dt
     End Function
 End Module
+
+' A form of the module, named as its class (as the designer names a form).
+Public Class Frm : Inherits Form
+    Public Sub New()
+        Name = Me.GetType().Name
+    End Sub
+End Class

@@ -9,7 +9,7 @@ End Class
 
 ' Person file: the people created in the session are kept by oid with their name. Each action
 ' shows the form; creating and modifying take effect when the user accepts.
-Public Class Persona : Inherits Form
+Public Class Persona : Inherits Frm
     Private Shared Personas As New Dictionary(Of Long, String)
     Public _oid_persona As Long, _razon_social As String = ""
     Public Sub Inicializar()
@@ -35,20 +35,27 @@ Public Class Persona : Inherits Form
     End Sub
 End Class
 
-Public Class TarifaF4 : Inherits Form
+Public Class TarifaF4 : Inherits Frm
     Public xNomTabla As String = ""
 End Class
-Public Class CtasF9 : Inherits Form
+Public Class CtasF9 : Inherits Frm
     Public xOid_cue As Long, xCanal As Byte
 End Class
-Public Class CtasF9Otras : Inherits Form
+Public Class CtasF9Otras : Inherits Frm
     Public xOIDCue As Long, xCanal As Byte
 End Class
-Public Class RelPrevVenFam : Inherits Form
+Public Class RelPrevVenFam : Inherits Frm
     Public xOidVend As Integer, xCodVend As String = "", xVend As String = ""
 End Class
-Public Class RelPrevCueFam : Inherits Form
+Public Class RelPrevCueFam : Inherits Frm
     Public xOidCue As Integer, xCodCue As String = "", xCuenta As String = ""
 End Class
-Public Class CopiaPrevCueFam : Inherits Form : End Class
-Public Class UpdEspecialVnd : Inherits Form : End Class
+Public Class CopiaPrevCueFam : Inherits Frm : End Class
+Public Class UpdEspecialVnd : Inherits Frm : End Class
+
+' A form of the module, named as its class (as the designer names a form).
+Public Class Frm : Inherits Form
+    Public Sub New()
+        Name = Me.GetType().Name
+    End Sub
+End Class

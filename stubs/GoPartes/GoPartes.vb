@@ -6,11 +6,18 @@ Public Class ToPartes
         oCnx = pCone
     End Sub
 End Class
-Public Class TextoLargo : Inherits Form
+Public Class TextoLargo : Inherits Frm
     Public N_Par, xOidAve, xOidPar, xOidParPro As Long
     Public xInd_A As Integer, xDesc_Ave As String = "", xAct As Byte
 End Class
-Public Class DireccionesCorreo : Inherits Form
+Public Class DireccionesCorreo : Inherits Frm
     Public N_Par, xOidPar, xoid_usuario As Long
     Public xNomFile As String = "", xEsMail As Boolean
+End Class
+
+' A form of the module, named as its class (as the designer names a form).
+Public Class Frm : Inherits Form
+    Public Sub New()
+        Name = Me.GetType().Name
+    End Sub
 End Class

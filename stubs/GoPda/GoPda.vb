@@ -8,7 +8,7 @@ Public Class ToPda
         oCnx = pCone
     End Sub
 End Class
-Public Class FTPPreventaAutoventa : Inherits Form
+Public Class FTPPreventaAutoventa : Inherits Frm
     Public xListaVen As String = "", xoid_user As String = "", xCarpeta_Local As String = "", xNomTabla As String = "", xProg As String = ""
     Private Sub Anotar(ByVal pOp As String)
         Dim c = ToPda.oCnx
@@ -28,7 +28,7 @@ Public Class FTPPreventaAutoventa : Inherits Form
         Anotar("restore")
     End Sub
 End Class
-Public Class ListFilesFTP : Inherits Form
+Public Class ListFilesFTP : Inherits Frm
     Public oid_user As String = "", Prog As String = ""
 End Class
 
@@ -48,3 +48,10 @@ Friend Module Sql
         Return dt
     End Function
 End Module
+
+' A form of the module, named as its class (as the designer names a form).
+Public Class Frm : Inherits Form
+    Public Sub New()
+        Name = Me.GetType().Name
+    End Sub
+End Class

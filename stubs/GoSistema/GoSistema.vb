@@ -6,7 +6,7 @@ Public Class ToSistema
         oCnx = pCone
     End Sub
 End Class
-Public Class Usuario : Inherits Form
+Public Class Usuario : Inherits Frm
     Public xOidUser As Long
     ' Loads the user's row (usuarios.svusers) and titles the form with its ident.
     Public Sub Cargar(ByVal pOid As Long)
@@ -36,3 +36,10 @@ Friend Module Sql
         Return dt
     End Function
 End Module
+
+' A form of the module, named as its class (as the designer names a form).
+Public Class Frm : Inherits Form
+    Public Sub New()
+        Name = Me.GetType().Name
+    End Sub
+End Class

@@ -6,6 +6,13 @@ Public Class hAdaObj
         oCnx = pCone
     End Sub
 End Class
-Public Class ControlGeneral : Inherits Form
+Public Class ControlGeneral : Inherits Frm
     Public xAddNew As Integer
+End Class
+
+' A form of the module, named as its class (as the designer names a form).
+Public Class Frm : Inherits Form
+    Public Sub New()
+        Name = Me.GetType().Name
+    End Sub
 End Class
