@@ -14,7 +14,8 @@ Public Module MyDAFHost
         AddHandler Cerrador.Tick, Sub()
                                       For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                                           If f.Modal Then
-                                              Mensajes.Add(f.GetType.Name & "|" & f.Text & "|" & String.Join("|", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+                                              Dim t = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                              Mensajes.Add(f.GetType.Name & "|" & f.Text & "|" & If(t Is Nothing, "", t.GetValue(f) & "|") & String.Join("|", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
                                               f.DialogResult = Respuesta
                                           End If
                                       Next
@@ -164,6 +165,233 @@ Public Class MyDAFWindowTests
         d.CargaFRMModal("TarifaF4 T1%Tarifas")
         Assert.Contains(MyDAFHost.Mensajes, Function(m) m.StartsWith("TarifaF4|TarifaF4"))
         Assert.Equal("Iniciar (Modal)", Valor(c, "SELECT accion FROM usuarios.sysloguser WHERE frm = 'Tarifas' ORDER BY id DESC"))
+    End Sub
+
+End Class
+
+Public Class MyDAFAgentTests
+
+    <Fact>
+    Public Sub AgCmdFindsTheRowTheUserAccepts()
+        Dim c = MyDAFHost.Abrir()
+        Dim txt As New TextBox
+        Dim r = c.aMyDAF.oAgCmd.aFndQry(txt, "SELECT oid_empr, razon_social FROM usuarios.svempr", "dos", "razon_social", "Empresa")
+        Assert.Equal(2, CInt(r("oid_empr")))
+        MyDAFHost.Respuesta = DialogResult.Cancel
+        Assert.Null(c.aMyDAF.oAgCmd.aFndQry(txt, "SELECT oid_empr, razon_social FROM usuarios.svempr", "dos", "razon_social", "Empresa"))
+        Assert.Equal(CInt(DialogResult.Cancel), c.aMyDAF.oAgCmd.aNtfBasic(New Form, MyNtfsBasic.eN_NtfsBsc.Desk_NoIsUserSys, MyNtfsBasic.eN_NtfsAsk.Ask_YES_NOT, "", "Desk"))
+    End Sub
+
+    <Fact>
+    Public Sub AgUsAsksThePasswordOnlyWhileTheDeskIsClosed()
+        Dim c = MyDAFHost.Abrir()
+        Dim us = c.aMyDAF.oAgUs
+        Assert.True(us.aCtrlUsoUser())
+        c.ESql("INSERT INTO usuarios.syscnfuser (oid_perfil, oid_user, clave, opcion, valor) VALUES (0, 0, 'cnfdeskagus', 'vldaescritorio', '1')")
+        Try
+            c.aBeginsGblAgUs()
+            MyDAFHost.Respuesta = DialogResult.Cancel
+            Assert.False(us.aCtrlUsoUser())
+            Assert.False(c.cnx.aDatosSession.aDeskOpen)
+            MyDAFHost.Respuesta = DialogResult.OK
+            Assert.True(us.aCtrlUsoUser())
+            Assert.True(c.cnx.aDatosSession.aDeskOpen)
+            Dim n = MyDAFHost.Mensajes.Count
+            Assert.True(us.aCtrlUsoUser())
+            Assert.Equal(n, MyDAFHost.Mensajes.Count)
+            Assert.Equal(2, MyDAFHost.Mensajes.Where(Function(m) m.StartsWith("AgChkPass")).Count)
+        Finally
+            c.ESql("DELETE FROM usuarios.syscnfuser WHERE clave = 'cnfdeskagus'")
+        End Try
+        ' FlashWindowEx (user32) is not on Mono: the call answers -1.
+        Assert.Equal(-1, us.FlashWindowAgUs(New Form, True, True, 1))
+    End Sub
+
+    <Fact>
+    Public Sub AgUsShowsPendingMessagesAndMarksOrDeletesThem()
+        Dim c = MyDAFHost.Abrir()
+        c.ESql("DELETE FROM agente.msgs")
+        c.ESql("INSERT INTO usuarios.svusers (oid_user, oid_empr, oid_perfil, ident) VALUES (5, 1, 1, 'ana')")
+        Try
+            c.ESql("INSERT INTO agente.msgs (Oid_UOrg, Oid_UDes, Status, FH_Send, Msg) VALUES (5, 1, 2, '2024-01-01 10:00:00', 'hola'), (5, 1, 4, '2024-01-01 11:00:00', 'adios'), (5, 1, 1, '2024-01-01 12:00:00', 'leido')")
+            c.aMyDAF.oAgUs.aCtrlMsgsInmeditoPendientes()
+            Assert.Contains(MyDAFHost.Mensajes, Function(m) m.Contains(">> ana") AndAlso m.Contains("hola"))
+            Assert.Contains(MyDAFHost.Mensajes, Function(m) m.Contains("adios"))
+            Assert.Equal(CLng(1), CLng(Valor(c, "SELECT Status FROM agente.msgs WHERE Msg = 'hola'")))
+            Assert.Equal(CLng(2), CLng(Valor(c, "SELECT count(*) FROM agente.msgs")))
+        Finally
+            c.ESql("DELETE FROM agente.msgs")
+            c.ESql("DELETE FROM usuarios.svusers WHERE oid_user = 5")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AgUsTaskDocRemindsTheSellerAndRecordsTheConnection()
+        Dim c = MyDAFHost.Abrir()
+        c.ESql("INSERT INTO usuarios.svusers (oid_user, oid_empr, oid_perfil, oid_ven, ident, correo) VALUES (6, 1, 1, 31, 'vendedor', 'ven@localhost')")
+        c.ESql("INSERT INTO emp1.svven (oid_ven, vendedor, ntfsdocsag, ntfsdocsem) VALUES (31, 'Vendedor', 1, 0)")
+        c.ESql("INSERT INTO emp1.svdoc (oid_doc, tipo_doc, num_doc, oid_ven, fecha_pre) VALUES (1901, 'P', 7, 31, '2024-03-05 17:30:00')")
+        Try
+            Dim us = c.aMyDAF.oAgUs
+            us.aMsgComDoc("TaskDoc;AddUdpNtfs;1;1901;0")
+            us.aMsgComDoc("taskdoc;addudpntfs;1;1901;0")
+            Dim t = c.LDT("SELECT oid_taskdoc, oid_ven, fecha_planning FROM agente.taskdoc WHERE oid_doc = 1901")
+            Assert.Equal(1, t.Rows.Count)
+            Assert.Equal(#3/5/2024#, CDate(t.Rows(0)("fecha_planning")))
+            Dim n = c.LDT("SELECT idperuser, typentfs, txtntfs FROM agente.agentfs WHERE idcita = " & t.Rows(0)("oid_taskdoc"))
+            Assert.Equal(1, n.Rows.Count)
+            Assert.Equal(6, CInt(n.Rows(0)("idperuser")))
+            Assert.Contains("05-03-2024", n.Rows(0)("txtntfs").ToString)
+            us.aMsgComDoc("TaskDoc;DelNtfs;1;1901;0")
+            Assert.Equal(CLng(0), CLng(Valor(c, "SELECT count(*) FROM agente.taskdoc WHERE oid_doc = 1901")))
+            Assert.Equal(CLng(0), CLng(Valor(c, "SELECT count(*) FROM agente.agentfs WHERE idcita = " & t.Rows(0)("oid_taskdoc"))))
+            us.aMsgComDoc("otra;cosa")
+            Assert.Contains(MyDAFHost.Mensajes, Function(m) m.Contains("otra;cosa"))
+
+            us.RecordUserConect()
+            Assert.Equal(c.ObteneNNPCandTS(), Valor(c, "SELECT PC FROM agente.sysconeagus WHERE idConeUser = " & c.aGetIdConextion()))
+        Finally
+            c.ESql("DELETE FROM usuarios.svusers WHERE oid_user = 6")
+            c.ESql("DELETE FROM emp1.svven WHERE oid_ven = 31")
+            c.ESql("DELETE FROM emp1.svdoc WHERE oid_doc = 1901")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AgAppKeepsTheCompanyAccountAndItsUsersCalendars()
+        Dim c = MyDAFHost.Abrir()
+        Dim app = c.aMyDAF.oAgApp
+        Assert.Equal("Bad config account!...", app.aTestCnxCta("", "k"))
+        app.aUdpCnxCta("empresa@example.org", "clave")
+        Assert.True(app.aHaveCtaGMEmpr And app.aHaveConeCtaGMEmpr)
+        Dim cal = app.aAddFeedUser("admin")
+        app.aTblFeeds = app.aGetFeedsUsers()
+        Assert.Equal(cal, app.aGetCalOfUser(1))
+        Assert.Equal("", app.aGetCalOfUser(99))
+        app.aAddEventToFeed(cal, #1/10/2024 9:00:00 AM#, #1/10/2024 10:00:00 AM#, "Visita")
+        app.aAddEventToFeed(cal, #2/10/2024 9:00:00 AM#, #2/10/2024 10:00:00 AM#, "Otra")
+        Dim citas = app.aGetCitasToFeed(cal, #1/1/2024#, #1/31/2024#, 10)
+        Assert.Equal("Visita", citas.Rows.Cast(Of DataRow).Single()("texto"))
+        app.aDElCtaEmpr()
+        Assert.False(app.aHaveCtaGMEmpr)
+        Assert.Equal("", app.aGetCalOfUser(1))
+    End Sub
+
+End Class
+
+Public Class MyDAFModuleTests
+
+    <Fact>
+    Public Sub DocumentosPostsRecalculatesAndExports()
+        Dim c = MyDAFHost.Abrir()
+        Dim doc = c.aMyDAF.oDocumentos
+        c.ESql("DELETE FROM emp1.account_entry WHERE cod_journal = 'TST'")
+        Try
+            Dim n1 = doc.GeneraApunteContable("1001", "emp1", 0, "TST")
+            Assert.Equal(n1 + 1, doc.GeneraApunteContable("1002", "emp1", 0, "TST"))
+            Assert.Equal(#1/10/2024#, CDate(Valor(c, "SELECT entry_date FROM emp1.account_entry WHERE cod_journal = 'TST' AND note_num = " & n1)))
+            Assert.Equal(0, doc.GeneraApunteContable("1001", "emp1", 7, "TST"))
+            Dim dt = doc.GetDTApunteContable("1002", "emp1", 0)
+            Assert.Equal(607, CInt(dt.Rows(0)("oid_cue")))
+            Assert.Equal(30.0, CDbl(dt.Rows(0)("importe")))
+            Assert.Null(doc.GetDTApunteContable("1002", "emp1", 5))
+
+            ' Six flags recalculate and save the lines; any other count does nothing.
+            c.ESql("UPDATE emp1.svldoc SET importe = 0 WHERE oid_doc = 1002")
+            doc.RecalculoyGrabacionDocumento("1002", "emp1", "T"c, "10110", "0")
+            Assert.Equal(0.0, CDbl(Valor(c, "SELECT importe FROM emp1.svldoc WHERE oid_doc = 1002")))
+            doc.RecalculoyGrabacionDocumento("1002", "emp1", "T"c, "101100", "0")
+            Assert.Equal(30.0, CDbl(Valor(c, "SELECT importe FROM emp1.svldoc WHERE oid_doc = 1002")))
+
+            Dim f = IO.Path.Combine(IO.Path.GetTempPath(), "LineasDoc_emp1_1001.xls")
+            IO.File.Delete(f)
+            doc.ExportarLineasDocExcel("1001", "emp1")
+            Assert.Contains("801" & vbTab & "10" & vbTab & "5" & vbTab & "50", IO.File.ReadAllText(f))
+        Finally
+            c.ESql("DELETE FROM emp1.account_entry WHERE cod_journal = 'TST'")
+            c.ESql("UPDATE emp1.svldoc SET importe = 30 WHERE oid_doc = 1002")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PartesDeletesTheWorkOrderAndWritesItsLongText()
+        Dim c = MyDAFHost.Abrir()
+        For Each p In {77, 78}
+            c.ESql("INSERT INTO emp1.svpartes (oid_parte, numpar) VALUES (" & p & ", " & p & ")")
+            c.ESql("INSERT INTO emp1.svpartepro (oid_partepro, oid_parte) VALUES (" & p & "0, " & p & ")")
+            c.ESql("INSERT INTO emp1.svparteobs (oid_parte, observaciones) VALUES (" & p & ", 'obs')")
+        Next
+        Try
+            c.aMyDAF.oPartes.aDeleteParteFromOid(77)
+            Assert.Equal(CLng(1), CLng(Valor(c, "SELECT count(*) FROM emp1.svpartes")))
+            Assert.Equal(CLng(1), CLng(Valor(c, "SELECT count(*) FROM emp1.svpartepro WHERE oid_parte = 78")))
+            Assert.Equal(CLng(0), CLng(Valor(c, "SELECT count(*) FROM emp1.svparteobs WHERE oid_parte = 77")))
+
+            c.aMyDAF.oPartes.aTextoLargoPlano(1, 78, 780, 0, "mantener._txtlargo_tst")
+            Assert.Equal("", Valor(c, "SELECT textolargo FROM mantener._txtlargo_tst"))
+        Finally
+            c.ESql("DELETE FROM emp1.svpartes") : c.ESql("DELETE FROM emp1.svpartepro") : c.ESql("DELETE FROM emp1.svparteobs")
+            c.ESql("DROP TABLE IF EXISTS mantener._txtlargo_tst")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MastersCreatePeopleAndTownsWhenTheUserAccepts()
+        Dim c = MyDAFHost.Abrir()
+        Dim nombre = "  Cliente Nuevo "
+        Dim oid = c.aMyDAF.oMaestros.aNewPerson(nombre)
+        Assert.True(oid > 0)
+        Assert.Equal("Cliente Nuevo", nombre)
+        Assert.True(c.aMyDAF.oMaestros.aUDPPerson(oid))
+        Assert.False(c.aMyDAF.oMaestros.aUDPPerson(oid + 100000))
+        Dim cod = "28001"
+        Assert.True(c.aMyDAF.oCatalogos.aNewPobl(cod, New Form) > 0)
+        Assert.Equal("28001", cod)
+        MyDAFHost.Respuesta = DialogResult.Cancel
+        Assert.Equal(0L, c.aMyDAF.oMaestros.aNewPerson(nombre))
+        Assert.Equal(0L, c.aMyDAF.oCatalogos.aNewPobl(cod, New Form))
+        Assert.Equal("admin", c.aMyDAF.oSistema.CargaUsuario(1).Text)
+        Assert.Null(c.aMyDAF.oSistema.CargaUsuario(99))
+    End Sub
+
+    <Fact>
+    Public Sub ArticlesTraceAndPdaTransfersWorkOnTheTablesGiven()
+        Dim c = MyDAFHost.Abrir()
+        c.ESql("CREATE TABLE mantener._art_tst SELECT oid_art, oid_formafac, oid_concefac, oid_almacen FROM emp1.hsffcfstock")
+        Dim t As String = Nothing
+        Try
+            t = c.aMyDAF.oArticulos.ObtenerTrazabilidadArticulos("mantener._art_tst", "2024-01-01", "2024-01-31", 1)
+            Dim dt = c.LDT("SELECT oid_art, fecha_fin FROM " & t)
+            Assert.Equal(801, CInt(dt.Rows(0)("oid_art")))
+            Assert.Equal("2024-01-31", dt.Rows(0)("fecha_fin"))
+            c.aMyDAF.oPDA.aDownloadFilesFTP("3,4", "1", "/tmp/pda", "mantener._ftp_tst", "PRE")
+            c.aMyDAF.oPDA.aBackupCarpetaFTP("1", "mantener._ftp_tst", "PRE")
+            Dim f = c.LDT("SELECT operacion, vendedores, carpeta FROM mantener._ftp_tst")
+            Assert.Equal({"download|3,4|/tmp/pda", "backup||"}, f.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
+        Finally
+            c.ESql("DROP TABLE IF EXISTS mantener._art_tst") : c.ESql("DROP TABLE IF EXISTS mantener._ftp_tst")
+            If t IsNot Nothing Then c.ESql("DROP TABLE IF EXISTS " & t)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OpenersShowTheModulesFormsWithTheValuesGiven()
+        Dim c = MyDAFHost.Abrir()
+        Dim d = c.aMyDAF
+        d.oAccount.aOpenDiario()
+        d.oAgDoc.aOpenExImpFlash()
+        d.oHada.aCallUpdateHada(Nothing)
+        d.oAgUs.aOpenAgendaContact(42)
+        Dim abiertas As Object() = {Abierta("AgAcc.AggDiario"), Abierta("AgDoc.IETpvFlash"), Abierta("hADA_Lib.ControlGeneral"), Abierta("Agente.AgendaTel")}
+        Assert.DoesNotContain(Nothing, abiertas)
+        Assert.Equal(1, CInt(abiertas(2).xAddNew))
+        Assert.Equal(42L, CLng(abiertas(3).xOidAgePass))
+        For Each f In abiertas : f.Close() : Next
+        Assert.Equal("Daf.SearchF4", d.oGoDAF.aGetSearchF4Form().GetType.FullName)
+        d.oTPV.VerHistoricoTPV("emp1.tpvdoc")
+        d.oMaestros.CargaFrmModalCtasF9(607)
+        Assert.Contains(MyDAFHost.Mensajes, Function(m) m.StartsWith("AuxTickets|"))
+        Assert.Contains(MyDAFHost.Mensajes, Function(m) m.StartsWith("CtasF9|"))
     End Sub
 
 End Class

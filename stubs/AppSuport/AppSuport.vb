@@ -37,6 +37,7 @@ Public Class appGMail
     ' The company's users with their calendar: aOid, aNameCal (the user's ident), aPathCal ("" when none yet).
     Public Function aGetFeedsForUsers(ByVal pOidEmpr As Long, ByVal pCta As String, ByVal pKey As String) As DataTable
         Dim dt = Tabla(appGMObj.oCnx, "SELECT oid_user AS aOid, ident AS aNameCal, '' AS aPathCal FROM usuarios.svusers WHERE oid_empr = @p0", pOidEmpr)
+        dt.Columns("aPathCal").MaxLength = -1 : dt.Columns("aPathCal").ReadOnly = False
         For Each r As DataRow In dt.Rows
             If Cals.ContainsKey(CalPath(r("aNameCal"))) Then r("aPathCal") = CalPath(r("aNameCal"))
         Next
