@@ -6,6 +6,7 @@ Imports MyDvr3
 Public Module MyDAFHost
     Public Mensajes As New List(Of String)
     Public Respuesta As DialogResult = DialogResult.OK
+    Public Conexiones As New List(Of MyDVR)
     <ThreadStatic> Private Cerrador As Timer
 
     Public Sub ResponderDialogos()
@@ -44,6 +45,7 @@ Public Module MyDAFHost
     ' A connection with the user and company saved for this PC, before any module is loaded.
     Public Function Sesion(Optional ByVal pEmpr As Long = 1) As MyDVR
         Dim c As MyDVR = Db.Abrir()
+        Conexiones.Add(c)
         c.aSaveOidEmprUserForPC(pEmpr, 1)
         c.aGetOidEmprUserForPC()
         Return c
@@ -59,7 +61,23 @@ Public Module MyDAFHost
     End Function
 End Module
 
+' Ui's message closer (started by the form tests on this same thread) would answer these tests' dialogs
+' with Cancel: it is paused while each of them runs. The connections a test opened are closed after it.
+Public MustInherit Class MyDAFPrueba
+    Implements IDisposable
+    Private ReadOnly UiCerrador As Timer = GetType(Ui).GetField("_Cerrador", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+    Public Sub New()
+        If UiCerrador IsNot Nothing Then UiCerrador.Stop()
+    End Sub
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If UiCerrador IsNot Nothing Then UiCerrador.Start()
+        MyDAFHost.Conexiones.ForEach(Sub(c) c.CerrarConexion())
+        MyDAFHost.Conexiones.Clear()
+    End Sub
+End Class
+
 Public Class MyDAFLoadTests
+    Inherits MyDAFPrueba
 
     <Fact>
     Public Sub LoadAssemblysCreatesEveryModuleOnTheConnection()
@@ -101,6 +119,7 @@ Public Class MyDAFLoadTests
 End Class
 
 Public Class MyDAFLookupTests
+    Inherits MyDAFPrueba
 
     <Fact>
     Public Sub GetObjDllsTakesTheFirstModuleThatHasTheName()
@@ -126,6 +145,7 @@ Public Class MyDAFLookupTests
 End Class
 
 Public Class MyDAFWindowTests
+    Inherits MyDAFPrueba
 
     <Fact>
     Public Sub WindowManagerCountsShowsHidesAndCloses()
@@ -170,6 +190,7 @@ Public Class MyDAFWindowTests
 End Class
 
 Public Class MyDAFAgentTests
+    Inherits MyDAFPrueba
 
     <Fact>
     Public Sub AgCmdFindsTheRowTheUserAccepts()
@@ -210,7 +231,6 @@ Public Class MyDAFAgentTests
     <Fact>
     Public Sub AgUsShowsPendingMessagesAndMarksOrDeletesThem()
         Dim c = MyDAFHost.Abrir()
-        c.ESql("DELETE FROM agente.msgs")
         c.ESql("INSERT INTO usuarios.svusers (oid_user, oid_empr, oid_perfil, ident) VALUES (5, 1, 1, 'ana')")
         Try
             c.ESql("INSERT INTO agente.msgs (Oid_UOrg, Oid_UDes, Status, FH_Send, Msg) VALUES (5, 1, 2, '2024-01-01 10:00:00', 'hola'), (5, 1, 4, '2024-01-01 11:00:00', 'adios'), (5, 1, 1, '2024-01-01 12:00:00', 'leido')")
@@ -218,9 +238,9 @@ Public Class MyDAFAgentTests
             Assert.Contains(MyDAFHost.Mensajes, Function(m) m.Contains(">> ana") AndAlso m.Contains("hola"))
             Assert.Contains(MyDAFHost.Mensajes, Function(m) m.Contains("adios"))
             Assert.Equal(CLng(1), CLng(Valor(c, "SELECT Status FROM agente.msgs WHERE Msg = 'hola'")))
-            Assert.Equal(CLng(2), CLng(Valor(c, "SELECT count(*) FROM agente.msgs")))
+            Assert.Equal(CLng(2), CLng(Valor(c, "SELECT count(*) FROM agente.msgs WHERE Oid_UOrg = 5")))
         Finally
-            c.ESql("DELETE FROM agente.msgs")
+            c.ESql("DELETE FROM agente.msgs WHERE Oid_UOrg = 5")
             c.ESql("DELETE FROM usuarios.svusers WHERE oid_user = 5")
         End Try
     End Sub
@@ -280,6 +300,7 @@ Public Class MyDAFAgentTests
 End Class
 
 Public Class MyDAFModuleTests
+    Inherits MyDAFPrueba
 
     <Fact>
     Public Sub DocumentosPostsRecalculatesAndExports()
@@ -323,14 +344,14 @@ Public Class MyDAFModuleTests
         Next
         Try
             c.aMyDAF.oPartes.aDeleteParteFromOid(77)
-            Assert.Equal(CLng(1), CLng(Valor(c, "SELECT count(*) FROM emp1.svpartes")))
+            Assert.Equal(CLng(1), CLng(Valor(c, "SELECT count(*) FROM emp1.svpartes WHERE oid_parte IN (77, 78)")))
             Assert.Equal(CLng(1), CLng(Valor(c, "SELECT count(*) FROM emp1.svpartepro WHERE oid_parte = 78")))
             Assert.Equal(CLng(0), CLng(Valor(c, "SELECT count(*) FROM emp1.svparteobs WHERE oid_parte = 77")))
 
             c.aMyDAF.oPartes.aTextoLargoPlano(1, 78, 780, 0, "mantener._txtlargo_tst")
             Assert.Equal("", Valor(c, "SELECT textolargo FROM mantener._txtlargo_tst"))
         Finally
-            c.ESql("DELETE FROM emp1.svpartes") : c.ESql("DELETE FROM emp1.svpartepro") : c.ESql("DELETE FROM emp1.svparteobs")
+            c.aMyDAF.oPartes.aDeleteParteFromOid(78)
             c.ESql("DROP TABLE IF EXISTS mantener._txtlargo_tst")
         End Try
     End Sub
