@@ -62,17 +62,21 @@ Public Module MyDAFHost
 End Module
 
 ' Ui's message closer (started by the form tests on this same thread) would answer these tests' dialogs
-' with Cancel: it is paused while each of them runs. The connections a test opened are closed after it.
+' with Cancel: it is paused while each of them runs. After each test the user and company saved for this PC
+' are removed, its connections closed and the library's connection given back as it was.
 Public MustInherit Class MyDAFPrueba
     Implements IDisposable
     Private ReadOnly UiCerrador As Timer = GetType(Ui).GetField("_Cerrador", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+    Private ReadOnly Previa As MyDVR = MyDAFHost.Cone
     Public Sub New()
         If UiCerrador IsNot Nothing Then UiCerrador.Stop()
     End Sub
     Public Sub Dispose() Implements IDisposable.Dispose
         If UiCerrador IsNot Nothing Then UiCerrador.Start()
+        If MyDAFHost.Conexiones.Count > 0 Then MyDAFHost.Conexiones(0).aDelOidEmprUserForPC()
         MyDAFHost.Conexiones.ForEach(Sub(c) c.CerrarConexion())
         MyDAFHost.Conexiones.Clear()
+        MyDAFHost.Cone = Previa
     End Sub
 End Class
 
