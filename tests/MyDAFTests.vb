@@ -11,7 +11,7 @@ Public Module MyDAFHost
 
     Public Sub ResponderDialogos()
         If Cerrador IsNot Nothing Then Return
-        Cerrador = New Timer With {.Interval = 20}
+        Cerrador = New Timer With {.Interval = 5}
         AddHandler Cerrador.Tick, Sub()
                                       For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                                           If f.Modal Then
@@ -36,14 +36,14 @@ Public Module MyDAFHost
     Private ReadOnly Campo As Reflection.FieldInfo = GetType(MyDVR).Assembly.GetType("MyDvr3.MdlMyDVR").GetField("xConeMyDvr", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
 
     Public Function Abrir(Optional ByVal pEmpr As Long = 1) As MyDVR
-        ResponderDialogos()
-        Mensajes.Clear() : Respuesta = DialogResult.OK
         Dim c As MyDVR = Sesion(pEmpr)
         c.aMyDAF.aLoadAssemblys(c)
         Return c
     End Function
     ' A connection with the user and company saved for this PC, before any module is loaded.
     Public Function Sesion(Optional ByVal pEmpr As Long = 1) As MyDVR
+        ResponderDialogos()
+        Mensajes.Clear() : Respuesta = DialogResult.OK
         Dim c As MyDVR = Db.Abrir()
         Conexiones.Add(c)
         c.aSaveOidEmprUserForPC(pEmpr, 1)
@@ -102,7 +102,6 @@ Public Class MyDAFLoadTests
 
     <Fact>
     Public Sub AgUsAndOnDemandLoadsSetTheLibraryConnection()
-        MyDAFHost.ResponderDialogos()
         MyDAFHost.Cone = Nothing
         Dim c = MyDAFHost.Sesion()
         c.aMyDAF.aLoadAssemblysAgUs(c)
@@ -332,6 +331,7 @@ Public Class MyDAFModuleTests
             IO.File.Delete(f)
             doc.ExportarLineasDocExcel("1001", "emp1")
             Assert.Contains("801" & vbTab & "10" & vbTab & "5" & vbTab & "50", IO.File.ReadAllText(f))
+            IO.File.Delete(f)
         Finally
             c.ESql("DELETE FROM emp1.account_entry WHERE cod_journal = 'TST'")
             c.ESql("UPDATE emp1.svldoc SET importe = 30 WHERE oid_doc = 1002")
