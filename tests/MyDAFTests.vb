@@ -24,6 +24,12 @@ Public Module MyDAFHost
         Cerrador.Start()
     End Sub
 
+    Public Sub Parar()
+        If Cerrador Is Nothing Then Return
+        Cerrador.Dispose()
+        Cerrador = Nothing
+    End Sub
+
     ' The library's own connection (MdlMyDVR.xConeMyDvr), as the modules reach it.
     Public Property Cone As MyDVR
         Get
@@ -66,13 +72,13 @@ End Module
 ' are removed, its connections closed and the library's connection given back as it was.
 Public MustInherit Class MyDAFPrueba
     Implements IDisposable
-    Private ReadOnly UiCerrador As Timer = GetType(Ui).GetField("_Cerrador", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
     Private ReadOnly Previa As MyDVR = MyDAFHost.Cone
     Public Sub New()
-        If UiCerrador IsNot Nothing Then UiCerrador.Stop()
+        Ui.Pausado = True
     End Sub
     Public Sub Dispose() Implements IDisposable.Dispose
-        If UiCerrador IsNot Nothing Then UiCerrador.Start()
+        MyDAFHost.Parar()
+        Ui.Pausado = False
         If MyDAFHost.Conexiones.Count > 0 Then MyDAFHost.Conexiones(0).aDelOidEmprUserForPC()
         MyDAFHost.Conexiones.ForEach(Sub(c) c.CerrarConexion())
         MyDAFHost.Conexiones.Clear()

@@ -5,6 +5,8 @@ Imports System.Reflection
 Public Module Ui
 
     Public Mensajes As New List(Of String)
+    ' While set, the closer leaves the dialogs to the test (MyDAF's tests answer them themselves).
+    Public Pausado As Boolean
     <ThreadStatic> Private Cerrador As Timer
 
     ' A timer of the calling thread, so it ticks in the modal loops of that thread's message boxes.
@@ -17,6 +19,7 @@ Public Module Ui
     End Sub
 
     Private Sub Cerrador_Tick(sender As Object, e As EventArgs)
+        If Pausado Then Return
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If f.Modal Then
                 ' Mono's message box paints its text: it is kept in its field msgbox_text.
