@@ -141,7 +141,7 @@ Partial Public Module MyPrint
         '
         Private cxNote As Double = 5
         Private xTitulo As String = ""
-        Private xTituloEstilo As zProp.zCel.tStilo
+        Private xTituloEstilo As MyEnums.EstiloPDF
         Private xTituloTamano As Integer = 10
         Private LogoEmpresa As Boolean = False
         Private DatosEmpresa As Boolean = False
@@ -351,6 +351,7 @@ Partial Public Module MyPrint
         ''' adds a real page.
         ''' </summary>
         Sub New(Optional ByVal xSize As MyEnums.PaginaPDF = MyEnums.PaginaPDF.A4)
+            PdfFontResolver.Usar()
             MyPdf = New PdfDocument
             MyPag = New PdfPage
             MyPag.Size = xSize
@@ -783,7 +784,8 @@ Partial Public Module MyPrint
         End Sub
         Public Sub addTitulo(ByVal xT As String, ByVal xS As zProp.zCel.tStilo, ByVal xTam As Integer)
             xTitulo = xT
-            xTituloEstilo = xS
+            ' tStilo and EstiloPDF number their styles differently, so the title's style is mapped by name.
+            xTituloEstilo = {MyEnums.EstiloPDF.Bold, MyEnums.EstiloPDF.BoldItalic, MyEnums.EstiloPDF.Italic, MyEnums.EstiloPDF.Regular, MyEnums.EstiloPDF.Strikeout, MyEnums.EstiloPDF.Underline}(xS)
             xTituloTamano = xTam
         End Sub
         ''' <summary>
