@@ -382,7 +382,6 @@ Partial Public Module MyPrint
                 s._Dt.Columns.Add(newCol(EspacioActual(ca.Id), "System.Object"))
             Next
             s._Dt.Columns.Add(newCol("num_flujo", "System.Int16"))
-            s._Dt.Columns.Add(newCol("num_flujo", "System.Boolean"))
             Dim temp As Boolean = True
             Dim i As Int16 = 0
             Dim fila As DataRow
@@ -404,9 +403,8 @@ Partial Public Module MyPrint
                 i += 1
                 If Not temp Then fila.Delete()
             End While
-            ' Adds Rows.Count - 1, the same number of rows that ProcesaSecc's _iDt < Rows.Count
-            ' limit lets it print.
-            pa.CountReg += (s._Dt.Rows.Count - 1)
+            ' Adds Rows.Count, the number of rows ProcesaSecc's _iDt <= Rows.Count limit lets it print.
+            pa.CountReg += s._Dt.Rows.Count
         End Sub
         Private Sub ProcesaVistas(ByRef pa As ProArg)
             e.Clear()
@@ -475,7 +473,7 @@ Partial Public Module MyPrint
             Dim posX As Double
             ' The loop stops at the section's _Max rows, at the run-wide record count, or when the
             ' table runs out. _iDt is 1-based, so row _iDt - 1 is read.
-            While iReg >= s._Min And iReg < s._Max And pa.ActualReg < pa.CountReg And s._iDt < s._Dt.Rows.Count
+            While iReg >= s._Min And iReg < s._Max And pa.ActualReg < pa.CountReg And s._iDt <= s._Dt.Rows.Count
                 posX = pa.ActualX
                 For i As Int16 = 0 To filas.Length - 1
                     Dim o As eBase = CType(filas(i)("obj"), eBase)
