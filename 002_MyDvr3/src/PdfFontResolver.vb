@@ -2,8 +2,8 @@ Imports PdfSharp.Fonts
 
 ''' <summary>
 ''' Serves PDFsharp the machine's TrueType fonts where there is no GDI to find them (Linux, Mono):
-''' every family the reports name (Verdana, ...) is drawn with DejaVu Sans, in its bold and oblique
-''' faces when installed, else simulated from the regular face. Usar sets it once, before the first
+''' the fixed-pitch families (Courier..., ...Mono) are drawn with DejaVu Sans Mono and every other one
+''' (Verdana, ...) with DejaVu Sans, in their bold and oblique faces when installed, else simulated. Usar sets it once, before the first
 ''' XFont; where the DejaVu folder is missing (Windows) PDFsharp keeps finding fonts itself.
 ''' </summary>
 Public Class PdfFontResolver
@@ -20,9 +20,10 @@ Public Class PdfFontResolver
     End Sub
 
     Public Function ResolveTypeface(familyName As String, isBold As Boolean, isItalic As Boolean) As FontResolverInfo Implements IFontResolver.ResolveTypeface
-        Dim cara As String = "DejaVuSans" & If(isBold, "-Bold", "") & If(isItalic, If(isBold, "Oblique", "-Oblique"), "")
+        Dim fam As String = If(familyName.ToLower.Contains("courier") OrElse familyName.ToLower.Contains("mono"), "DejaVuSansMono", "DejaVuSans")
+        Dim cara As String = fam & If(isBold, "-Bold", "") & If(isItalic, If(isBold, "Oblique", "-Oblique"), "")
         If IO.File.Exists(Carpeta & cara & ".ttf") Then Return New FontResolverInfo(cara)
-        cara = "DejaVuSans" & If(isBold, "-Bold", "")
+        cara = fam & If(isBold, "-Bold", "")
         Return New FontResolverInfo(cara, False, isItalic)
     End Function
 

@@ -36,6 +36,8 @@ Public Class MyPDF
     '---------------------------------------------
 
     Public Sub New()
+        ' The plug-in writes its PDFs with PDFsharp in this process, so it gets the fonts served here.
+        PdfFontResolver.Usar()
         ' LoadFrom runs outside any Try, so if AgPrt.dll is not beside the executable, New itself
         ' throws.
         oDLLfsc = Assembly.LoadFrom(My.Application.Info.DirectoryPath & "\AgPrt.dll")
