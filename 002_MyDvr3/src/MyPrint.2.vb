@@ -271,9 +271,9 @@ Partial Public Module MyPrint
                     For Each txt In colNodes
                         buscarTemplate(txt)
 
-                        Prop._TXT.Ancho = Convert.ToInt32(ldat(txt, "ancho"), Prop._TXT.Ancho)
-                        Prop._TXT.Margender = Convert.ToInt32(ldat(txt, "margender"), Prop._TXT.Margender)
-                        Prop._TXT.Margenizq = Convert.ToInt32(ldat(txt, "margenizq"), Prop._TXT.Margenizq)
+                        Prop._TXT.Ancho = ToType(ldat(txt, "ancho"), Prop._TXT.Ancho)
+                        Prop._TXT.Margender = ToType(ldat(txt, "margender"), Prop._TXT.Margender)
+                        Prop._TXT.Margenizq = ToType(ldat(txt, "margenizq"), Prop._TXT.Margenizq)
                         Prop._TXT.Puntossus = ToBool(ldat(txt, "puntossus"))
                         Prop._TXT.SeparadorColumna = ToBool(ldat(txt, "separadorcol"))
 
@@ -359,7 +359,7 @@ Partial Public Module MyPrint
 
                 xC._XLS.BordeSup.color = ToType(ldat(n2, "color"), xC._XLS.BordeSup.color)
                 xC._XLS.BordeSup.estilo = ToType(ldat(n2, "estilo"), xC._XLS.BordeSup.estilo)
-                xC._XLS.BordeSup.grosor = Convert.ToInt32(ldat(n2, "grosor"), xC._XLS.BordeSup.grosor)
+                xC._XLS.BordeSup.grosor = ToType(ldat(n2, "grosor"), xC._XLS.BordeSup.grosor)
 
             End If
 
