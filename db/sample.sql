@@ -87,3 +87,8 @@ INSERT INTO emp1.svldoc (oid_ldoc, oid_doc, orden_linea, oid_art, oid_ffac, oid_
   (1101, 1001, 1, 801, 1, 1, 901, 10, 1, 5, 50), (1102, 1002, 1, 801, 1, 1, 901, 3, 1, 10, 30);
 INSERT INTO emp1.hsffcfstock (oid_art, oid_formafac, oid_concefac, oid_almacen, stock, stock_max, precio_m_coste) VALUES
   (801, 1, 1, 901, 7, 99999999, 5);
+
+-- Company 1's logo (a 40x20 PNG), which the PDF reports print in their header.
+INSERT INTO agente.archivosdb (oid_file, tipo, nombre, tamano) VALUES (900, 'png', 'logo.png', 93);
+INSERT INTO agente.partesdb (oid_file, pos, registro) VALUES (900, 0, 0x89504e470d0a1a0a0000000d49484452000000280000001408020000007024e8ec000000244944415478da6350705830208861d4e2518b472d1eb578d4e2518b472d1eb578e4580c0096f0202eab4df7ef0000000049454e44ae426082);
+UPDATE usuarios.svempr SET oid_logo = 900 WHERE oid_empr = 1;
