@@ -23,7 +23,6 @@ Partial Public Module MyPrint
             Dim sP As MyPrint.zProp.zCel
             Dim R As MyPrint.zView.zRow
             Dim P As zProp.zVista = xV.xVistaP
-            If xVistaP._PDF.MostrarFiltros <> MyEnums.tFiltro.sinFiltro Then n += xV.xIF
             Select Case T
                 Case tArchivo.PDF
                     If P._PDF.MostrarFiltros <> tFiltro.sinFiltro Then n += xV.xIF
@@ -211,7 +210,7 @@ Partial Public Module MyPrint
             Dim Tipo As Type = texto.GetType
             formatTo = ""
             Select Case Tipo.ToString.Replace("System.", "")
-                Case "Integer", "Double", "Long", "Date", "DateTime"
+                Case "Int32", "Double", "Int64", "Date", "DateTime"
                     ' A non-empty mask takes precedence over any rounding setting.
                     If Mascara <> "" Then
                         formatTo = Format(texto, Mascara)
