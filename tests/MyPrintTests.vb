@@ -173,6 +173,18 @@ Public Class MyPrintExportTests
         Assert.Equal("Torni ", l(8))
     End Sub
 
+    ' With Mail the dispatcher writes each format and hands it to the (empty) mail step instead of a viewer.
+    <Fact>
+    Public Sub LanzarDispatchesEachFormat()
+        Sesion()
+        Dim d = Carpeta()
+        For Each t In {zView.tArchivo.PDF, zView.tArchivo.XLS, zView.tArchivo.XML}
+            Dim f = System.IO.Path.Combine(d, "v." & t.ToString.ToLower)
+            Assert.Equal(f, Vista().ImpViewLanzar(t, f, Mail:=True))
+            Assert.Contains("Dos", If(t = zView.tArchivo.PDF, TextoPdf(f)(0), System.IO.File.ReadAllText(f)))
+        Next
+    End Sub
+
 End Class
 
 ' The layout rules the exports rest on.
