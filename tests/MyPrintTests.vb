@@ -51,9 +51,13 @@ Public Module MyPrintUso
         Return v
     End Function
 
+    ' x (points) where each word was first drawn by the last TextoPdf.
+    Public PosX As New Dictionary(Of String, Double)
+
     ' One string per page: the words drawn on it, joined by spaces.
     Public Function TextoPdf(ByVal pPath As String) As List(Of String)
         Dim r As New List(Of String)
+        PosX.Clear()
         For Each pg As PdfPage In PdfReader.Open(pPath, PdfDocumentOpenMode.Import).Pages
             Dim mapas As New Dictionary(Of String, Dictionary(Of Integer, Char))
             Dim fuentes = pg.Resources.Elements.GetDictionary("/Font")
@@ -73,14 +77,21 @@ Public Module MyPrintUso
         Return r
     End Function
 
+    Private tx As Double
+
     Private Sub Recorrer(ByVal o As CObject, ByVal mapas As Dictionary(Of String, Dictionary(Of Integer, Char)), ByRef m As Dictionary(Of Integer, Char), ByVal sb As Text.StringBuilder)
         If TypeOf o Is CSequence Then
             For Each x In CType(o, CSequence) : Recorrer(x, mapas, m, sb) : Next
         ElseIf TypeOf o Is COperator Then
             Dim op = CType(o, COperator)
             If op.Name = "Tf" Then m = mapas(CType(op.Operands(0), CName).Name)
+            If op.Name = "BT" Then tx = 0
+            If op.Name = "Td" Then tx += If(TypeOf op.Operands(0) Is CReal, CType(op.Operands(0), CReal).Value, CType(op.Operands(0), CInteger).Value)
             If op.Name = "Tj" OrElse op.Name = "TJ" Then
+                Dim ini = sb.Length
                 For Each x In op.Operands : Recorrer(x, mapas, m, sb) : Next
+                Dim w = sb.ToString(ini, sb.Length - ini)
+                If Not PosX.ContainsKey(w) Then PosX(w) = tx
                 sb.Append(" ")
             End If
         ElseIf TypeOf o Is CString Then
@@ -259,6 +270,20 @@ Public Class MyPrintLayoutTests
         Assert.Contains("70 Fila70 717.92", t.Last)
         Assert.Equal(total, ultimo)
         Assert.True(fin)
+    End Sub
+
+    ' A cell with its own properties sits at its column and takes its own width; the cells after it move.
+    <Fact>
+    Public Sub PdfCellWithOwnPropsTakesItsOwnWidth()
+        Sesion()
+        Dim v = Vista(1)
+        Dim p As New zProp.zCel : p._PDF.Ancho = 6
+        v.Cel().Add("cod", "Propia", p) : v.Cel().Add("nom", "Sigue") : v.Cel().Add("imp", 5.0)
+        v.addSimbolRow(zView.tSimbol.sImprimir)
+        TextoPdf(v.ImpViewPDF(System.IO.Path.Combine(Carpeta(), "propia.pdf")))
+        Dim cm = 72 / 2.54
+        Assert.Equal(PosX("Fila1"), PosX("Propia") + 3 * cm, 1)
+        Assert.Equal(PosX("Propia") + 6 * cm, PosX("Sigue"), 1)
     End Sub
 
 End Class

@@ -285,7 +285,8 @@ Partial Public Module MyPrint
             End If
             ' si hay un dato activo, entonces vamos a las proipedades de la vista para buscar
             If Not IsNothing(RangoAct) Then
-                For R = RangoAct(0) To RangoAct(1)
+                ' The current cell (the range's last index) is not counted: only the cells before it move it.
+                For R = RangoAct(0) To RangoAct(1) - 1
                     ' y buscar las columnas y si tienen NPropLis, pues buscamos en la vista.xPropLis y sumamos
                     MiProp = buscarNPropLis(R)
                     If Not IsNothing(MiProp) Then CalculaXcol += ContarXPDF(MiProp)
