@@ -364,7 +364,8 @@ Public Class MyPrintWriterTests
 
 End Class
 
-' zMascXml: a mask with a template, one view, a framed section of two fields, a box and a fixed text.
+' zMascXml: a mask with a template, a view with a framed section of two fields, a box and a fixed text, and a
+' second view (not printed: one flow) with a column and an image.
 Public Class MyPrintMascTests
 
     Private Const Mascara As String =
@@ -376,7 +377,10 @@ Public Class MyPrintMascTests
         "<campo id='b_des' x='0' y='0' h='1' w='6'><template id='letra'/></campo>" &
         "<rect id='c_marco' c_b='Black' g='0.2' x='0' y='0' h='1' w='2'><mostrar>true</mostrar></rect>" &
         "<fijo id='d_fijo' x='0' y='0' h='1' w='2'><mostrar>true</mostrar><txt>Nota</txt></fijo>" &
-        "</seccion></vista></vistas>"
+        "</seccion></vista>" &
+        "<vista id='otra' x='0' y='0' h='5' w='17'><seccion id='cab' x='0' y='0' h='2' w='17' min='0' max='1'>" &
+        "<columna id='col1' titulo='Precio' x='0' y='0' h='1' w='3'><mostrar>true</mostrar><textotitulo><tamano>11</tamano><font>Verdana</font></textotitulo></columna>" &
+        "<img id='logo' x='10' y='0' h='2' w='3'><mostrar>false</mostrar></img></seccion></vista></vistas>"
 
     ' Imprimir writes the fixed c:\pepe1.pdf (here "c:/pepe1.pdf" under the current folder) and opens it;
     ' on this machine there is no viewer, so only the file is checked.
@@ -414,6 +418,12 @@ Public Class MyPrintMascTests
         Assert.Equal("a_cod", m.aCampo("fac.lin.a_cod").Id)
         Assert.Same(m.aSeccion("fac.lin"), m.aSeccion("fac.lin"))
         Assert.Equal(1, m.aSeccion("fac.lin")._level)
+        Assert.Equal("Precio", m.aCols("otra.cab.col1")._Titulo)
+        Assert.Equal(11.0, m.aCols("otra.cab.col1")._TextoTitulo._Tamano)
+        Assert.False(m.aImg("otra.cab.logo")._Mostrar)
+        Assert.Equal(10.0, m.aImg("otra.cab.logo")._Pos._x)
+        Assert.Equal("Nota", m.aFijo("fac.lin.d_fijo")._Txt)
+        Assert.Equal(0.2, m.aRect("fac.lin.c_marco")._Grosor)
         Assert.Throws(Of Exception)(Sub() m.aVista("fac.lin"))
         Assert.Throws(Of Exception)(Sub() m.CargaXml(System.IO.Path.Combine(d, "no-existe.xml")))
     End Sub
