@@ -23,7 +23,6 @@ Partial Public Module MyPrint
             Dim sP As MyPrint.zProp.zCel
             Dim R As MyPrint.zView.zRow
             Dim P As zProp.zVista = xV.xVistaP
-            If xVistaP._PDF.MostrarFiltros <> MyEnums.tFiltro.sinFiltro Then n += xV.xIF
             Select Case T
                 Case tArchivo.PDF
                     If P._PDF.MostrarFiltros <> tFiltro.sinFiltro Then n += xV.xIF
@@ -211,7 +210,7 @@ Partial Public Module MyPrint
             Dim Tipo As Type = texto.GetType
             formatTo = ""
             Select Case Tipo.ToString.Replace("System.", "")
-                Case "Integer", "Double", "Long", "Date", "DateTime"
+                Case "Int32", "Double", "Int64", "Date", "DateTime"
                     ' A non-empty mask takes precedence over any rounding setting.
                     If Mascara <> "" Then
                         formatTo = Format(texto, Mascara)
@@ -271,9 +270,9 @@ Partial Public Module MyPrint
                     For Each txt In colNodes
                         buscarTemplate(txt)
 
-                        Prop._TXT.Ancho = Convert.ToInt32(ldat(txt, "ancho"), Prop._TXT.Ancho)
-                        Prop._TXT.Margender = Convert.ToInt32(ldat(txt, "margender"), Prop._TXT.Margender)
-                        Prop._TXT.Margenizq = Convert.ToInt32(ldat(txt, "margenizq"), Prop._TXT.Margenizq)
+                        Prop._TXT.Ancho = ToType(ldat(txt, "ancho"), Prop._TXT.Ancho)
+                        Prop._TXT.Margender = ToType(ldat(txt, "margender"), Prop._TXT.Margender)
+                        Prop._TXT.Margenizq = ToType(ldat(txt, "margenizq"), Prop._TXT.Margenizq)
                         Prop._TXT.Puntossus = ToBool(ldat(txt, "puntossus"))
                         Prop._TXT.SeparadorColumna = ToBool(ldat(txt, "separadorcol"))
 
@@ -359,7 +358,7 @@ Partial Public Module MyPrint
 
                 xC._XLS.BordeSup.color = ToType(ldat(n2, "color"), xC._XLS.BordeSup.color)
                 xC._XLS.BordeSup.estilo = ToType(ldat(n2, "estilo"), xC._XLS.BordeSup.estilo)
-                xC._XLS.BordeSup.grosor = Convert.ToInt32(ldat(n2, "grosor"), xC._XLS.BordeSup.grosor)
+                xC._XLS.BordeSup.grosor = ToType(ldat(n2, "grosor"), xC._XLS.BordeSup.grosor)
 
             End If
 
