@@ -49,7 +49,7 @@ Public Class MailFtpZipEmail
     <Fact>
     Public Sub EnviarMail_llega_al_servidor_con_adjuntos_y_plantilla()
         Dim m As New MyEmail(oCone)
-        Dim d = Carpeta("mail")
+        Dim d = MailFtpZipComun.Carpeta("mail")
         File.WriteAllText(Path.Combine(d, "nota.txt"), "Adjunto desde disco")
         File.WriteAllText(Path.Combine(d, "factura.txt"), "Factura guardada en la base")
         Dim oidFich = oCone.addFile(Path.Combine(d, "factura.txt"))
@@ -247,7 +247,7 @@ Public Class MailFtpZipFtp
     <Fact>
     Public Sub Subir_listar_bajar_renombrar_y_borrar()
         Dim f = Nuevo()
-        Dim local = Carpeta("ftp")
+        Dim local = MailFtpZipComun.Carpeta("ftp")
         Dim bytes = Enumerable.Range(0, 512).Select(Function(i) CByte(i Mod 256)).ToArray()
         File.WriteAllBytes(Path.Combine(local, "datos.bin"), bytes)
         Assert.Equal("", f.UploadFile(Path.Combine(local, "datos.bin"), "datos.bin"))
@@ -282,7 +282,7 @@ Public Class MailFtpZipFtp
     <Fact>
     Public Sub Modo_activo_y_errores()
         Dim f = Nuevo(True)
-        Dim local = Carpeta("ftpa")
+        Dim local = MailFtpZipComun.Carpeta("ftpa")
         File.WriteAllText(Path.Combine(local, "a.txt"), "activo")
         Assert.Equal("", f.UploadFile(Path.Combine(local, "a.txt"), "a.txt"))
         Assert.Equal("a.txt", Assert.Single(f.ReadFolders("").Files).NameFile)
@@ -301,7 +301,7 @@ End Class
 
 Public Class MailFtpZipZip
 
-    Private ReadOnly d As String = Carpeta("zip")
+    Private ReadOnly d As String = MailFtpZipComun.Carpeta("zip")
     Private ReadOnly eventos As New List(Of String)
 
     Private Function Fich(nombre As String, texto As String) As String

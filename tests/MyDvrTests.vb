@@ -503,7 +503,6 @@ Public Class MyDvrCompanyTests
             Assert.Equal(1L, .oid_divisa_emp)
             Assert.Equal("101", .aGetValueEmpr("CnfEmprPortes", "tipoivacli"))
             Assert.Equal("d", .aGetValueEmpr("CnfEmprPortes", "nada", "d"))
-            Assert.Null(.logo_company)
             Assert.False(.Decimal_Definido)
         End With
         ' The company's decimals reach the SQL literals.

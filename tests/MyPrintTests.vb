@@ -109,7 +109,7 @@ Public Class MyPrintExportTests
 
     <Fact>
     Public Sub TxtWritesTitleFilterHeaderAndAlignedRows()
-        Dim f = System.IO.Path.Combine(Carpeta(), "ventas.txt")
+        Dim f = System.IO.Path.Combine(MyPrintUso.Carpeta(), "ventas.txt")
         Assert.Equal(f, Vista().ImpViewTXT(f))
         Dim l = System.IO.File.ReadAllText(f).Replace(vbCr, "").Split(vbLf)
         Assert.Equal("Ventas", l(0))
@@ -121,8 +121,8 @@ Public Class MyPrintExportTests
 
     <Fact>
     Public Sub PdfWritesSessionHeaderRowsFooterAndNotes()
-        Sesion()
-        Dim f = System.IO.Path.Combine(Carpeta(), "ventas.pdf")
+        MyPrintUso.Sesion()
+        Dim f = System.IO.Path.Combine(MyPrintUso.Carpeta(), "ventas.pdf")
         Dim v = Vista()
         v.addNotePDF("Revisar", "Ventas", "Importe sin IVA")
         Assert.Equal(f, v.ImpViewPDF(f))
@@ -138,7 +138,7 @@ Public Class MyPrintExportTests
 
     <Fact>
     Public Sub XlsWritesCellsThroughExcel()
-        Dim f = System.IO.Path.Combine(Carpeta(), "ventas.xls")
+        Dim f = System.IO.Path.Combine(MyPrintUso.Carpeta(), "ventas.xls")
         Assert.Equal(f, Vista().ImpViewXLS(f))
         Dim l = System.IO.File.ReadAllLines(f).Select(Function(x) x.Split(vbTab)).ToArray
         Assert.Equal("Ventas", l(0)(0))
@@ -151,7 +151,7 @@ Public Class MyPrintExportTests
 
     <Fact>
     Public Sub XmlWritesTitleFiltersAndRowElements()
-        Dim f = System.IO.Path.Combine(Carpeta(), "ventas.xml")
+        Dim f = System.IO.Path.Combine(MyPrintUso.Carpeta(), "ventas.xml")
         Assert.Equal(f, Vista().ImpViewXML(f))
         Dim x = XDocument.Load(f).Root
         Assert.Equal("Ventas", x.Element("titulo").Value)
@@ -163,7 +163,7 @@ Public Class MyPrintExportTests
     ' The dispatcher reads the column template and hands the file to the viewer given (any program).
     <Fact>
     Public Sub LanzarAppliesTheXmlTemplateAndOpensTheViewer()
-        Dim d = Carpeta()
+        Dim d = MyPrintUso.Carpeta()
         System.IO.File.WriteAllText(System.IO.Path.Combine(d, "cols.xml"),
             "<vistas><templates><template id='corta'><txt><ancho>5</ancho><margenizq>0</margenizq><margender>1</margender></txt></template></templates>" &
             "<vista id='v1'><col id='imp' titulo='Euros' mostrar='true' alin='aDerecha' decimal='d1'><txt><ancho>8</ancho><margenizq>1</margenizq><margender>1</margender></txt></col>" &
@@ -187,8 +187,8 @@ Public Class MyPrintExportTests
     ' With Mail the dispatcher writes each format and hands it to the (empty) mail step instead of a viewer.
     <Fact>
     Public Sub LanzarDispatchesEachFormat()
-        Sesion()
-        Dim d = Carpeta()
+        MyPrintUso.Sesion()
+        Dim d = MyPrintUso.Carpeta()
         For Each t In {zView.tArchivo.PDF, zView.tArchivo.XLS, zView.tArchivo.XML}
             Dim f = System.IO.Path.Combine(d, "v." & t.ToString.ToLower)
             Assert.Equal(f, Vista().ImpViewLanzar(t, f, Mail:=True))
@@ -242,7 +242,7 @@ Public Class MyPrintLayoutTests
         det.Cel().Add("art", "Tornillo")
         det.addSimbolRow(zView.tSimbol.sImprimir)
         v.addView(det)
-        Dim d = Carpeta()
+        Dim d = MyPrintUso.Carpeta()
         Dim l = System.IO.File.ReadAllText(v.ImpViewTXT(System.IO.Path.Combine(d, "v.txt"))).Replace(vbCr, "").Split(vbLf)
         Assert.Equal(" Codigo         Importe ", l(5))
         Assert.Equal(" 2                20.51 ", l(7))
@@ -256,13 +256,13 @@ Public Class MyPrintLayoutTests
     ' progress events count up to the total they announced.
     <Fact>
     Public Sub PdfBreaksPagesAndReportsProgress()
-        Sesion()
+        MyPrintUso.Sesion()
         Dim v = Vista(70)
         Dim total As Integer = -1, ultimo As Integer = 0, fin As Boolean = False
         AddHandler v.onIniProgress, Sub(e) total = e.TotalRegs
         AddHandler v.onProgress, Sub(e) ultimo = e.ActReg
         AddHandler v.onFinProgress, Sub(e) fin = e.descripcion2 = "Finalizando"
-        Dim t = TextoPdf(v.ImpViewPDF(System.IO.Path.Combine(Carpeta(), "largo.pdf")))
+        Dim t = TextoPdf(v.ImpViewPDF(System.IO.Path.Combine(MyPrintUso.Carpeta(), "largo.pdf")))
         Assert.True(t.Count >= 2)
         Assert.Contains("Cliente: A - F", t(0))
         Assert.DoesNotContain("Cliente: A - F", t(1))
@@ -275,12 +275,12 @@ Public Class MyPrintLayoutTests
     ' A cell with its own properties sits at its column and takes its own width; the cells after it move.
     <Fact>
     Public Sub PdfCellWithOwnPropsTakesItsOwnWidth()
-        Sesion()
+        MyPrintUso.Sesion()
         Dim v = Vista(1)
         Dim p As New zProp.zCel : p._PDF.Ancho = 6
         v.Cel().Add("cod", "Propia", p) : v.Cel().Add("nom", "Sigue") : v.Cel().Add("imp", 5.0)
         v.addSimbolRow(zView.tSimbol.sImprimir)
-        TextoPdf(v.ImpViewPDF(System.IO.Path.Combine(Carpeta(), "propia.pdf")))
+        TextoPdf(v.ImpViewPDF(System.IO.Path.Combine(MyPrintUso.Carpeta(), "propia.pdf")))
         Dim cm = 72 / 2.54
         Assert.Equal(PosX("Fila1"), PosX("Propia") + 3 * cm, 1)
         Assert.Equal(PosX("Propia") + 6 * cm, PosX("Sigue"), 1)
@@ -293,8 +293,8 @@ Public Class MyPrintWriterTests
 
     <Fact>
     Public Sub WriterPlacesTextImagesLinesAndPages()
-        Sesion()
-        Dim d = Carpeta(), img = System.IO.Path.Combine(d, "rojo.png"), f = System.IO.Path.Combine(d, "w.pdf")
+        MyPrintUso.Sesion()
+        Dim d = MyPrintUso.Carpeta(), img = System.IO.Path.Combine(d, "rojo.png"), f = System.IO.Path.Combine(d, "w.pdf")
         Using b As New Bitmap(200, 100)
             Using g = Graphics.FromImage(b) : g.Clear(Color.Red) : End Using
             b.Save(img, Imaging.ImageFormat.Png)
@@ -340,8 +340,8 @@ Public Class MyPrintWriterTests
     ' The template goes under every page of the documents that exist, merged into one new file.
     <Fact>
     Public Sub PlantillaDocsStampsAndMerges()
-        Sesion()
-        Dim d = Carpeta()
+        MyPrintUso.Sesion()
+        Dim d = MyPrintUso.Carpeta()
         Dim a = Vista().ImpViewPDF(System.IO.Path.Combine(d, "a.pdf"))
         Dim b = Vista(70).ImpViewPDF(System.IO.Path.Combine(d, "b.pdf"))
         Dim pl As New zToPdf() : pl.CargaPie(False, "") : pl.InicializarDoc(1, 1, 1, 1)
@@ -386,8 +386,8 @@ Public Class MyPrintMascTests
     ' on this machine there is no viewer, so only the file is checked.
     <Fact>
     Public Sub ImprimirWritesEveryRowOfTheSection()
-        Sesion()
-        Dim d = Carpeta(), antes = Environment.CurrentDirectory
+        MyPrintUso.Sesion()
+        Dim d = MyPrintUso.Carpeta(), antes = Environment.CurrentDirectory
         System.IO.File.WriteAllText(System.IO.Path.Combine(d, "masc.xml"), Mascara)
         Dim m As New zMascXml
         m.CargaXml(System.IO.Path.Combine(d, "masc.xml"))
@@ -411,7 +411,7 @@ Public Class MyPrintMascTests
 
     <Fact>
     Public Sub MaskPathsAreCheckedWhenDataIsGiven()
-        Dim d = Carpeta()
+        Dim d = MyPrintUso.Carpeta()
         System.IO.File.WriteAllText(System.IO.Path.Combine(d, "masc.xml"), Mascara)
         Dim m As New zMascXml
         m.CargaXml(System.IO.Path.Combine(d, "masc.xml"))
@@ -436,7 +436,7 @@ Public Class MyPrintAgPrtTests
     <Fact>
     Public Sub TextGoesIntoAPdfAndPdfsAreJoined()
         Ui.CerrarMensajes()
-        Dim d = Carpeta(), txt = System.IO.Path.Combine(d, "listado.txt")
+        Dim d = MyPrintUso.Carpeta(), txt = System.IO.Path.Combine(d, "listado.txt")
         System.IO.File.WriteAllLines(txt, Enumerable.Range(1, 130).Select(Function(i) "Linea " & i))
         Dim p As New MyPDF
         p.aInsTXTIntoPDF(txt)
