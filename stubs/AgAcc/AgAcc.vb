@@ -13,10 +13,3 @@ Public Class AgMntClave : Inherits Frm : End Class
 Public Class AgAperturaCierre : Inherits Frm : End Class
 Public Class AgMntApProg : Inherits Frm : End Class
 Public Class AggDiario : Inherits Frm : End Class
-
-' A form of the module, named as its class (as the designer names a form).
-Public Class Frm : Inherits Form
-    Public Sub New()
-        Name = Me.GetType().Name
-    End Sub
-End Class

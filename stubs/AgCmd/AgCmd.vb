@@ -64,10 +64,3 @@ Public Class AgSession : Inherits Frm
         End Get
     End Property
 End Class
-
-' A form of the module, named as its class (as the designer names a form).
-Public Class Frm : Inherits Form
-    Public Sub New()
-        Name = Me.GetType().Name
-    End Sub
-End Class

@@ -7,10 +7,3 @@ Public Class AgDocObj
     End Sub
 End Class
 Public Class IETpvFlash : Inherits Frm : End Class
-
-' A form of the module, named as its class (as the designer names a form).
-Public Class Frm : Inherits Form
-    Public Sub New()
-        Name = Me.GetType().Name
-    End Sub
-End Class

@@ -54,10 +54,3 @@ Public Class CnfPerfilesAgUs : Inherits Frm : End Class
 Public Class AgScnOut : Inherits Frm : End Class
 Public Class GruposA : Inherits Frm : End Class
 Public Class LisAgeCitas : Inherits Frm : End Class
-
-' A form of the module, named as its class (as the designer names a form).
-Public Class Frm : Inherits Form
-    Public Sub New()
-        Name = Me.GetType().Name
-    End Sub
-End Class

@@ -19,10 +19,3 @@ End Class
 Public Class SeanTexto : Inherits Frm
     Public _xTipoCons As Byte, _OidSean As Integer
 End Class
-
-' A form of the module, named as its class (as the designer names a form).
-Public Class Frm : Inherits Form
-    Public Sub New()
-        Name = Me.GetType().Name
-    End Sub
-End Class

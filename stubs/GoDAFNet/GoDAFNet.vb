@@ -7,10 +7,3 @@ Public Class ObjGoDaf
     End Sub
 End Class
 Public Class SearchF4 : Inherits Frm : End Class
-
-' A form of the module, named as its class (as the designer names a form).
-Public Class Frm : Inherits Form
-    Public Sub New()
-        Name = Me.GetType().Name
-    End Sub
-End Class

@@ -52,10 +52,3 @@ Public Class RelPrevCueFam : Inherits Frm
 End Class
 Public Class CopiaPrevCueFam : Inherits Frm : End Class
 Public Class UpdEspecialVnd : Inherits Frm : End Class
-
-' A form of the module, named as its class (as the designer names a form).
-Public Class Frm : Inherits Form
-    Public Sub New()
-        Name = Me.GetType().Name
-    End Sub
-End Class

@@ -14,10 +14,3 @@ Public Class DireccionesCorreo : Inherits Frm
     Public N_Par, xOidPar, xoid_usuario As Long
     Public xNomFile As String = "", xEsMail As Boolean
 End Class
-
-' A form of the module, named as its class (as the designer names a form).
-Public Class Frm : Inherits Form
-    Public Sub New()
-        Name = Me.GetType().Name
-    End Sub
-End Class
