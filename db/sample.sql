@@ -66,7 +66,7 @@ INSERT INTO emp2.svlicu (oid_licu, oid_cue, oid_cue_cplus, oid_limp) VALUES
   (536, 614, 614, 206), (541, 611, 611, 211), (542, 612, 612, 212), (543, 611, 611, 213), (544, 612, 612, 214),
   (545, 611, 611, 215), (546, 612, 612, 216), (551, 615, 615, 221);
 
-INSERT INTO emp1.svalmacen (oid_almacen, cod_almacen, almacen) VALUES (901, 'ALM01', 'Almacen central');
+INSERT INTO emp1.svalmacen (oid_almacen, cod_almacen, almacen) VALUES (901, 'ALM01', 'Almacen central'), (902, 'ALM02', 'Almacen secundario');
 INSERT INTO emp2.svalmacen (oid_almacen, cod_almacen, almacen) VALUES (911, 'ALM01', 'Almacen central');
 INSERT INTO emp1.svart (oid_art, cod_art, descripcion_art, oid_imp_cli, oid_imp_pro, precio) VALUES
   (801, 'ART001', 'Articulo general', 101, 111, 10), (802, 'ART002', 'Articulo reducido', 102, 112, 5);

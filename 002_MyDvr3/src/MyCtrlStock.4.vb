@@ -29,7 +29,7 @@ Partial Public Class MyCtrlStock
         xSTSQL = xSTSQL & " tipo_doc         CHAR(1) NOT NULL DEFAULT ' ',"
         xSTSQL = xSTSQL & " fecha_doc        DATETIME NOT NULL DEFAULT '1900-01-01 00:00:00',"
         xSTSQL = xSTSQL & " piezas           double(16,8) NOT NULL DEFAULT '0',"
-        xSTSQL = xSTSQL & " cantidad         double(16,8) NOT NULL DEFAULT '0') TYPE = HEAP"
+        xSTSQL = xSTSQL & " cantidad         double(16,8) NOT NULL DEFAULT '0') ENGINE=MEMORY"
         oCone.ESql(xSTSQL)
 
         xSTSQL = "CREATE /*temporary*/ table " & oCone.aDB.Mantener & "tmpldocdesv"
@@ -41,7 +41,7 @@ Partial Public Class MyCtrlStock
         xSTSQL = xSTSQL & " fecha_doc        DATETIME NOT NULL DEFAULT '1900-01-01 00:00:00',"
         xSTSQL = xSTSQL & " piezas           double(16,8) NOT NULL DEFAULT '0',"
         xSTSQL = xSTSQL & " cantidad         double(16,8) NOT NULL DEFAULT '0',"
-        xSTSQL = xSTSQL & " nivel            INT(11) NOT NULL  DEFAULT '0') TYPE = HEAP"
+        xSTSQL = xSTSQL & " nivel            INT(11) NOT NULL  DEFAULT '0') ENGINE=MEMORY"
         oCone.ESql(xSTSQL)
 
         xSTSQL = "CREATE /*temporary*/ table " & oCone.aDB.Mantener & "tmpldocdesvniv"
@@ -53,7 +53,7 @@ Partial Public Class MyCtrlStock
         xSTSQL = xSTSQL & " fecha_doc        DATETIME NOT NULL DEFAULT '1900-01-01 00:00:00',"
         xSTSQL = xSTSQL & " piezas           double(16,8) NOT NULL DEFAULT '0',"
         xSTSQL = xSTSQL & " cantidad         double(16,8) NOT NULL DEFAULT '0',"
-        xSTSQL = xSTSQL & " nivel            INT(11) NOT NULL  DEFAULT '0') TYPE = HEAP"
+        xSTSQL = xSTSQL & " nivel            INT(11) NOT NULL  DEFAULT '0') ENGINE=MEMORY"
         oCone.ESql(xSTSQL)
 
         'y la tabla de referencias
@@ -63,7 +63,7 @@ Partial Public Class MyCtrlStock
         xSTSQL = xSTSQL & " oid_doc_ref      INT(11) NOT NULL DEFAULT '0',"
         xSTSQL = xSTSQL & " oid_ldoc_ref     INT(11) NOT NULL DEFAULT '0',"
         xSTSQL = xSTSQL & " oid_doc_refusion INT(11) NOT NULL DEFAULT '0',"
-        xSTSQL = xSTSQL & " nivel            INT(11) NOT NULL  DEFAULT '0') TYPE = HEAP"
+        xSTSQL = xSTSQL & " nivel            INT(11) NOT NULL  DEFAULT '0') ENGINE=MEMORY"
         oCone.ESql(xSTSQL)
 
 
@@ -73,7 +73,7 @@ Partial Public Class MyCtrlStock
         xSTSQL = xSTSQL & " oid_ldoc         INT(11) NOT NULL DEFAULT '0',"
         xSTSQL = xSTSQL & " oid_doc_ref      INT(11) NOT NULL DEFAULT '0',"
         xSTSQL = xSTSQL & " oid_ldoc_ref     INT(11) NOT NULL DEFAULT '0',"
-        xSTSQL = xSTSQL & " oid_doc_refusion INT(11) NOT NULL DEFAULT '0') TYPE = HEAP"
+        xSTSQL = xSTSQL & " oid_doc_refusion INT(11) NOT NULL DEFAULT '0') ENGINE=MEMORY"
         oCone.ESql(xSTSQL)
 
         ' Everything below reads tmpldoc, which is created empty above, so its rows have to come
@@ -136,7 +136,7 @@ Partial Public Class MyCtrlStock
         xSTSQL = xSTSQL & "oid_doc          INT(11)      NOT NULL DEFAULT '0', "
         xSTSQL = xSTSQL & "oid_ldoc         INT(11)      NOT NULL DEFAULT '0', "
         xSTSQL = xSTSQL & "piezas           double(16,8) NOT NULL DEFAULT '0', "
-        xSTSQL = xSTSQL & "cantidad         double(16,8) NOT NULL DEFAULT '0') TYPE = HEAP"
+        xSTSQL = xSTSQL & "cantidad         double(16,8) NOT NULL DEFAULT '0') ENGINE=MEMORY"
         oCone.ESql(xSTSQL)
         xSTSQL = "INSERT INTO " & oCone.aDB.Mantener & "tmpcantidad "
         xSTSQL = xSTSQL & "(oid_doc,oid_ldoc,cantidad,piezas) "
@@ -160,7 +160,7 @@ Partial Public Class MyCtrlStock
         xSTSQL = xSTSQL & " tipo_doc            CHAR(1) NOT NULL DEFAULT ' ',"
         xSTSQL = xSTSQL & " fecha_doc           DATETIME NOT NULL DEFAULT '1900-01-01 00:00:00',"
         xSTSQL = xSTSQL & " piezas              double(16,8) NOT NULL DEFAULT '0',"
-        xSTSQL = xSTSQL & " cantidad            double(16,8) NOT NULL DEFAULT '0') TYPE = HEAP"
+        xSTSQL = xSTSQL & " cantidad            double(16,8) NOT NULL DEFAULT '0') ENGINE=MEMORY"
         oCone.ESql(xSTSQL)
         oCone.ESql("INSERT INTO " & oCone.aDB.Mantener & "tmpldoc2 SELECT * FROM " & oCone.aDB.Mantener & "tmpldoc ORDER BY oid_ldoc_origen")
         oCone.ESql("UPDATE mantener.tmpldoc2 SET oid_ldoc_origen=-(rand()*1000) WHERE oid_ldoc_origen='-1'")
@@ -173,7 +173,7 @@ Partial Public Class MyCtrlStock
         xSTSQL = xSTSQL & " (oid_doc INT(11) NOT NULL DEFAULT '0',"
         xSTSQL = xSTSQL & " oid_ldoc INT(11) NOT NULL DEFAULT '0',"
         xSTSQL = xSTSQL & " piezas   double(16,8) NOT NULL DEFAULT '0',"
-        xSTSQL = xSTSQL & " cantidad double(16,8) NOT NULL DEFAULT '0')  TYPE = HEAP"
+        xSTSQL = xSTSQL & " cantidad double(16,8) NOT NULL DEFAULT '0')  ENGINE=MEMORY"
         oCone.ESql(xSTSQL)
 
         xSTSQL = "INSERT INTO " & oCone.aDB.Mantener & "tmpcantidad_tmp "
@@ -248,7 +248,7 @@ Partial Public Class MyCtrlStock
         xTablaLDoc = New DataTable
 
         For xItem = 0 To 1
-            If xItem = 0 Then xDBCanal = xDBProyecto Else xDBCanal = oCone.aDB.Canal
+            If xItem = 0 Then xDBCanal = xDBProyecto Else xDBCanal = Me.xDBCanal
 
             'Primero buscammos los datos del documento
             xSTSQL = "SELECT svdoc.*, svldoc.*, svart.*, svconcefac.*, svformafac.* "
@@ -265,7 +265,7 @@ Partial Public Class MyCtrlStock
 
             xTablaLDoc = oCone.LDT(xSTSQL)
 
-            If Not xTablaLDoc Is Nothing Then
+            If Not xTablaLDoc Is Nothing AndAlso xTablaLDoc.Rows.Count > 0 Then
                 For Each xRegLDoc In xTablaLDoc.Rows
                     ' Only movement (M) and entry (A) documents add stock entries. Lines of any
                     ' other tipo_doc are skipped.
@@ -276,12 +276,12 @@ Partial Public Class MyCtrlStock
                             'Almacen origen
                             CtrlStockAgregaArtDoc(xRegLDoc.Item("oid_doc"), "M-", xRegLDoc.Item("fecha_mov").ToString, xRegLDoc.Item("oid_art"),
                                                                 xRegLDoc.Item("oid_formafac"), xRegLDoc.Item("oid_concefac"), xRegLDoc.Item("oid_alm_origen"),
-                                                                -(xRegLDoc.Item("cant_presenta") * xRegLDoc.Item("cantidad")), xRegLDoc.Item("precio"), 0, 0)
+                                                                (xRegLDoc.Item("cant_presenta") * xRegLDoc.Item("cantidad")), xRegLDoc.Item("precio"), 0, 0)
 
                             'Almacen destino
                             CtrlStockAgregaArtDoc(xRegLDoc.Item("oid_doc"), "M+", xRegLDoc.Item("fecha_mov").ToString, xRegLDoc.Item("oid_art"),
                                                                 xRegLDoc.Item("oid_formafac"), xRegLDoc.Item("oid_concefac"), xRegLDoc.Item("oid_alm_destino"),
-                                                                -(xRegLDoc.Item("cant_presenta") * xRegLDoc.Item("cantidad")), 0, 0, 0)
+                                                                (xRegLDoc.Item("cant_presenta") * xRegLDoc.Item("cantidad")), 0, 0, 0)
 
                         ' The quantity is units per presentation times the line quantity. For
                         ' example, cant_presenta 12 and cantidad 3 give 36.
@@ -293,8 +293,8 @@ Partial Public Class MyCtrlStock
 
                     End Select
                 Next
-                ' Any non-Nothing result ends the search, even one with no rows. The channel
-                ' database is read only when the project query returns Nothing.
+                ' A document found in the project database ends the search; otherwise the channel
+                ' database is read.
                 Exit For
             End If
         Next

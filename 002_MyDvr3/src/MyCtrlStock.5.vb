@@ -125,7 +125,7 @@ Partial Public Class MyCtrlStock
         xSTSQL = xSTSQL & xTblArtDoc & ".oid_formafac  = hsffcfstock.oid_formafac AND "
         xSTSQL = xSTSQL & xTblArtDoc & ".oid_concefac  = hsffcfstock.oid_concefac AND "
         xSTSQL = xSTSQL & xTblArtDoc & ".oid_almacen   = hsffcfstock.oid_almacen AND "
-        xSTSQL = xSTSQL & xTblArtDoc & ".oid_doc       = " & documentos
+        xSTSQL = xSTSQL & xTblArtDoc & ".oid_doc       IN (" & documentos & ")"
         oCone.ESql(xSTSQL)
 
         ' CrearTmpArt is False because the article table was filled above.
@@ -156,7 +156,7 @@ Partial Public Class MyCtrlStock
             pUpdateStock.Show()
 
             LanzarEventoInicio(1, 1, "Iniciando control de stock")
-            GenerarDatosStockTemp("2999-12-31 23:59:59", FechaIni)
+            GenerarDatosStockTemp(FechaIni, "2999-12-31 23:59:59")
             ProcesarArticulosTemp(FechaDoc, True, tGStock)
             BorrarTemporalDatosDocStock()
 

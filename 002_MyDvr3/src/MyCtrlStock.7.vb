@@ -111,7 +111,7 @@ Partial Public Class MyCtrlStock
                   " AND " & xTblArtDoc & ".oid_concefac=tmpultimareg.oid_concefac " &
                   " AND " & xTblArtDoc & ".oid_formafac=tmpultimareg.oid_formafac " &
                   " AND " & xTblArtDoc & ".oid_almacen =tmpultimareg.oid_almacen " &
-                  " GROUP BY " & xTblArtDoc & ".fecha_doc," & xTblArtDoc & ".oid_art," & xTblArtDoc & ".oid_formafac," & xTblArtDoc & ".oid_concefac," & xTblTraza & ".oid_almacen "
+                  " GROUP BY " & xTblArtDoc & ".fecha_doc," & xTblArtDoc & ".oid_art," & xTblArtDoc & ".oid_formafac," & xTblArtDoc & ".oid_concefac," & xTblArtDoc & ".oid_almacen "
                 dtaa = oCone.LDT(xSTSQL)
                 If Not dtaa Is Nothing Then
                     For i = 0 To dtaa.Rows.Count - 1
@@ -120,7 +120,7 @@ Partial Public Class MyCtrlStock
 
                             dttaa = oCone.LDT("SELECT * FROM " & xDBProyecto & ".svart WHERE oid_art = " & dtaa.Rows(i)("oid_art"))
                             dttaaa = oCone.LDT("SELECT * FROM " & xDBProyecto & ".svalmacen WHERE oid_almacen = " & dtaa.Rows(i)("oid_almacen"))
-                            dttAx = oCone.LDT("SELECT * FROM DraritecComun.svconcefac WHERE oid_concefac = " & dtaa.Rows(i)("oid_concefac"))
+                            dttAx = oCone.LDT("SELECT * FROM " & oCone.aDB.DraritecComun & "svconcefac WHERE oid_concefac = " & dtaa.Rows(i)("oid_concefac"))
                             Msg = Msg & "Artículo: " & dttaaa.Rows(0).Item("cod_almacen").ToString & " "
                             If oCone.aMyDAF.oModulos.ArtCom Then
                                 Msg = Msg & dttAx.Rows(0).Item("codigo").ToString & " "
@@ -180,8 +180,8 @@ Partial Public Class MyCtrlStock
 
                         dtt = oCone.LDT("SELECT * FROM " & xDBProyecto & ".svart WHERE oid_art = " & dt.Rows(i).Item("oid_art"))
                         dta = oCone.LDT("SELECT * FROM " & xDBProyecto & ".svalmacen WHERE oid_almacen = " & dt.Rows(i).Item("oid_almacen"))
-                        dttA = oCone.LDT("SELECT * FROM DraritecComun.svformafac WHERE oid_formafac = " & dt.Rows(i).Item("oid_formafac"))
-                        dttAx = oCone.LDT("SELECT * FROM DraritecComun.svconcefac WHERE oid_concefac = " & dt.Rows(i).Item("oid_concefac"))
+                        dttA = oCone.LDT("SELECT * FROM " & oCone.aDB.DraritecComun & "svformafac WHERE oid_formafac = " & dt.Rows(i).Item("oid_formafac"))
+                        dttAx = oCone.LDT("SELECT * FROM " & oCone.aDB.DraritecComun & "svconcefac WHERE oid_concefac = " & dt.Rows(i).Item("oid_concefac"))
                         ' Skipped when Carga_Alma_Multi_Cli is set and Carga_Alma_Multi_Pro equals
                         ' this warehouse.
                         If Not oCone.cnx.aDatosSession.Carga_Alma_Multi_Cli _
