@@ -38,16 +38,27 @@ Public Class ActualizaStock
 
 
     ''' <summary>
-    ''' Shows the form modally and blocks until the FinControlStock handler disposes it. Fecha is
-    ''' not read here.
+    ''' Shows the form modally and blocks until the recalculation started by Shown has run. Fecha
+    ''' is the date the stock is worked out to (FechaDoc).
     ''' </summary>
     Friend Sub RecalcularStockMod(ByVal Fecha As String)
+        FechaDoc = Fecha
         Me.ShowDialog()
     End Sub
 
 
+    ''' <summary>
+    ''' Opened modally (RecalcularStockMod), the window runs the recalculation of oStock's selected
+    ''' articles itself (the steps of MyCtrlStock.CalcularExistencias) up to FechaDoc, saving when
+    ''' Procesar is set, and closes. Shown without a dialog, the caller drives it through the events.
+    ''' </summary>
     Private Sub ActualizaStock_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
-
+        If Not (Me.Modal And bCalcularStock) Then Return
+        oStock_IniciaControlStock(Nothing)
+        oStock.GenerarDatosStockTemp(cFechaIni, "2999-12-31 23:59:59")
+        oStock.ProcesarArticulosTemp(FechaDoc, bProcesar, ls)
+        oStock.BorrarTemporalDatosDocStock()
+        Me.Close()
     End Sub
 
     ''' <summary>

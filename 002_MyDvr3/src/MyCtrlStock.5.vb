@@ -138,7 +138,7 @@ Partial Public Class MyCtrlStock
         Dim tGStock As tGStock
         If CrearTmpArt Then
             CrearTablaArticulosSeleccionados()
-            oCone.ESql("INSERT INTO " & xTblArticulos & " SELECT DISTINCT oid_art,oid_formafac,oid_concefac,oid_almacen FROM " & xDBProyecto & ".varffcf WHERE oid_doc=" & lOid)
+            oCone.ESql("INSERT INTO " & xTblArticulos & " (oid_art,oid_formafac,oid_concefac,oid_almacen) SELECT DISTINCT oid_art,oid_formafac,oid_concefac,oid_almacen FROM " & xDBProyecto & ".varffcf WHERE oid_doc=" & lOid)
         End If
 
         IndexarTablaArticulosSeleccionados()

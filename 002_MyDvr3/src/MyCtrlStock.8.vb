@@ -102,9 +102,27 @@ Partial Public Class MyCtrlStock
 
     End Function
 
+    ''' <summary>
+    ''' Stock control of the documents this instance holds (CtrlStockIniciar, CtrlStockAgregaArtDoc):
+    ''' msn gets CtrlStockValidar's message and, when it is empty, the movements are posted with
+    ''' CtrlStockGuardarStock. True when posted (or when there is nothing to control).
+    ''' </summary>
     Public Function Control(ByRef d As MyDoc, ByRef msn As String) As Boolean
 
         Dim cnf As Boolean
+        Dim documentos As New List(Of String)
+        Dim dt As DataTable = oCone.LDT("SELECT DISTINCT oid_doc FROM " & xTblArtDoc)
+        If dt IsNot Nothing Then
+            For Each r As DataRow In dt.Rows
+                documentos.Add(r("oid_doc").ToString)
+            Next
+        End If
+        msn = ""
+        If documentos.Count = 0 Then Return True
+        msn = CtrlStockValidar(String.Join(",", documentos))
+        cnf = (msn = "")
+        If cnf Then CtrlStockGuardarStock(String.Join(",", documentos))
+        Return cnf
 
     End Function
 

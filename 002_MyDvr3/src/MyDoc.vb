@@ -244,15 +244,15 @@ Public Class MyDoc
             Case MyEnums.FindTipoContador.columna_numero
                 columnaafind = "col_tabla"
             Case MyEnums.FindTipoContador.permite_intracom
-                columnaafind = cVt.ToBool("permite_intracom")
+                columnaafind = "permite_intracom"
             Case MyEnums.FindTipoContador.permite_contrap
-                columnaafind = cVt.ToBool("permite_contra")
+                columnaafind = "permite_contra"
             Case MyEnums.FindTipoContador.permite_secanal
-                columnaafind = cVt.ToBool("permite_analitica")
+                columnaafind = "permite_analitica"
             Case MyEnums.FindTipoContador.permite_canal
-                columnaafind = cVt.ToBool("permite_canal")
+                columnaafind = "permite_canal"
             Case MyEnums.FindTipoContador.permite_serie_doc
-                columnaafind = cVt.ToBool("permite_serie_doc")
+                columnaafind = "permite_serie_doc"
             Case MyEnums.FindTipoContador.tipo
                 columnaafind = "tipo"
             Case MyEnums.FindTipoContador.letra_doc
@@ -350,8 +350,8 @@ Public Class MyDoc
                         ' Example: 100 remitted plus 40 not remitted returns 140.
                         porrem = dataconta.Rows(0).Item(0) + oSponerc.Rows(0).Item(0)
                         Return porrem
-                    ElseIf Not oSponerc Is Nothing AndAlso oSponerc.Rows.Count > 0 Then
-                        Return oSponerc.Rows(0).Item(0)
+                    Else
+                        Return dataconta.Rows(0).Item(0)
                     End If
                 Else
                     If Not oSponerc Is Nothing AndAlso oSponerc.Rows.Count > 0 Then
@@ -422,7 +422,9 @@ Public Class MyDoc
     Protected Function PedirNroGenerico(ByVal oid_contador As Integer, ByVal xCanal As MyEnums.CanalDoc, ByVal Tabla As String, ByVal Campo As String, Optional ByVal Reserva As Boolean = False, Optional ByVal xEmpr As String = "") As Integer
 
         ' The counter's "numero" column gives the first number the counter may hand out.
-        Dim intOkNum As Integer = FindConta(oid_contador, MyEnums.FindContador.numinicio, xCanal, xEmpr)     'Chequeo si es el primer numero (contador = todos los numeros)
+        Dim numInicio As Object = FindConta(oid_contador, MyEnums.FindContador.numinicio, xCanal, xEmpr)     'Chequeo si es el primer numero (contador = todos los numeros)
+        ' An unknown counter gives "" (no start number): -1, which the check below refuses.
+        Dim intOkNum As Integer = If(IsNumeric(numInicio), CInt(numInicio), -1)
         Dim datorecepcion As Integer = intOkNum
 
         'declaracion de variables
@@ -483,10 +485,10 @@ Public Class MyDoc
 
 
         Catch ex As Exception
-
+            If TypeOf ex Is ExcepcionDoc Then Throw
         Finally
-            ' False stops ReservaNro from locking again. A negative start number is returned
-            ' unchanged and never reserved, because the throw at 389 is swallowed.
+            ' False stops ReservaNro from locking again. A negative start number is never reserved;
+            ' its ExcepcionDoc goes on to the caller after the unlock.
             If Reserva = True And datorecepcion > -1 Then ReservaNro(datorecepcion, oid_contador, xCanal, xEmpr, False)
             ocone.ESql("UNLOCK TABLES")
         End Try
