@@ -76,7 +76,7 @@ Public Class ActualizaStock
     Private Sub oStock_FinControlStock(ByVal e As MyCtrlStock.evCtrlStock) Handles oStock.FinControlStock
         Prog.Visible = False
         Info.Visible = False
-        ' Disposing the form also closes it, which ends the ShowDialog call in RecalcularStockMod.
+        ' Disposing the form also closes it.
         Me.Dispose()
     End Sub
 
