@@ -15,4 +15,10 @@ Public Module Db
         Return oCone
     End Function
 
+    ' The first value of a query's first row; Nothing when it has no rows.
+    Public Function Valor(ByVal c As MyDVR, ByVal sql As String) As Object
+        Dim dt = c.LDT(sql)
+        Return If(dt.Rows.Count = 0, Nothing, dt.Rows(0)(0))
+    End Function
+
 End Module

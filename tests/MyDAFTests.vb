@@ -57,11 +57,6 @@ Public Module MyDAFHost
         Return c
     End Function
 
-    Public Function Valor(ByVal c As MyDVR, ByVal sql As String) As Object
-        Dim dt = c.LDT(sql)
-        Return If(dt.Rows.Count = 0, Nothing, dt.Rows(0)(0))
-    End Function
-
     Public Function Abierta(ByVal pNombre As String) As Form
         Return Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType.FullName = pNombre)
     End Function

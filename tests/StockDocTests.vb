@@ -25,10 +25,6 @@ Friend Module StockDocDb
                (oid + 100) & ", " & oid & ", " & art & ", 1, 1, " & alm & ", " & cant & ", " & precio & ", " & (cant * precio) & ")")
     End Sub
 
-    Function Valor(c As MyDVR, sql As String) As Object
-        Return c.LDT(sql).Rows(0)(0)
-    End Function
-
     Function Stock(c As MyDVR, art As Integer, alm As Integer) As String
         Dim dt As DataTable = c.LDT("SELECT stock, precio_m_coste FROM emp1.hsffcfstock WHERE oid_art=" & art & " AND oid_almacen=" & alm)
         If dt.Rows.Count = 0 Then Return "-"
@@ -267,7 +263,10 @@ Public Class StockDocTrazaTests
 
     <Fact>
     Public Sub TheTraceHoldsTheRunningTotalsOfEachMovement()
-        Dim c = StockDocDb.Abrir()
+        Dim c = StockDocDb.Abrir(), antes = Environment.CurrentDirectory
+        ' The trace writes marker files at c:\ (a Windows path): here "c:/" under the current folder.
+        Environment.CurrentDirectory = System.IO.Path.GetTempPath()
+        System.IO.Directory.CreateDirectory("c:")
         Try
             c.ESql("CREATE TABLE mantener.stockdocsel (oid_art INT, oid_formafac INT, oid_concefac INT, oid_almacen INT)")
             c.ESql("INSERT INTO mantener.stockdocsel VALUES (801, 1, 1, 901)")
@@ -277,6 +276,7 @@ Public Class StockDocTrazaTests
             Assert.Equal({"#0@0", "R10@5", "A7@5"}, dt.Rows.Cast(Of DataRow).Select(Function(r) r(0) & r(1) & "@" & r(2)))
             c.ESql("DROP TABLE " & t)
         Finally
+            Environment.CurrentDirectory = antes
             c.ESql("DROP TABLE IF EXISTS mantener.stockdocsel")
             StockDocDb.Restaurar(c)
         End Try

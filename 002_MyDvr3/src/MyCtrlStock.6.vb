@@ -240,6 +240,10 @@ Partial Public Class MyCtrlStock
     ' Partir del stock vigente de cada uno de los artículos en la tabla de stock
     Function ObtenerTrazabilidad(ByVal tblart As String, ByVal dateini As String, ByVal datefin As String, ByVal oidempresa As Integer) As String
 
+        File.Delete("c:\uno")
+        File.Create("c:\uno")
+
+
         Dim dt As DataTable
         Dim C_Trz As MyCtrlStock
         Dim oidl As String
@@ -247,6 +251,9 @@ Partial Public Class MyCtrlStock
         ' A UUID in the name gives every call its own result table.
         oidl = "mantener._traza" + oCone.AsignarUUID()
         dt = oCone.LDT("select * from " + tblart)
+
+        File.Delete("c:\oidempresa")
+        File.Create("c:\oidempresa")
 
         C_Trz._oidempresa = oidempresa
         ' 1º Crear tablas Temporales
