@@ -25,6 +25,10 @@ INSERT INTO dticomun.svconcefac (oid_concefac, codigo, concefac) VALUES (1, 'NOR
 INSERT INTO dticomun.svtipocon (oid_tipocon, cod_tipocon, tipo_contador, tabla, col_tabla, tipo, tipo_doc) VALUES
   (21, 'REC', 'Recepciones', 'svdoc', 'num_doc', 'R', 'R'), (22, 'ALB', 'Albaranes', 'svdoc', 'num_doc', 'A', 'A');
 INSERT INTO dticomun.svestadosdoc (oid_estado, estado) VALUES (1, 'Pendiente'), (2, 'Cerrado');
+-- Directory of person 900 (e-mail and mobile lists, MyToOficce): one clean row, one with nothing usable, one mobile only.
+INSERT INTO dticomun.svtdir (oid_tdir, tipo_direccion) VALUES (901, 'Principal'), (902, 'Trabajo');
+INSERT INTO dticomun.svdire (oid_dire, oid_persona, oid_tdir, movil, e_mail) VALUES
+  (901, 900, 901, '600123456', 'Ana ana@example.com'), (902, 900, 902, '', 'sin correo'), (903, 900, 902, '34 611222333', '');
 
 INSERT INTO usuarios.svempr (oid_empr, cod_empr, razon_social, cif, log) VALUES
   (1, '001', 'Empresa Demo Uno S.L.', 'B00000001', 30), (2, '002', 'Empresa Demo Dos S.A.', 'A00000002', 30);

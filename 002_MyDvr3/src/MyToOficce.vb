@@ -113,12 +113,10 @@ Public Class MyToOficce
             For xr As Integer = 0 To xTablaCtasGdS.Rows.Count
                 If xr >= xTablaCtasGdS.Rows.Count Then Exit For
                 xDatoLimp = LimpiarMobilesmal(xTablaCtasGdS.Rows(xr).Item("Mbls"))
-                If xr Then
-                    If xDatoLimp.Trim <> "" Then
-                        xTablaCtasGdS.Rows(xr).Item("Mbls") = xDatoLimp.Trim
-                    Else
-                        xTablaCtasGdS.Rows(xr).Delete()
-                    End If
+                If xDatoLimp.Trim <> "" Then
+                    xTablaCtasGdS.Rows(xr).Item("Mbls") = xDatoLimp.Trim
+                Else
+                    xTablaCtasGdS.Rows(xr).Delete()
                 End If
             Next
             ' AcceptChanges drops the rows marked Deleted, so the caller only receives kept rows.
@@ -177,10 +175,9 @@ Public Class MyToOficce
 
             Dim oMailItem As Object
             Dim xAdjunto As Object
-            Dim mType As Type = System.Type.GetTypeFromProgID("Outlook.Application")
             ' Creates a new Outlook instance and overwrites oOutlook, whatever aGetNewObjOutlook
             ' assigned.
-            oOutlook = System.Activator.CreateInstance(mType)
+            oOutlook = CreateObject("Outlook.Application")
 
             System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
@@ -460,7 +457,7 @@ Public Class MyToOficce
     End Sub
 
     ''' <summary>
-    ''' Outlook and Excel are only checked for a registered ProgID, without starting them.
+    ''' Outlook and Excel are checked by creating their automation object from its ProgID.
     ''' OpenOffice/LibreOffice is actually exercised by opening hidden Writer and Calc documents.
     ''' </summary>
     Private Sub aTestExitSoft()
@@ -469,7 +466,7 @@ Public Class MyToOficce
 
         Dim xTipoOut As System.Type = Nothing
         Try
-            xTipoOut = System.Type.GetTypeFromProgID("OutLook.Application")
+            xTipoOut = CreateObject("OutLook.Application").GetType
             If xTipoOut Is Nothing Then
                 xExisteOutlook = False
                 xDatosSessionOut = ""
@@ -483,7 +480,7 @@ Public Class MyToOficce
         xExisteExcel = False
         Try
             Dim aExc As Type = Nothing
-            aExc = Type.GetTypeFromProgID("Excel.Application")
+            aExc = CreateObject("Excel.Application").GetType
             If aExc IsNot Nothing Then
                 xExisteExcel = True
             Else
@@ -499,14 +496,14 @@ Public Class MyToOficce
         xSM = Nothing
         xDesk = Nothing
         Try
-            Dim sm As System.Type = System.Type.GetTypeFromProgID("com.sun.star.ServiceManager")
+            Dim sm As Object = CreateObject("com.sun.star.ServiceManager")
             If sm Is Nothing Then
                 xExisteCalc = False
                 xExisteWiter = False
             Else
                 ' xSM must be set before the CreaPOO call below, since CreaPOO returns Nothing
                 ' while xSM is Nothing.
-                xSM = System.Activator.CreateInstance(sm)
+                xSM = sm
                 xDesk = xSM.createInstance("com.sun.star.frame.Desktop")
                 If xDesk Is Nothing Then
                     xExisteCalc = False
@@ -549,9 +546,8 @@ Public Class MyToOficce
         If xExisteOutlook Then
             Dim rOutlook As New MyOutlookAg(Me.aCone)
 
-            Dim mType As Type = System.Type.GetTypeFromProgID("OutLook.Application")
             Try
-                rOutlook.oOutlook = System.Activator.CreateInstance(mType)
+                rOutlook.oOutlook = CreateObject("OutLook.Application")
                 oOutlook = rOutlook
             Catch ex As Exception
                 oOutlook = Nothing
@@ -609,8 +605,7 @@ Public Class MyToOficce
         Dim xColX As String = ""
         Dim xColN As String = ""
 
-        Dim aType As Type = System.Type.GetTypeFromProgID("Excel.Application")
-        oApp = System.Activator.CreateInstance(aType)
+        oApp = CreateObject("Excel.Application")
         aBook = Nothing
         Try
 
