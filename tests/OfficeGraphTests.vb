@@ -11,16 +11,23 @@ Public Class OfficeGraphOfficeTests
         Return oCone
     End Function
 
+    ' A grid bound to a table, as the program fills its grids; the middle column hidden, one cell coloured.
     Private Shared Function Rejilla() As DataGridView
-        Dim g As New DataGridView With {.AllowUserToAddRows = False}
-        g.Columns.Add("cod", "Código")
-        g.Columns.Add("oculta", "Oculta")
-        g.Columns.Add("imp", "Importe")
-        g.Columns(0).ValueType = GetType(String)
+        Dim dt As New DataTable
+        dt.Columns.Add("cod", GetType(String))
+        dt.Columns.Add("oculta", GetType(String))
+        dt.Columns.Add("imp", GetType(Decimal))
+        dt.Rows.Add("A-1", "x", 12.5D)
+        dt.Rows.Add("B-2", "y", 3D)
+        Dim g As New DataGridView With {.AllowUserToAddRows = False, .BindingContext = New BindingContext, .DataSource = dt}
+        g.Columns(0).HeaderText = "Código" : g.Columns(2).HeaderText = "Importe"
         g.Columns(1).Visible = False
-        g.Columns(2).ValueType = GetType(Decimal)
-        g.Rows.Add("A-1", "x", 12.5D)
-        g.Rows.Add("B-2", "y", 3D)
+        ' Mono's cells report Object as their ValueType; .NET reports the column's, as set here.
+        For Each r As DataGridViewRow In g.Rows
+            For Each c As DataGridViewCell In r.Cells
+                c.ValueType = g.Columns(c.ColumnIndex).ValueType
+            Next
+        Next
         g.Rows(1).Cells(2).Style.BackColor = Color.FromArgb(255, 10, 20, 30)
         Return g
     End Function
@@ -129,6 +136,98 @@ Public Class OfficeGraphOfficeTests
     Public Sub LimpiarMobilesmalPrefixesNineDigitsAndDropsOtherLengths()
         Dim oTools As New MyToOficce.ClToolMyToOffice(Nothing)
         Assert.Equal("34600123456;34611222333;34699000111", oTools.LimpiarMobilesmal("600123456;34 611222333;12345;Luis 699000111;6001234567"))
+    End Sub
+
+End Class
+
+' MyGraph's drawn skins, MyGrafBin's images by name (res\GBagusMDI.bgb: blank16/24/32), MyGrafTrnf's resizing.
+Public Class OfficeGraphDrawingTests
+
+    Private ReadOnly g As New MyGraph
+
+    Private Shared Function Argb(b As Bitmap, x As Integer, y As Integer) As Integer
+        Return b.GetPixel(x, y).ToArgb
+    End Function
+
+    <Fact>
+    Public Sub PlainAndGradientFillsRunFromTheSecondColourToTheFirst()
+        Dim b = g.RecColorLiso(4, 3, Color.Green)
+        Assert.Equal(New Size(4, 3), b.Size)
+        Assert.Equal(Color.Green.ToArgb, Argb(b, 3, 2))
+        b = g.RecColorDeg(10, 20, Color.Red, Color.Blue, True)
+        Assert.True(b.GetPixel(5, 0).B > 200 And b.GetPixel(5, 19).R > 200)
+        b = g.RecDeg(New Size(20, 10), Color.Red, Color.Blue, False)
+        Assert.True(b.GetPixel(0, 5).B > 200 And b.GetPixel(19, 5).R > 200)
+        b = g.RecColorDegBor(100, 40, Color.White, Color.White, True, 3, 2, Color.Black, Color.Black, True)
+        Assert.Equal({Color.Black.ToArgb, Color.Black.ToArgb, Color.White.ToArgb}, {Argb(b, 1, 20), Argb(b, 50, 1), Argb(b, 50, 20)})
+    End Sub
+
+    <Fact>
+    Public Sub ButtonsHaveABorderAFillAndRoundedCorners()
+        Dim b = g.Bse(New Size(100, 40), Color.Black, Color.White, Color.White, 3)
+        Assert.Equal({Color.Black.ToArgb, Color.White.ToArgb, 0}, {Argb(b, 50, 2), Argb(b, 50, 20), Argb(b, 0, 0)})
+        b = g.BseRnd(New Size(100, 40), 2, Color.Black, Color.White, Color.White, 3, Color.Gray, New Padding(2))
+        Assert.Equal(New Size(100, 40), b.Size)
+        Assert.Equal({Color.White.ToArgb, 0}, {Argb(b, 50, 20), Argb(b, 0, 0)})
+        b = g.BTColorDeg(100, 40, Color.Black, Color.White, Color.White)
+        Assert.Equal({Color.Black.ToArgb, Color.White.ToArgb, 0}, {Argb(b, 50, 4), Argb(b, 50, 20), Argb(b, 0, 0)})
+        b = g.BTColorDeg(100, 40, Color.Black, Color.White, Color.White, True, 2, 3, True)
+        Dim p = b.GetPixel(97, 37)
+        Assert.True(p.A > 0 And p.R > 200 And p.R = p.B)
+    End Sub
+
+    <Fact>
+    Public Sub ScaleHeaderAndTextArePaintedOntoTheBitmap()
+        Dim b = g.GetScale(0, 40, New Size(120, 200), Color.Black, Color.Blue, True, 8, True)
+        Assert.Equal({Color.Black.ToArgb, Color.Black.ToArgb, 0, Color.Gainsboro.ToArgb}, {Argb(b, 50, 0), Argb(b, 50, 40), Argb(b, 50, 30), Argb(b, 110, 20)})
+        b = g.CabBU(New Size(200, 60), Color.Navy, Color.White, Color.LightBlue, True, "Lunes", "01/02/2026")
+        Assert.Equal(New Size(200, 60), b.Size)
+        Assert.Contains(Enumerable.Range(60, 80), Function(x) Argb(b, x, 10) = Color.Navy.ToArgb)
+        b = g.RecColorLiso(50, 20, Color.White)
+        g.PaintTxtRec(b, "MMMM", New Font("Arial", 12), Color.Black, New RectangleF(0, 0, 50, 20), Color.Black, StringAlignment.Center, StringAlignment.Center)
+        Assert.Contains(Enumerable.Range(0, 50), Function(x) b.GetPixel(x, 10).R < 128)
+        g.PaintHoverPic(b, g.RecColorLiso(5, 5, Color.Red), New Point(10, 5), 20, 10)
+        Assert.Equal({Color.Red.ToArgb, Color.White.ToArgb}, {Argb(b, 20, 10), Argb(b, 40, 18)})
+    End Sub
+
+    <Fact>
+    Public Sub MyGrafBinServesTheArchiveImagesByName()
+        Dim oBin As MyGrafBin = Db.Abrir().oGDesk
+        Assert.Equal(3L, oBin.aNroImgs)
+        Assert.Equal(New Size(24, 24), oBin.aGetBitMap("Blank24").Size)
+        Assert.Equal(New Size(1, 1), oBin.aGetBitMap("ninguna").Size)
+        Assert.Equal(New Size(40, 10), oBin.aGetBitMapSize("blank16", New Size(40, 10)).Size)
+        Assert.Equal(New Size(32, 32), oBin.aGetImage("BLANK32").Size)
+        Assert.Equal(New Size(8, 8), oBin.aGetImageSize("blank32", New Size(8, 8)).Size)
+        Assert.Equal(New Size(32, 32), oBin.aGetIcon("blank32").Size)
+        Assert.Equal(New Size(16, 16), oBin.aGetIconSize("blank32", New Size(16, 16)).Size)
+        Dim il As New ImageList
+        oBin.aGetImageList(il, New Size(20, 20))
+        Assert.Equal({"blank16", "blank24", "blank32"}, il.Images.Keys.Cast(Of String).OrderBy(Function(k) k))
+        Assert.Equal(New Size(20, 20), il.Images(0).Size)
+    End Sub
+
+    <Fact>
+    Public Sub ClSptRebuildsTheBuilderTablesAndGivesTheFocusBack()
+        Dim oCone = Db.Abrir()
+        Dim f As New Form
+        Dim t As New TextBox
+        f.Controls.Add(t)
+        f.Show()
+        oCone.ESql("DROP TABLE builders.dicsys")
+        Call New MyGrafBin.ClSpt().CtrlSpt(t, False)
+        Assert.Equal(1, oCone.LDT("SHOW TABLES FROM builders LIKE 'dicsys'").Rows.Count)
+        Assert.True(t.Focused)
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub MyGrafTrnfStretchesOrFitsIntoTheFrame()
+        Dim t As New MyGrafTrnf
+        Assert.Equal(New Size(30, 20), t.aChnSixeImg(g.RecColorLiso(100, 60, Color.Red), New Size(30, 20)).Size)
+        ' 100x60 shrinks by 5 a side to 50x10, centred in the 50x50 frame on its colour.
+        Dim b = t.aChnPropImg(g.RecColorLiso(100, 60, Color.Red), New Size(50, 50), Color.Blue)
+        Assert.Equal({Color.Blue.ToArgb, Color.Red.ToArgb, Color.Red.ToArgb, Color.Blue.ToArgb}, {Argb(b, 25, 19), Argb(b, 25, 20), Argb(b, 0, 29), Argb(b, 25, 30)})
     End Sub
 
 End Class

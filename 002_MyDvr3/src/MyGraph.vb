@@ -120,6 +120,7 @@ Public Class MyGraph
         ' it also draws an hour number and a half-way tick in each band.
         Dim xBmp As Bitmap = Nothing
         xBmp = New Bitmap(xSize.Width, xSize.Height)
+        xBmp.MakeTransparent()
         Dim g As Graphics = Graphics.FromImage(xBmp)
         Dim xPtoScale As New Point(0, 0)
         Dim xPtoScaleTo As New Point(0, 0)
@@ -132,7 +133,6 @@ Public Class MyGraph
         Dim sbShdTB As New SolidBrush(Color.Gainsboro)
 
         Try
-            xBmp.MakeTransparent()
             g.SmoothingMode = Drawing.Drawing2D.SmoothingMode.HighQuality
             g.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAliasGridFit
             xPtoScale.X = 0
@@ -183,6 +183,7 @@ Public Class MyGraph
         ' Builds a header with xTxt centred in the upper half and xTxtDate in the lower half, over
         ' a rounded gradient button.
         Dim xBmp As Bitmap = New Bitmap(xSize.Width, xSize.Height)
+        xBmp.MakeTransparent()
         Dim g As Graphics = Graphics.FromImage(xBmp)
         Dim xFont As Font = Nothing
 
@@ -194,7 +195,6 @@ Public Class MyGraph
         xStFormat.Trimming = StringTrimming.EllipsisWord
         xFont = New Font("Arial", 11, FontStyle.Bold)
 
-        xBmp.MakeTransparent()
         g.SmoothingMode = Drawing.Drawing2D.SmoothingMode.HighQuality
         g.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAliasGridFit
         ' The button is built at 2x width and 3x height with no margin, pen 4 and no shadow, and
