@@ -342,9 +342,7 @@ Public Class MyDvrSessionTests
     <Fact>
     Public Sub ConnectedUsersAreListedAndDeadConnectionsDropped()
         Dim o As MyDVR = AbrirSes(2, 1)
-        ' oAgUsDev's constructor loads the GoAgente plug-in; RecordUserConect itself only needs the connection.
-        Dim us = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(MyDAF.oAgUsDev)), MyDAF.oAgUsDev)
-        GetType(MyDAF.oAgUsDev).GetField("oCnx", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(us, o)
+        Dim us As New MyDAF.oAgUsDev(o)
         us.RecordUserConect()
         Dim fila As DataRow = o.LDT("SELECT * FROM agente.sysconeagus WHERE idConeUser = " & o.aGetIdConextion()).Rows(0)
         Assert.Equal({"1", "2", "0", Environment.MachineName}, {fila("OidUser").ToString, fila("Oid_empr").ToString, fila("TipoCone").ToString, fila("PC")})
