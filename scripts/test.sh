@@ -2,7 +2,7 @@
 # Installs, starts the local MariaDB, builds both parts and runs the tests under Xvfb.
 set -euo pipefail
 cd "$(dirname "$0")/.."
-export MONO_IOMAP=all LANG=C.UTF-8 LC_ALL=C.UTF-8
+export MONO_IOMAP=all LANG=C.UTF-8 LC_ALL=C.UTF-8 PATH="$PWD/stubs/Viewers:$PATH"
 bash scripts/install.sh
 bash db/mariadb.sh start
 trap 'bash scripts/servers.sh stop; bash db/mariadb.sh stop' EXIT

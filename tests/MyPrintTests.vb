@@ -176,7 +176,7 @@ Public Class MyPrintExportTests
         det.addSimbolRow(zView.tSimbol.sImprimir)
         v.addView(det)
         Dim f = System.IO.Path.Combine(d, "ventas.txt")
-        Assert.Equal(f, v.ImpViewLanzar(zView.tArchivo.TXT, f, System.IO.Path.Combine(d, "cols.xml"), "/bin/true"))
+        Assert.Equal(f, v.ImpViewLanzar(zView.tArchivo.TXT, f, System.IO.Path.Combine(d, "cols.xml")))
         Dim l = System.IO.File.ReadAllText(f).Replace(vbCr, "").Split(vbLf)
         ' Columns the template lacks first, then the template's in its order, titles, widths and decimals.
         Assert.Equal(" Nombre         Euros Cod   ", l(5))
