@@ -2,7 +2,8 @@
 # Installs, starts the local MariaDB, builds both parts and runs the tests under Xvfb.
 set -euo pipefail
 cd "$(dirname "$0")/.."
-export MONO_IOMAP=all LANG=C.UTF-8 LC_ALL=C.UTF-8 PATH="$PWD/stubs/Viewers:$PATH"
+# A large nursery: the collector doesn't run between two calls, so a file left open is still open.
+export MONO_GC_PARAMS=nursery-size=64m MONO_IOMAP=all LANG=C.UTF-8 LC_ALL=C.UTF-8 PATH="$PWD/stubs/Viewers:$PATH"
 bash scripts/install.sh
 bash db/mariadb.sh start
 trap 'bash scripts/servers.sh stop; bash db/mariadb.sh stop' EXIT

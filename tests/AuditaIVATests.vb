@@ -108,6 +108,18 @@ Public Class AuditaIVAInicioTests
         End Try
     End Sub
 
+    ' "Salir" and the window's close box both close the form's connection.
+    <Fact>
+    Public Sub BothWaysOutCloseTheConnection()
+        For Each salir As Boolean In {True, False}
+            Dim f = Formulario()
+            Dim c = CType(f.GetType().GetField("oCone", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f), MyDVR)
+            Assert.True(c.aIsConected())
+            If salir Then Clic(f, "cmdSalir_Click") Else f.Close()
+            Assert.False(c.aIsConected())
+        Next
+    End Sub
+
 End Class
 
 Public Class AuditaIVARepercutidoTests
@@ -247,9 +259,10 @@ Public Class AuditaIVAEmpresaTests
             Assert.Equal("102 104 111 114", Leer("SELECT oid_imp_cli, oid_imp_cli_exp, oid_imp_pro, oid_imp_pro_exp FROM usuarios.svcoem WHERE oid_empr = 1"))
             Assert.Equal("tipoivacli 101|tipoivapro 112", Leer("SELECT opcion, valor FROM usuarios.syscnfempresa WHERE oid_empr = 1 AND opcion LIKE 'tipoiva%' ORDER BY opcion"))
 
-            ' Company 2 has no shipping VAT (no aplicaiva row): only svcoem changes.
+            ' Company 2 has no shipping VAT (no aplicaiva row): only svcoem changes. The tab shows its
+            ' taxes as soon as it is picked.
             Cbo(f, "cboEmpImp").SelectedIndex = 1
-            Pestana(f, 1)
+            Assert.Equal("IVA Repercutido General 18%", Cbo(f, "cboIVARepercutidoEmp").Text)
             Elegir(f, "cboIVASoportadoEmp", "IVA Soportado Reducido 8%")
             Clic(f, "btnCambioEmp_Click")
             Assert.Equal("101 112", Leer("SELECT oid_imp_cli, oid_imp_pro FROM usuarios.svcoem WHERE oid_empr = 2"))
@@ -324,6 +337,33 @@ Public Class AuditaIVARetencionTests
         Finally
             f.Close()
             Limpiar(inicio)
+        End Try
+    End Sub
+
+    ' An account left from the previous company, or typed, is no picked account: nothing is written.
+    <Fact>
+    Public Sub WithoutAPickedAccountNothingIsLinked()
+        Dim inicio As Long = Marca()
+        Dim f = Formulario()
+        Try
+            Pestana(f, 3)
+            Elegir(f, "cboCuentaRetencion", "4751100")
+            Cbo(f, "cboEmpImp").SelectedIndex = 1
+            Txt(f, "txtCodRetencion").Text = "IRPF15"
+            Txt(f, "txtDesRetencion").Text = "Retencion IRPF 15%"
+            Txt(f, "txtPorcentajeRetencion").Text = "15"
+            For Each texto As String In {Nothing, "999999999"}
+                If texto IsNot Nothing Then Cbo(f, "cboCuentaRetencion").Text = texto
+                Textos.Clear()
+                Clic(f, "cmdGeneraRet_Click")
+                Assert.Contains(Textos, Function(m) m.Contains("Introduzca na cuenta para asignar a la retencion."))
+                Assert.Equal("615", Leer("SELECT oid_cue FROM emp2.svlicu WHERE oid_limp = 221"))
+            Next
+            Assert.Equal("", Impuestos(540, inicio, 2))
+        Finally
+            f.Close()
+            Limpiar(inicio)
+            Ejecutar("INSERT IGNORE INTO emp2.svlicu (oid_licu, oid_cue, oid_cue_cplus, oid_limp) VALUES (551, 615, 615, 221)")
         End Try
     End Sub
 

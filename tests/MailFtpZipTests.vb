@@ -63,7 +63,7 @@ Public Class MailFtpZipEmail
                                    xPlantilla:=oidPlan.ToString)
         Assert.NotEqual("", oid)
         Assert.Equal(3, Filas(oid).Rows.Count)
-        Assert.Equal("0", oCone.LDT("SELECT estado_mail FROM emp1.svdoc WHERE oid_doc = 880001").Rows(0)(0).ToString)
+        Assert.Equal("0", oCone.LDT("SELECT * FROM emp1.svdoc WHERE oid_doc = 880001").Rows(0)("estado_mail").ToString)
 
         Assert.Equal("", m.EnviarMail(oid))
 
@@ -149,6 +149,8 @@ Public Class MailFtpZipEmail
         Dim log = File.ReadAllText(Directory.GetFiles(carpetaLog, "EnvioMailing*.log").Except(antes).Single())
         Assert.Contains("OK       " & bueno, log) : Assert.Contains("ERROR    " & malo, log)
         Assert.Contains("TOTAL MAILS ENVIADOS: 1", log) : Assert.Contains("DOCUMENTOS NO ENVIADOS: A-4", log)
+        ' Each document is linked to its own mail; the one whose mail never left is not marked as sent.
+        Assert.Equal(bueno & " 1|0 -1", String.Join("|", oCone.LDT("SELECT oid_mail, estado_mail FROM emp1.svdoc WHERE oid_doc IN (880003, 880004) ORDER BY oid_doc").Rows.Cast(Of DataRow).Select(Function(r) r(0) & " " & r(1))))
         Assert.Equal(0, oCone.LDT("SHOW TABLES FROM emp1 LIKE 'tmpmailing'").Rows.Count)
     End Sub
 

@@ -382,19 +382,26 @@ Public Class MyDAFModuleTests
 
     <Fact>
     Public Sub ArticlesTraceAndPdaTransfersWorkOnTheTablesGiven()
-        Dim c = MyDAFHost.Abrir()
+        Dim c = MyDAFHost.Abrir(), antes = Environment.CurrentDirectory
         c.ESql("CREATE TABLE mantener._art_tst SELECT oid_art, oid_formafac, oid_concefac, oid_almacen FROM emp1.hsffcfstock")
+        ' The trace writes marker files at c:\ (a Windows path): here "c:/" under the current folder.
+        Environment.CurrentDirectory = IO.Path.GetTempPath()
+        IO.Directory.CreateDirectory("c:")
         Dim t As String = Nothing
         Try
-            t = c.aMyDAF.oArticulos.ObtenerTrazabilidadArticulos("mantener._art_tst", "2024-01-01", "2024-01-31", 1)
-            Dim dt = c.LDT("SELECT oid_art, fecha_fin FROM " & t)
-            Assert.Equal(801, CInt(dt.Rows(0)("oid_art")))
-            Assert.Equal("2024-01-31", dt.Rows(0)("fecha_fin"))
+            For Each lotes As Boolean In {False, True}
+                t = If(lotes, c.aMyDAF.oArticulos.ObtenerTrazabilidadLotesArticulos("mantener._art_tst", "2024-01-01 00:00:00", "2024-01-31 00:00:00", 1),
+                              c.aMyDAF.oArticulos.ObtenerTrazabilidadArticulos("mantener._art_tst", "2024-01-01 00:00:00", "2024-01-31 00:00:00", 1))
+                Dim dt = c.LDT("SELECT oid_art, tipo_doc, stock_afecha, precio_m_coste FROM " & t & " ORDER BY fecha")
+                Assert.Equal({"801#0@0", "801R10@5", "801A7@5"}, dt.Rows.Cast(Of DataRow).Select(Function(r) r(0) & r(1) & r(2) & "@" & r(3)))
+                c.ESql("DROP TABLE " & t)
+            Next
             c.aMyDAF.oPDA.aDownloadFilesFTP("3,4", "1", "/tmp/pda", "mantener._ftp_tst", "PRE")
             c.aMyDAF.oPDA.aBackupCarpetaFTP("1", "mantener._ftp_tst", "PRE")
             Dim f = c.LDT("SELECT operacion, vendedores, carpeta FROM mantener._ftp_tst")
             Assert.Equal({"download|3,4|/tmp/pda", "backup||"}, f.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
         Finally
+            Environment.CurrentDirectory = antes
             c.ESql("DROP TABLE IF EXISTS mantener._art_tst") : c.ESql("DROP TABLE IF EXISTS mantener._ftp_tst")
             If t IsNot Nothing Then c.ESql("DROP TABLE IF EXISTS " & t)
         End Try

@@ -149,6 +149,27 @@ Public Class MyPrintExportTests
         Assert.Equal({"", "2", "Dos", "20.512"}, l(7))
     End Sub
 
+    ' Masked columns: a date and a number take their masks, the titles stay as they are.
+    <Fact>
+    Public Sub XlsFormatsMaskedValuesAndKeepsTheirTitles()
+        Dim vp As New zProp.zVista
+        vp._XLS.MostrarCol = True
+        Dim v As New zView(vp, Nothing, "v2")
+        v.Col().Add("fec", "Fecha", New zProp.zCel With {._Formato = "dd/MM/yyyy"})
+        v.Col().Add("imp", "Importe", New zProp.zCel With {._Formato = "0.00"})
+        v.addSimbolCol(zView.tSimbol.sImprimir)
+        v.addSimbolCol(zView.tSimbol.sSaltoLinea)
+        Dim dt As New DataTable
+        dt.Columns.Add("fec", GetType(Date)) : dt.Columns.Add("imp", GetType(Double))
+        dt.Rows.Add(#3/5/2024#, 12.5)
+        v.PrintDT(dt)
+        Dim f = System.IO.Path.Combine(MyPrintUso.Carpeta(), "fechas.xls")
+        Assert.Equal(f, v.ImpViewXLS(f))
+        Dim l = System.IO.File.ReadAllLines(f)
+        Assert.Contains(vbTab & "Fecha" & vbTab & "Importe", l)
+        Assert.Contains(vbTab & "05/03/2024" & vbTab & "12.50", l)
+    End Sub
+
     <Fact>
     Public Sub XmlWritesTitleFiltersAndRowElements()
         Dim f = System.IO.Path.Combine(MyPrintUso.Carpeta(), "ventas.xml")
@@ -425,6 +446,7 @@ Public Class MyPrintMascTests
         Assert.Equal("Nota", m.aFijo("fac.lin.d_fijo")._Txt)
         Assert.Equal(0.2, m.aRect("fac.lin.c_marco")._Grosor)
         Assert.Throws(Of Exception)(Sub() m.aVista("fac.lin"))
+        Assert.Throws(Of Exception)(Sub() m.aDat("fac.lin.c_marco", "x"))
         Assert.Throws(Of Exception)(Sub() m.CargaXml(System.IO.Path.Combine(d, "no-existe.xml")))
     End Sub
 
@@ -447,10 +469,15 @@ Public Class MyPrintAgPrtTests
         Assert.DoesNotContain("listado", t(1))
         Assert.EndsWith("Linea 130 3", t(2))
 
-        Dim u As New MyPDFAgTools
-        Dim o = GetType(MyPDFAgTools).GetField("oPDFAGTools", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(u)
-        o._xDocA = p.aNamePDF : o._xDocB = p.aNamePDF : o._PdfResult = System.IO.Path.Combine(d, "union.pdf")
-        u.aAddPdfToPdf()
+        ' The plug-in asks for the two PDFs and the result with the file dialogs.
+        Ui.Pausado = True
+        Dim dialogos = Ui.ElegirArchivos(p.aNamePDF, p.aNamePDF, System.IO.Path.Combine(d, "union.pdf"))
+        Try
+            Call New MyPDFAgTools().aAddPdfToPdf()
+        Finally
+            dialogos.Dispose()
+            Ui.Pausado = False
+        End Try
         Assert.Equal(6, TextoPdf(System.IO.Path.Combine(d, "union.pdf")).Count)
     End Sub
 

@@ -11,23 +11,18 @@ Public Class OfficeGraphOfficeTests
         Return oCone
     End Function
 
-    ' A grid bound to a table, as the program fills its grids; the middle column hidden, one cell coloured.
+    ' A grid bound to a table, as the program fills its grids; the second column hidden, one cell coloured.
     Private Shared Function Rejilla() As DataGridView
         Dim dt As New DataTable
         dt.Columns.Add("cod", GetType(String))
         dt.Columns.Add("oculta", GetType(String))
         dt.Columns.Add("imp", GetType(Decimal))
-        dt.Rows.Add("A-1", "x", 12.5D)
-        dt.Rows.Add("B-2", "y", 3D)
+        dt.Columns.Add("fec", GetType(Date))
+        dt.Rows.Add("A-1", "x", 12.5D, #3/5/2024#)
+        dt.Rows.Add("B-2", "y", 3D, #12/31/2024#)
         Dim g As New DataGridView With {.AllowUserToAddRows = False, .BindingContext = New BindingContext, .DataSource = dt}
-        g.Columns(0).HeaderText = "Código" : g.Columns(2).HeaderText = "Importe"
+        g.Columns(0).HeaderText = "Código" : g.Columns(2).HeaderText = "Importe" : g.Columns(3).HeaderText = "Fecha"
         g.Columns(1).Visible = False
-        ' Mono's cells report Object as their ValueType; .NET reports the column's, as set here.
-        For Each r As DataGridViewRow In g.Rows
-            For Each c As DataGridViewCell In r.Cells
-                c.ValueType = g.Columns(c.ColumnIndex).ValueType
-            Next
-        Next
         g.Rows(1).Cells(2).Style.BackColor = Color.FromArgb(255, 10, 20, 30)
         Return g
     End Function
@@ -44,7 +39,7 @@ Public Class OfficeGraphOfficeTests
         Dim oOff = Cone().aToOficce
         Dim aPath = oOff.ExportarGridToExcel(Rejilla(), "", True)
         Assert.EndsWith(".xls", aPath)
-        Assert.Equal({"Código" & vbTab & "Importe", "A-1" & vbTab & "12.5", "B-2" & vbTab & "3"}, IO.File.ReadAllLines(aPath))
+        Assert.Equal({"Código" & vbTab & "Importe" & vbTab & "Fecha", "A-1" & vbTab & "12.5" & vbTab & #3/5/2024#.ToString, "B-2" & vbTab & "3" & vbTab & #12/31/2024#.ToString}, IO.File.ReadAllLines(aPath))
         IO.File.Delete(aPath)
     End Sub
 
@@ -53,7 +48,7 @@ Public Class OfficeGraphOfficeTests
         Dim oOff = Cone().aToOficce
         Dim aPath = oOff.ExportarGridToCalc(Rejilla(), IO.Path.Combine(IO.Path.GetTempPath(), "i9calc"), False)
         Assert.Equal(IO.Path.Combine(IO.Path.GetTempPath(), "i9calc.ods"), aPath)
-        Assert.Equal({"Código" & vbTab & "Importe", "A-1" & vbTab & "12.5", "B-2" & vbTab & "3"}, IO.File.ReadAllLines(aPath))
+        Assert.Equal({"Código" & vbTab & "Importe" & vbTab & "Fecha", "A-1" & vbTab & "12.5" & vbTab & #3/5/2024#.ToString, "B-2" & vbTab & "3" & vbTab & #12/31/2024#.ToString}, IO.File.ReadAllLines(aPath))
         Assert.Null(oOff.xDesk.getCurrentComponent())
         IO.File.Delete(aPath)
     End Sub
@@ -128,7 +123,7 @@ Public Class OfficeGraphOfficeTests
     <Fact>
     Public Sub LimpiarEmailsmalKeepsTheAddressesWithAtAndDot()
         Dim oTools As New MyToOficce.ClToolMyToOffice(Nothing)
-        Assert.Equal("ana@example.com;luis@x.es", oTools.LimpiarEmailsmal(" Ana ana@example.com ;sin-arroba.es; ;luis@x.es;nadie@localhost"))
+        Assert.Equal("ana@example.com;luis@x.es", oTools.LimpiarEmailsmal(" Ana Pérez ana@example.com ;sin-arroba.es; ;luis@x.es;nadie@localhost"))
         Assert.Equal("", oTools.LimpiarEmailsmal(""))
     End Sub
 

@@ -257,6 +257,34 @@ Public Class StockDocRecalculoTests
         End Try
     End Sub
 
+    ' Receipts of 10 at 5 (1 March) and 10 at 8 (5 March), a delivery of 4 (10 March), in warehouse 902.
+    <Fact>
+    Public Sub TheRecomputationStopsAtItsEndDateWhateverTheCulture()
+        Dim c = StockDocDb.Abrir(), antes = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            c.ESql("INSERT INTO emp1.hsffcfstock (oid_art, oid_formafac, oid_concefac, oid_almacen) VALUES (801, 1, 1, 902)")
+            StockDocDb.Doc(c, "emp1", 1003, "R", "2024-03-01", 801, 902, 10, 5)
+            StockDocDb.Doc(c, "emp1", 1004, "R", "2024-03-05", 801, 902, 10, 8)
+            StockDocDb.Doc(c, "emp1", 1005, "A", "2024-03-10", 801, 902, 4, 0)
+            For Each cultura As String In {"en-US", "es-ES"}
+                Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(cultura)
+                Dim s As New MyCtrlStock(c, 1)
+                s.CtrlStockIniciar(0)
+                s.InsertarArticuloStock(801, 1, 1, 902)
+                s.GenerarDatosStockTemp("", "2999-12-31 23:59:59")
+                For Each fin As String In {"2024-03-07 00:00:00", "2999-12-31 23:59:59"}
+                    Dim ls As New MyCtrlStock.tGStock With {.oid_art = 801, .oid_ff = 1, .oid_cf = 1, .oid_alm = 902}
+                    s.CalcularStock2(ls, fin, False)
+                    Assert.Equal(If(fin.StartsWith("2024"), "20@6.5", "16@6.5"), ls.Stock.Stock.ToString(Globalization.CultureInfo.InvariantCulture) & "@" & ls.Stock.premed.ToString(Globalization.CultureInfo.InvariantCulture))
+                Next
+                s.CtrlStockTerminar()
+            Next
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = antes
+            StockDocDb.Restaurar(c)
+        End Try
+    End Sub
+
 End Class
 
 Public Class StockDocTrazaTests
@@ -270,11 +298,15 @@ Public Class StockDocTrazaTests
         Try
             c.ESql("CREATE TABLE mantener.stockdocsel (oid_art INT, oid_formafac INT, oid_concefac INT, oid_almacen INT)")
             c.ESql("INSERT INTO mantener.stockdocsel VALUES (801, 1, 1, 901)")
-            Dim s As New MyCtrlStock(c, 1)
-            Dim t As String = s.ObtenerTrazabilidad("mantener.stockdocsel", "2024-01-01 00:00:00", "2024-12-31 00:00:00", 1)
-            Dim dt As DataTable = c.LDT("SELECT tipo_doc, stock_afecha, precio_m_coste FROM " & t & " ORDER BY fecha")
-            Assert.Equal({"#0@0", "R10@5", "A7@5"}, dt.Rows.Cast(Of DataRow).Select(Function(r) r(0) & r(1) & "@" & r(2)))
-            c.ESql("DROP TABLE " & t)
+            ' Twice in a row: the marker files of the first trace are closed.
+            For i = 1 To 2
+                Dim s As New MyCtrlStock(c, 1)
+                Dim t As String = s.ObtenerTrazabilidad("mantener.stockdocsel", "2024-01-01 00:00:00", "2024-12-31 00:00:00", 1)
+                Dim dt As DataTable = c.LDT("SELECT tipo_doc, stock_afecha, precio_m_coste FROM " & t & " ORDER BY fecha")
+                Assert.Equal({"#0@0", "R10@5", "A7@5"}, dt.Rows.Cast(Of DataRow).Select(Function(r) r(0) & r(1) & "@" & r(2)))
+                c.ESql("DROP TABLE " & t)
+            Next
+            System.IO.File.Open("c:/uno", System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite, System.IO.FileShare.None).Close()
         Finally
             Environment.CurrentDirectory = antes
             c.ESql("DROP TABLE IF EXISTS mantener.stockdocsel")
@@ -330,6 +362,30 @@ Public Class StockDocNumerosTests
             d.LiberaNro(7, 11, N)
             d.LiberaNro(5, 11, N)
             Assert.Equal(4, d.PedirNro(11, N))
+        Finally
+            StockDocDb.Restaurar(c)
+        End Try
+    End Sub
+
+    ' Two connections asking at once never get the same number.
+    <Fact>
+    Public Sub NumbersReservedFromTwoConnectionsAreAllDifferent()
+        Dim c = StockDocDb.Abrir()
+        Try
+            Dim numeros As New Concurrent.ConcurrentBag(Of Integer)
+            Dim otras = {StockDocDb.Abrir(), StockDocDb.Abrir()}
+            Dim hilos = otras.Select(Function(o) New Threading.Thread(
+                Sub()
+                    Dim d As New MyDoc(o)
+                    For j = 1 To 25
+                        numeros.Add(d.PedirYReservarNro(11, N, "svdoc", "num_doc"))
+                    Next
+                End Sub)).ToList()
+            hilos.ForEach(Sub(h) h.Start())
+            hilos.ForEach(Sub(h) h.Join())
+            Assert.Equal(50, numeros.Distinct().Count())
+            Assert.Equal(50, CInt(Valor(c, "SELECT COUNT(*) FROM emp1.sysnumerodoc WHERE oid_conta = 11")))
+            For Each o In otras : o.CerrarConexion() : Next
         Finally
             StockDocDb.Restaurar(c)
         End Try

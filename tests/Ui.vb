@@ -30,6 +30,31 @@ Public Module Ui
         Next
     End Sub
 
+    ' Answers the next file dialogs (Mono's own: a name box and an Open or Save button) with these paths
+    ' and closes any other dialog, until the timer it answers is disposed.
+    Public Function ElegirArchivos(ParamArray rutas As String()) As Timer
+        Dim pendientes As New Queue(Of String)(rutas)
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                   Dim todos As New List(Of Control)(f.Controls.Cast(Of Control))
+                                   For i = 0 To Integer.MaxValue
+                                       If i >= todos.Count Then Exit For
+                                       todos.AddRange(todos(i).Controls.Cast(Of Control))
+                                   Next
+                                   Dim nombre = todos.OfType(Of ComboBox).FirstOrDefault(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown)
+                                   If f.Modal AndAlso nombre IsNot Nothing AndAlso pendientes.Count > 0 Then
+                                       nombre.Text = pendientes.Dequeue()
+                                       todos.OfType(Of Button).First(Function(b) b.Text = "Open" OrElse b.Text = "Save").PerformClick()
+                                   ElseIf f.Modal Then
+                                       f.Close()
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
     Public Function Llamar(o As Object, nombre As String, ParamArray args As Object()) As Object
         Dim m As MethodInfo = o.GetType().GetMethod(nombre, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
         Return m.Invoke(o, args)

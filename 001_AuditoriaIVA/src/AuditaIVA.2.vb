@@ -33,6 +33,8 @@ Partial Public Class AuditaIVA
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
+            ' The form going away (Salir or the close box) closes its connection.
+            If disposing Then oCone.CerrarConexion()
         Finally
             ' In Finally so the base form is still disposed even if disposing the components
             ' throws.

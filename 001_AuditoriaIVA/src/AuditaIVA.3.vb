@@ -324,6 +324,8 @@ Partial Public Class AuditaIVA
     Private Sub cboEmpImp_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboEmpImp.SelectedIndexChanged
         Call RefrescarDatosGblEmpActual()
         Call CargarCombosCuentas()
+        Call CargarCombosImpuestosEmpresa()
+        Call PintarConfigEmpresaActual()
         Call CargarComboRetenciones()
         Call ConfigurarListaRetenciones()
         Call CargarListaRetenciones()

@@ -420,7 +420,7 @@ Partial Public Class AuditaIVA
             MessageBox.Show("Introduzca un porcentaje de retención.", "Retenciones", MessageBoxButtons.OK, MessageBoxIcon.Information)
             txtPorcentajeRetencion.Focus()
             Exit Sub
-        ElseIf cboCuentaRetencion.Text.Trim = "" Then
+        ElseIf Convert.ToString(cboCuentaRetencion.SelectedItem).Trim = "" Then
             MessageBox.Show("Introduzca na cuenta para asignar a la retencion.", "Retenciones", MessageBoxButtons.OK, MessageBoxIcon.Information)
             cboCuentaRetencion.Focus()
             Exit Sub
@@ -451,9 +451,9 @@ Partial Public Class AuditaIVA
             OIDlimp = oCone.ObtenerOid(1)
             InsertarLineaImpuesto(False, OIDRet, OIDlimp, Convert.ToDouble(txtPorcentajeRetencion.Text))
         End If
-        ' Only the first xLenCuenta characters of the combo's text (the picked item or a typed
-        ' code) are kept, which drops the description shown after the account code.
-        CuentaRetencion = Microsoft.VisualBasic.Left(cboCuentaRetencion.Text.Trim, xLenCuenta)
+        ' Only the first xLenCuenta characters of the selected item are kept, which drops the
+        ' description shown after the account code.
+        CuentaRetencion = Microsoft.VisualBasic.Left(Convert.ToString(cboCuentaRetencion.SelectedItem).Trim, xLenCuenta)
         OIDCuenta = BuscarOIDCuentaRet(CuentaRetencion)
         ' The account is linked whether the withholding was found or created. Repeating the action
         ' for an existing description only relinks it.

@@ -254,9 +254,9 @@ Partial Public Class MyCtrlStock
             ' With 0 no document is skipped. Otherwise that document's movements are left out of
             ' the totals.
             If OmitirDocumento = 0 Or OmitirDocumento <> dr("oid_doc") Then
-                ls.Fecha = dr("fecha").ToString
+                ls.Fecha = cVt.ToDBFyH(dr("fecha")).Replace("'", "")
                 ' Rows come in date order, so the first one past FechaFin ends the scan. This is a
-                ' string comparison.
+                ' string comparison of two "yyyy-MM-dd HH:mm:ss" dates.
                 If FechaFin < ls.Fecha Then Exit For
 
                 ' Each closing dated on or after this movement takes a snapshot of the totals

@@ -241,7 +241,7 @@ Partial Public Class MyCtrlStock
     Function ObtenerTrazabilidad(ByVal tblart As String, ByVal dateini As String, ByVal datefin As String, ByVal oidempresa As Integer) As String
 
         File.Delete("c:\uno")
-        File.Create("c:\uno")
+        File.Create("c:\uno").Close()
 
 
         Dim dt As DataTable
@@ -253,7 +253,7 @@ Partial Public Class MyCtrlStock
         dt = oCone.LDT("select * from " + tblart)
 
         File.Delete("c:\oidempresa")
-        File.Create("c:\oidempresa")
+        File.Create("c:\oidempresa").Close()
 
         C_Trz._oidempresa = oidempresa
         ' 1º Crear tablas Temporales

@@ -41,7 +41,8 @@ Public Class MyDoc
         Try
 
             ' Stale reservations are cleared first so they cannot make a free number look taken.
-            CtrlSysNro(xEmpr)
+            ' With bloqueo False the caller holds the lock, which CtrlSysNro's own would drop.
+            If bloqueo Then CtrlSysNro(xEmpr)
 
             If bloqueo Then ocone.ESql("LOCK TABLES " & lcEmpr & "sysnumerodoc WRITE")
 

@@ -334,7 +334,8 @@ Public Class MyEmail
     End Function
 
     ''' <summary>
-    ''' Two-part msource "tipo,tabla". RegEnvioDoc then updates every document listed in that table.
+    ''' Two-part msource "tipo,tabla". RegEnvioDoc then updates the documents listed in that table for
+    ''' the mail sent.
     ''' </summary>
     Public Function DeterminarOrigenEnvio(ByVal xTipo_doc As String, ByVal xTablaDocs As String) As String
 
@@ -869,11 +870,11 @@ Public Class MyEmail
                     oDvrMail.ESql((xSQL))
                 ElseIf xDatos.Length = 2 Then
                     Dim xTablaMailing As String = xDatos(1)
-                    Dim xdt As DataTable = oDvrMail.LDT("SELECT * FROM " & SqlIdentificador(xTablaMailing))
+                    Dim xdt As DataTable = oDvrMail.LDT("SELECT * FROM " & SqlIdentificador(xTablaMailing) & " WHERE oid_mail = '" & SqlTexto(xDTMensaje.Rows(0).Item("oid_mail").ToString) & "'")
                     Dim xSQL As String
                     If (Not IsNothing(xdt)) AndAlso xdt.Rows.Count > 0 Then
                         For Each xdr As DataRow In xdt.Rows
-                            ' Each listed document is also linked to this oid_mail, in table
+                            ' Each document listed for this oid_mail is linked to it, in table
                             ' emp<oid_empresa>.svdoc.
                             xSQL = "UPDATE " & SqlIdentificador("emp" & xdr("oid_empresa").ToString & ".svdoc") & " SET fecha_mail = '" & xFechaEnvio.ToString("yyyy-MM-dd HH:mm:ss") & "', estado_mail = '" & xEstadoMail & "', oid_mail = '" & SqlTexto(xDTMensaje.Rows(0).Item("oid_mail").ToString) & "' WHERE oid_doc = '" & SqlTexto(xdr("oid_doc").ToString) & "'"
                             oDvrMail.ESql((xSQL))
@@ -904,7 +905,7 @@ Public Class MyEmail
             Select Case xOrigen
                 Case "F"
                     Dim xSQL As String
-                    xSQL = "UPDATE " & SqlIdentificador(xTablaEmisor & "svdoc") & " SET oid_mail = " & xOid_mail_doc & ", fecha_mail = '" & xFechaEnvio & "', estado_mail = '0' WHERE oid_doc = '" & SqlTexto(xOidEmisor) & "'"
+                    xSQL = "UPDATE " & SqlIdentificador(xTablaEmisor & "svdoc") & " SET oid_mail = " & xOid_mail_doc & ", fecha_mail = '" & xFechaEnvio.ToString("yyyy-MM-dd HH:mm:ss") & "', estado_mail = '0' WHERE oid_doc = '" & SqlTexto(xOidEmisor) & "'"
                     oDvrMail.ESql((xSQL))
                 Case Else
             End Select

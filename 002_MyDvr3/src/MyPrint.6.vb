@@ -114,6 +114,9 @@ Partial Public Module MyPrint
         End Sub
 
         Private Sub ImpDato(ByVal xVal As Object, ByRef xRange As Object, ByRef xCelda As zProp.zCel)
+            ' A date takes the mask on the value itself, before the text rules below put an
+            ' apostrophe ahead of it.
+            If TypeOf xVal Is Date And xCelda._Formato <> "" Then xVal = Format(xVal, xCelda._Formato)
             'Estudio del tipo de columna
             If xCelda._XLS.TipoCol = zProp.zCel.tCelXls.Numerico Then
                 'Columna numérica
@@ -155,9 +158,9 @@ Partial Public Module MyPrint
             End If
 
             'Imprimimos el valor en la celda
-            If xCelda._Formato <> "" Then
-                ' Format returns a string, so with a format set the cell always receives text,
-                ' even for numeric columns.
+            If xCelda._Formato <> "" And Not Convert.ToString(xVal).StartsWith("'") Then
+                ' Format returns a string, so with a format set a number cell receives text. A
+                ' text kept as such (a title, or a date already formatted) is left as it is.
                 xRange.Value = Format(xVal, xCelda._Formato).ToString
             Else
                 xRange.Value = xVal

@@ -716,7 +716,7 @@ Partial Public Module MyPrint
                 Try
                     Dim d As eBase = DirectCast(r("obj"), eBase)
                     If Not d.EntradaDatos Then
-                        LanzarExcepcion("EL ESPACIO [" & xEspacio & "] NO ES ENTRADA DE DATOS")
+                        Throw LanzarExcepcion("EL ESPACIO [" & xEspacio & "] NO ES ENTRADA DE DATOS")
                     End If
                     ' Data are tagged with the current flow number, and fdf starts a new one.
                     d._dats.Add(dat, xNumFlujo)

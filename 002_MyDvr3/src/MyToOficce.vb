@@ -42,10 +42,10 @@ Public Class MyToOficce
             mailArray = xCtsEMail.Split(";")
             For i = 0 To mailArray.Length - 1
                 xMail = mailArray(i).Trim
-                ' When an entry has a space, only the text from the first space on is kept. This
+                ' When an entry has a space, only the text from the last space on is kept. This
                 ' strips a display name placed before the address.
                 If xMail.IndexOf(" ") > 0 Then
-                    xMail = xMail.Substring((xMail.IndexOf(" "))).Trim
+                    xMail = xMail.Substring((xMail.LastIndexOf(" "))).Trim
                 End If
                 xMail = xMail.Replace(" ", "")
                 If xMail.IndexOf("@") < 0 Then xMail = ""
@@ -816,8 +816,10 @@ Public Class MyToOficce
                         JustifyCellCalc(cName, xDGv(xc, f).Style.Alignment)
 
                         If xDGv(xc, f).Value IsNot Nothing Then
-                            Select Case xDGv(xc, f).ValueType.Name.ToLower
-                                Case "string", "mysqldatetime"
+                            ' The column's type where it has one (on Mono a cell reports Object). A date
+                            ' goes in as text, as a MySqlDateTime does.
+                            Select Case If(xDGv.Columns(xc).ValueType, xDGv(xc, f).ValueType).Name.ToLower
+                                Case "string", "mysqldatetime", "datetime"
                                     cName.string = xDGv(xc, f).Value.ToString
                                 Case Else
                                     cName.Value = xDGv(xc, f).Value.ToString

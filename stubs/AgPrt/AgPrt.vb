@@ -63,14 +63,18 @@ Public Class clPdfAg
     End Function
 End Class
 
-' Joins two PDFs: the pages of _xDocA, then those of _xDocB, saved as _PdfResult.
+' Joins two PDFs: the pages of _xDocA, then those of _xDocB, saved as _PdfResult. A path not given is
+' asked of the user with the standard open and save dialogs; Cancel joins nothing.
 Public Class clPDFAgTools
     Public _PdfResult As String = ""
     Public _xDocA As String = ""
     Public _xDocB As String = ""
 
     Public Sub aUnionDocsPDF()
-        If _xDocA = "" OrElse _xDocB = "" OrElse _PdfResult = "" Then Throw New ArgumentException("Faltan los documentos PDF a unir o el de salida")
+        If _xDocA = "" Then _xDocA = Elegir(New System.Windows.Forms.OpenFileDialog With {.Title = "Primer documento PDF"})
+        If _xDocA <> "" AndAlso _xDocB = "" Then _xDocB = Elegir(New System.Windows.Forms.OpenFileDialog With {.Title = "Segundo documento PDF"})
+        If _xDocB <> "" AndAlso _PdfResult = "" Then _PdfResult = Elegir(New System.Windows.Forms.SaveFileDialog With {.Title = "Documento PDF unido"})
+        If _xDocA = "" OrElse _xDocB = "" OrElse _PdfResult = "" Then Return
         Dim oDoc As New PdfDocument
         For Each aPath In {_xDocA, _xDocB}
             Dim oSrc As PdfDocument = PdfReader.Open(aPath, PdfDocumentOpenMode.Import)
@@ -80,4 +84,9 @@ Public Class clPDFAgTools
         Next
         oDoc.Save(_PdfResult)
     End Sub
+
+    Private Function Elegir(ByVal oDlg As System.Windows.Forms.FileDialog) As String
+        oDlg.Filter = "Documentos PDF (*.pdf)|*.pdf"
+        Return If(oDlg.ShowDialog() = System.Windows.Forms.DialogResult.OK, oDlg.FileName, "")
+    End Function
 End Class

@@ -7,14 +7,12 @@ Public Class ToArt
     End Sub
 End Class
 
-' Traceability: answers the name of a new table holding the rows of the articles table given,
-' each with the period asked for.
+' Traceability: hands the work on to the library's MyCtrlStock.ObtenerTrazabilidad, which answers
+' the name of a new table holding the trace with its running totals.
 Public Class ControlStock
     Public xOidDoc As Long
     Public Function ObtenerTrazabilidad(ByVal tblart As String, ByVal dateini As String, ByVal datefin As String, ByVal oidempresa As Integer) As String
-        Dim t = "mantener._trz" & ToArt.oCnx.AsignarUUID()
-        Exec(ToArt.oCnx, "CREATE TABLE " & t & " SELECT a.*, @p0 AS oid_empr, @p1 AS fecha_ini, @p2 AS fecha_fin FROM " & tblart & " a", oidempresa, dateini, datefin)
-        Return t
+        Return New MyDvr3.MyCtrlStock(ToArt.oCnx, oidempresa).ObtenerTrazabilidad(tblart, dateini, datefin, oidempresa)
     End Function
     Public Function ObtenerTrazabilidadLotes(ByVal tblartlote As String, ByVal dateini As String, ByVal datefin As String, ByVal oidempresa As Integer) As String
         Return ObtenerTrazabilidad(tblartlote, dateini, datefin, oidempresa)
