@@ -275,7 +275,8 @@ Public Class StockDocRecalculoTests
                 For Each fin As String In {"2024-03-07 00:00:00", "2999-12-31 23:59:59"}
                     Dim ls As New MyCtrlStock.tGStock With {.oid_art = 801, .oid_ff = 1, .oid_cf = 1, .oid_alm = 902}
                     s.CalcularStock2(ls, fin, False)
-                    Assert.Equal(If(fin.StartsWith("2024"), "20@6.5", "16@6.5"), ls.Stock.Stock.ToString(Globalization.CultureInfo.InvariantCulture) & "@" & ls.Stock.premed.ToString(Globalization.CultureInfo.InvariantCulture))
+                    Assert.Equal(If(fin.StartsWith("2024"), 20.0, 16.0), ls.Stock.Stock)
+                    Assert.Equal(6.5, ls.Stock.premed)
                 Next
                 s.CtrlStockTerminar()
             Next

@@ -36,17 +36,18 @@ Public Module Ui
         Dim pendientes As New Queue(Of String)(rutas)
         Dim t As New Timer With {.Interval = 50}
         AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList()
                                    Dim todos As New List(Of Control)(f.Controls.Cast(Of Control))
-                                   For i = 0 To Integer.MaxValue
-                                       If i >= todos.Count Then Exit For
+                                   Dim i = 0
+                                   While i < todos.Count
                                        todos.AddRange(todos(i).Controls.Cast(Of Control))
-                                   Next
+                                       i += 1
+                                   End While
                                    Dim nombre = todos.OfType(Of ComboBox).FirstOrDefault(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown)
-                                   If f.Modal AndAlso nombre IsNot Nothing AndAlso pendientes.Count > 0 Then
+                                   If nombre IsNot Nothing AndAlso pendientes.Count > 0 Then
                                        nombre.Text = pendientes.Dequeue()
                                        todos.OfType(Of Button).First(Function(b) b.Text = "Open" OrElse b.Text = "Save").PerformClick()
-                                   ElseIf f.Modal Then
+                                   Else
                                        f.Close()
                                    End If
                                Next
