@@ -114,7 +114,9 @@ Public Class StockDocCtrlTests
             s.CtrlStockIniciar(0)
             s.CtrlStockAgregaArtDoc(5001, "A", "2024-01-18", 801, 1, 1, 901, 1)
             s.CtrlStockAgregaArtDoc(5002, "A", "2024-01-25", 801, 1, 1, 901, 1)
-            Assert.Contains("ANTERIORES A LA ULTIMA REGULARIZACIÓN", s.CtrlStockValidar("5001"))
+            Dim msg As String = s.CtrlStockValidar("5001")
+            Assert.Contains("ANTERIORES A LA ULTIMA REGULARIZACIÓN", msg)
+            Assert.Contains("Artículo: ART001 ", msg)
             Assert.Equal("", s.CtrlStockValidar("5002"))
             s.CtrlStockTerminar()
         Finally
@@ -163,6 +165,14 @@ Public Class StockDocRecalculoTests
         Dim c = StockDocDb.Abrir()
         Try
             c.ESql("UPDATE emp1.hsffcfstock SET stock = 99, precio_m_coste = 1")
+            ' Another connection holds the stock update for half a second.
+            c.ESql("INSERT INTO emp1.sysactualizastock (estado, id_conexion) VALUES ('OCUPADO', 2147480003)")
+            Dim libera = Threading.Tasks.Task.Run(Sub()
+                                                      Threading.Thread.Sleep(500)
+                                                      Dim otra = Db.Abrir()
+                                                      otra.ESql("UPDATE emp1.sysactualizastock SET estado = '' WHERE id_conexion = 2147480003")
+                                                      otra.CerrarConexion()
+                                                  End Sub)
             Dim s As New MyCtrlStock(c, 1)
             Dim eventos As New List(Of String)
             AddHandler s.IniciaControlStock, Sub(e) eventos.Add("inicio")
@@ -179,6 +189,8 @@ Public Class StockDocRecalculoTests
             Assert.Contains("1/1", eventos)
             Assert.Equal("fin 1", eventos.Last())
             Assert.Empty(Application.OpenForms.OfType(Of ActualizaStock))
+            Assert.True(libera.IsCompleted)
+            Assert.Equal(1, c.LDT("SELECT * FROM emp1.sysactualizastock").Rows.Count)
             s.CtrlStockTerminar()
         Finally
             StockDocDb.Restaurar(c)
@@ -257,7 +269,8 @@ Public Class StockDocRecalculoTests
         End Try
     End Sub
 
-    ' Receipts of 10 at 5 (1 March) and 10 at 8 (5 March), a delivery of 4 (10 March), in warehouse 902.
+    ' Receipts of 10 at 5 (1 March) and 10 at 8 less discounts of 2.4 (line) and 1.3 (header) (5 March), a
+    ' delivery of 4 (10 March), in warehouse 902.
     <Fact>
     Public Sub TheRecomputationStopsAtItsEndDateWhateverTheCulture()
         Dim c = StockDocDb.Abrir(), antes = Threading.Thread.CurrentThread.CurrentCulture
@@ -266,6 +279,8 @@ Public Class StockDocRecalculoTests
             StockDocDb.Doc(c, "emp1", 1003, "R", "2024-03-01", 801, 902, 10, 5)
             StockDocDb.Doc(c, "emp1", 1004, "R", "2024-03-05", 801, 902, 10, 8)
             StockDocDb.Doc(c, "emp1", 1005, "A", "2024-03-10", 801, 902, 4, 0)
+            c.ESql("UPDATE emp1.svldoc SET importe_descuento = 2.4, dto_esp_linea = 1.3 WHERE oid_doc = 1004")
+            c.ESql("UPDATE emp1.svdoc SET aplica_dto_cab = 1 WHERE oid_doc = 1004")
             For Each cultura As String In {"en-US", "es-ES"}
                 Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(cultura)
                 Dim s As New MyCtrlStock(c, 1)
@@ -276,7 +291,7 @@ Public Class StockDocRecalculoTests
                     Dim ls As New MyCtrlStock.tGStock With {.oid_art = 801, .oid_ff = 1, .oid_cf = 1, .oid_alm = 902}
                     s.CalcularStock2(ls, fin, False)
                     Assert.Equal(If(fin.StartsWith("2024"), 20.0, 16.0), ls.Stock.Stock)
-                    Assert.Equal(6.5, ls.Stock.premed)
+                    Assert.Equal(6.315, ls.Stock.premed, 6)
                 Next
                 s.CtrlStockTerminar()
             Next

@@ -285,9 +285,8 @@ Partial Public Class MyCtrlStock
                 ls.Mov.ResPro = dr("ResPro")
                 ls.Mov.Precio = dr("Precio")
                 ls.Mov.importe = dr("importe")
-                ' Line and header discounts are summed and rounded to a whole number. For example,
-                ' 2.4 + 1.3 gives 4.
-                ls.Mov.Descuento = Math.Round(dr("importe_descuento") + dr("importe_dto_cab"))
+                ' The discount is the sum of the line discount and the header discount.
+                ls.Mov.Descuento = dr("importe_descuento") + dr("importe_dto_cab")
                 ls.Mov.Portes = dr("importe_portes")
                 ls.Mov.Piezas = dr("piezas")
 

@@ -121,7 +121,7 @@ Partial Public Class MyCtrlStock
                             dttaa = oCone.LDT("SELECT * FROM " & xDBProyecto & ".svart WHERE oid_art = " & dtaa.Rows(i)("oid_art"))
                             dttaaa = oCone.LDT("SELECT * FROM " & xDBProyecto & ".svalmacen WHERE oid_almacen = " & dtaa.Rows(i)("oid_almacen"))
                             dttAx = oCone.LDT("SELECT * FROM " & oCone.aDB.DraritecComun & "svconcefac WHERE oid_concefac = " & dtaa.Rows(i)("oid_concefac"))
-                            Msg = Msg & "Artículo: " & dttaaa.Rows(0).Item("cod_almacen").ToString & " "
+                            Msg = Msg & "Artículo: " & dttaa.Rows(0).Item("cod_art").ToString & " "
                             If oCone.aMyDAF.oModulos.ArtCom Then
                                 Msg = Msg & dttAx.Rows(0).Item("codigo").ToString & " "
                             End If

@@ -429,7 +429,7 @@ Partial Public Class MyCtrlStock
 
             oCone.ESql("LOCK TABLES " & xDBProyecto & ".sysactualizastock WRITE")
             t = oCone.LDT("SELECT * FROM " & xDBProyecto & ".sysactualizastock")
-            If Not t Is Nothing AndAlso t.Rows.Count > 1 Then
+            If Not t Is Nothing AndAlso t.Rows.Count > 0 Then
                 If t.Rows(0)("estado").ToString.ToUpper = "OCUPADO" Then
                     oCone.ESql("UNLOCK TABLES")
                     t = Nothing
