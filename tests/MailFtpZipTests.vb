@@ -60,7 +60,7 @@ Public Class MailFtpZipEmail
         Dim origen = m.DeterminarOrigenEnvio("F", "emp1.", "880001", "17")
         Dim oid = m.RegistrarEmail("auditoria@localhost", "uno@example.com,dos@example.com", asunto, "Texto plano", origen,
                                    xOid_serv:="1", xCC:="tres@example.com", xAdjunto:=oidFich & "," & Path.Combine(d, "nota.txt"),
-                                   xPlantilla:=oidPlan.ToString)
+                                   xPlantilla:=oidPlan.ToString, xBorrarAdjuntos:=True)
         Assert.NotEqual("", oid)
         Assert.Equal(3, Filas(oid).Rows.Count)
         Assert.Equal("0", oCone.LDT("SELECT * FROM emp1.svdoc WHERE oid_doc = 880001").Rows(0)("estado_mail").ToString)
@@ -77,6 +77,9 @@ Public Class MailFtpZipEmail
         Assert.All(Filas(oid).Rows.Cast(Of DataRow), Sub(r) Assert.Equal("1", r("mstatus").ToString))
         Dim doc = oCone.LDT("SELECT oid_mail, estado_mail FROM emp1.svdoc WHERE oid_doc = 880001").Rows(0)
         Assert.Equal(oid, doc("oid_mail").ToString) : Assert.Equal("1", doc("estado_mail").ToString)
+        ' del_attach 1: the stored attachment is deleted, the one on disk is left.
+        Assert.Equal(0, oCone.LDT("SELECT * FROM agente.archivosdb WHERE oid_file = " & oidFich).Rows.Count)
+        Assert.True(File.Exists(Path.Combine(d, "nota.txt")))
     End Sub
 
     <Fact>
@@ -117,7 +120,8 @@ Public Class MailFtpZipEmail
         Dim m As New MyEmail(oCone)
         NuevoDoc(880002)
         Dim oid = m.RegistrarEmail("auditoria@localhost", "uno@example.com", "Sin servidor", "Texto",
-                                   m.DeterminarOrigenEnvio("F", "emp1.", "880002", "18"), xOid_serv:="99")
+                                   m.DeterminarOrigenEnvio("F", "emp1.", "880002", "18"), "2026-03-06 09:15:00", xOid_serv:="99")
+        Assert.Equal(New Date(2026, 3, 6, 9, 15, 0), oCone.LDT("SELECT fecha_mail FROM emp1.svdoc WHERE oid_doc = 880002").Rows(0)(0))
         Assert.NotEqual("", m.EnviarMail(oid))
         Dim r = Filas(oid).Rows(0)
         Assert.Equal("2", r("mstatus").ToString) : Assert.NotEqual("", r("minci").ToString)
@@ -126,6 +130,12 @@ Public Class MailFtpZipEmail
         Assert.Equal(0, Filas(oid).Rows.Count)
         Dim doc = oCone.LDT("SELECT oid_mail, estado_mail, fecha_mail FROM emp1.svdoc WHERE oid_doc = 880002").Rows(0)
         Assert.Equal({"0", "-1", "1980"}, {doc(0).ToString, doc(1).ToString, CDate(doc(2)).Year.ToString})
+        ' A mail without an origin, or a mailing's ("tipo,tabla"), is deleted all the same.
+        For Each origen In {"", m.DeterminarOrigenEnvio("M", "emp1.tmpmailing")}
+            Dim otro = m.RegistrarEmail("auditoria@localhost", "uno@example.com", "Sin enlace", "Texto", origen)
+            m.DelEmail(otro)
+            Assert.Equal(0, Filas(otro).Rows.Count)
+        Next
     End Sub
 
     <Fact>

@@ -518,6 +518,7 @@ Public Class MyDvrCompanyTests
 
         Assert.EndsWith("\Reportes", o.aMyDAF.oFolders.Reportes)
         Assert.EndsWith("\ArchivosDRARITEC\Listados", o.aMyDAF.oFolders.Listados)
+        Assert.EndsWith("\ArchivosDRARITEC\ConfDRARITEC", o.aMyDAF.oFolders.ConfDRARITEC)
     End Sub
 
     <Fact>

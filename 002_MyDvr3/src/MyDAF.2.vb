@@ -556,6 +556,7 @@ Partial Public Class MyDAF
             '
             tui = dd & "\" & "ArchivosDRARITEC" & "\" & "ConfDRARITEC"
             pTemp = tui
+            pConfDRARITEC = tui
             '
             tui = dd & "\" & "Contratos"
             pContratos = tui

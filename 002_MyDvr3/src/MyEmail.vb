@@ -71,8 +71,6 @@ Public Class MyEmail
         xSrc = dt.Rows(0).Item("msource").ToString.Trim
         xOrg = xSrc.Split(",")
         xTipoEmisor = xOrg(0)
-        xTablaEmisor = xOrg(1)
-        xOidEmisor = xOrg(2)
         '
         '   Eliminamos el Email
         '
@@ -81,6 +79,8 @@ Public Class MyEmail
         'Si el código fuente es correcto se borrar el enlace
         '
         If xOrg IsNot Nothing AndAlso xOrg.Length = 4 Then
+            xTablaEmisor = xOrg(1)
+            xOidEmisor = xOrg(2)
             Select Case xTipoEmisor
                 Case "F"
                     ' With table part "emp12." the target becomes emp12.svdoc, delimited by
@@ -301,10 +301,7 @@ Public Class MyEmail
                 End If
             End If
             RegistrarEmail = XNumero.ToString
-            ' RegProgramacionDoc writes the instance field xFechaEnvio, not the xFechaEnvio
-            ' argument of this function. That field holds whatever the last EnviarMail on this
-            ' instance set.
-            RegProgramacionDoc(xorigen, XNumero)
+            RegProgramacionDoc(xorigen, XNumero, xFprevista)
         Catch ex As Exception
             ' Opened without append, so each failure overwrites the previous entry.
             Dim rutalog As String = "C:\ArchivosDRARITEC\ErrorRegistroMail.log"
@@ -844,7 +841,8 @@ Public Class MyEmail
         If Adjuntos IsNot Nothing Then
             Dim xstrOidAdj As String
             For Each xstrOidAdj In Adjuntos
-                oDvrMail.delFile(CLng(xstrOidAdj))
+                ' Only the stored files (numeric ids) are deleted; paths on disk are left alone.
+                If Int32.TryParse(xstrOidAdj, Nothing) Then oDvrMail.delFile(CLng(xstrOidAdj))
             Next
 
         End If
@@ -893,7 +891,7 @@ Public Class MyEmail
     ''' Needs at least four msource parts and only acts for type "F". It marks the document as
     ''' queued (estado_mail 0).
     ''' </summary>
-    Private Sub RegProgramacionDoc(ByVal xTextoOrigen As String, ByVal xOid_mail_doc As String)
+    Private Sub RegProgramacionDoc(ByVal xTextoOrigen As String, ByVal xOid_mail_doc As String, ByVal xFecha As DateTime)
         Dim xDatos As String() = xTextoOrigen.Trim.Split(",")
         If (Not IsNothing(xDatos)) AndAlso (xDatos.Length >= 4) Then
             Dim xOrigen As String
@@ -905,7 +903,7 @@ Public Class MyEmail
             Select Case xOrigen
                 Case "F"
                     Dim xSQL As String
-                    xSQL = "UPDATE " & SqlIdentificador(xTablaEmisor & "svdoc") & " SET oid_mail = " & xOid_mail_doc & ", fecha_mail = '" & xFechaEnvio.ToString("yyyy-MM-dd HH:mm:ss") & "', estado_mail = '0' WHERE oid_doc = '" & SqlTexto(xOidEmisor) & "'"
+                    xSQL = "UPDATE " & SqlIdentificador(xTablaEmisor & "svdoc") & " SET oid_mail = " & xOid_mail_doc & ", fecha_mail = '" & xFecha.ToString("yyyy-MM-dd HH:mm:ss") & "', estado_mail = '0' WHERE oid_doc = '" & SqlTexto(xOidEmisor) & "'"
                     oDvrMail.ESql((xSQL))
                 Case Else
             End Select
