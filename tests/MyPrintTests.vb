@@ -188,21 +188,30 @@ Public Class MyPrintExportTests
         System.IO.File.WriteAllText(System.IO.Path.Combine(d, "cols.xml"),
             "<vistas><templates><template id='corta'><txt><ancho>5</ancho><margenizq>0</margenizq><margender>1</margender></txt></template></templates>" &
             "<vista id='v1'><col id='imp' titulo='Euros' mostrar='true' alin='aDerecha' decimal='d1'><txt><ancho>8</ancho><margenizq>1</margenizq><margender>1</margender></txt></col>" &
-            "<col id='cod' titulo='Cod' mostrar='true'><template id='corta'/></col>" &
-            "<vista id='det'><col id='art' titulo='Art' mostrar='true'><template id='corta'/></col></vista></vista></vistas>")
+            "<col id='cod' mostrar='true'><template id='corta'/></col><vista id='a'/>" &
+            "<vista id='det'><col id='art' titulo='Art' mostrar='true'><template id='corta'/></col>" &
+            "<vista id='sub'><col id='lot' titulo='Lt' mostrar='true'><template id='corta'/></col></vista></vista></vista></vistas>")
         Dim v = Vista()
         Dim det As New zView(Nothing, Nothing, "det")
         det.Col().Add("art", "Articulo")
         det.Cel().Add("art", "Tornillo")
         det.addSimbolRow(zView.tSimbol.sImprimir)
         v.addView(det)
+        ' The layout's "sub" is at level 2 (v1 > det > sub): it shapes the report's sub under det, not one at level 1.
+        For Each padre In {det, v}
+            Dim lotes As New zView(Nothing, Nothing, "sub")
+            lotes.Col().Add("lot", "Lote")
+            lotes.Cel().Add("lot", "L123456789")
+            lotes.addSimbolRow(zView.tSimbol.sImprimir)
+            padre.addView(lotes)
+        Next
         Dim f = System.IO.Path.Combine(d, "ventas.txt")
         Assert.Equal(f, v.ImpViewLanzar(zView.tArchivo.TXT, f, System.IO.Path.Combine(d, "cols.xml")))
         Dim l = System.IO.File.ReadAllText(f).Replace(vbCr, "").Split(vbLf)
-        ' Columns the template lacks first, then the template's in its order, titles, widths and decimals.
-        Assert.Equal(" Nombre         Euros Cod   ", l(5))
+        ' Columns the template lacks first, then the template's in its order, titles (none for cod), widths and decimals.
+        Assert.Equal(" Nombre         Euros       ", l(5))
         Assert.Equal(" Dos             20.5 2     ", l(7))
-        Assert.Equal("Torni ", l(8))
+        Assert.Equal("Torni L1234  L123456789 ", l(8))
     End Sub
 
     ' With Mail the dispatcher writes each format and hands it to the (empty) mail step instead of a viewer.
@@ -249,6 +258,20 @@ Public Class MyPrintLayoutTests
         Assert.Equal("abcd…", v.AlinearTexto("abcdefg", 5, 0, "", True))
         Assert.Equal("3.14 ", v.AlinearTexto(3.14159, 5, 0, "", False, MyEnums.decimales.d2))
         Assert.Equal("003", v.AlinearTexto(3, 3, 0, "000"))
+    End Sub
+
+    ' An image column's header takes the title properties it was added with (here right-aligned, 12 wide).
+    <Fact>
+    Public Sub AnImageColumnHeaderTakesItsTitleProperties()
+        Dim vp As New zProp.zVista
+        vp._TXT.MostrarCol = True
+        Dim v As New zView(vp, Nothing, "v3")
+        Dim pt As New zProp.zCel With {._Aling = zProp.zCel.tAlings.aDerecha}
+        pt._TXT.Ancho = 12
+        v.Col().Add("foto", "logo.png", "Foto", Nothing, pt)
+        v.addSimbolCol(zView.tSimbol.sImprimir)
+        Dim l = System.IO.File.ReadAllText(v.ImpViewTXT(System.IO.Path.Combine(MyPrintUso.Carpeta(), "foto.txt"))).Replace(vbCr, "").Split(vbLf)
+        Assert.Equal("         Foto ", l(0))
     End Sub
 
     ' A hidden column leaves the export, and a nested view prints its rows after the parent's.

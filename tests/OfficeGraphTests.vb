@@ -43,13 +43,28 @@ Public Class OfficeGraphOfficeTests
         IO.File.Delete(aPath)
     End Sub
 
+    ' Opens documents on the stand-in's desktop and keeps the last one, so its cells can be read once closed.
+    Public Class EscritorioQueGuarda
+        Public Desk As Object, Ultimo As Object
+        Public Function loadComponentFromURL(ByVal URL As String, ByVal Marco As String, ByVal Flags As Integer, ByVal Args As Object()) As Object
+            Ultimo = Desk.loadComponentFromURL(URL, Marco, Flags, Args)
+            Return Ultimo
+        End Function
+    End Class
+
     <Fact>
     Public Sub ExportarGridToCalcStoresTheSheetAsOds()
         Dim oOff = Cone().aToOficce
-        Dim aPath = oOff.ExportarGridToCalc(Rejilla(), IO.Path.Combine(IO.Path.GetTempPath(), "i9calc"), False)
+        Dim desk As New EscritorioQueGuarda With {.Desk = oOff.xDesk}
+        oOff.xDesk = desk
+        Dim g = Rejilla()
+        g.Rows(0).Cells(0).Style.Alignment = DataGridViewContentAlignment.BottomRight
+        Dim aPath = oOff.ExportarGridToCalc(g, IO.Path.Combine(IO.Path.GetTempPath(), "i9calc"), False)
         Assert.Equal(IO.Path.Combine(IO.Path.GetTempPath(), "i9calc.ods"), aPath)
         Assert.Equal({"Código" & vbTab & "Importe" & vbTab & "Fecha", "A-1" & vbTab & "12.5" & vbTab & #3/5/2024#.ToString, "B-2" & vbTab & "3" & vbTab & #12/31/2024#.ToString}, IO.File.ReadAllLines(aPath))
-        Assert.Null(oOff.xDesk.getCurrentComponent())
+        Assert.Null(desk.Desk.getCurrentComponent())
+        Dim celda = desk.Ultimo.getSheets().getByIndex(0).getCellByPosition(0, 1)
+        Assert.Equal({3, 3}, {celda.HoriJustify, celda.VertJustify})
         IO.File.Delete(aPath)
     End Sub
 
@@ -220,9 +235,9 @@ Public Class OfficeGraphDrawingTests
     Public Sub MyGrafTrnfStretchesOrFitsIntoTheFrame()
         Dim t As New MyGrafTrnf
         Assert.Equal(New Size(30, 20), t.aChnSixeImg(g.RecColorLiso(100, 60, Color.Red), New Size(30, 20)).Size)
-        ' 100x60 shrinks by 5 a side to 50x10, centred in the 50x50 frame on its colour.
+        ' 100x60 keeps its proportions at 50x30, centred in the 50x50 frame on its colour.
         Dim b = t.aChnPropImg(g.RecColorLiso(100, 60, Color.Red), New Size(50, 50), Color.Blue)
-        Assert.Equal({Color.Blue.ToArgb, Color.Red.ToArgb, Color.Red.ToArgb, Color.Blue.ToArgb}, {Argb(b, 25, 19), Argb(b, 25, 20), Argb(b, 0, 29), Argb(b, 25, 30)})
+        Assert.Equal({Color.Blue.ToArgb, Color.Red.ToArgb, Color.Red.ToArgb, Color.Blue.ToArgb}, {Argb(b, 25, 9), Argb(b, 25, 10), Argb(b, 0, 39), Argb(b, 25, 40)})
     End Sub
 
 End Class

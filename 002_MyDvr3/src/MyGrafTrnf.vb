@@ -24,13 +24,11 @@ Public Class MyGrafTrnf
       
 
         Canvas.Clear(pColor)
-        ' Both sides shrink by 5 per step until both fit. A 100x60 picture in a 50x50 frame ends
-        ' at 50x10.
-        While strSizeTMX.Height > pSize.Height Or strSizeTMX.Width > pSize.Width
-            strSizeTMX.Height = Math.Abs(strSizeTMX.Height - 5)
-            strSizeTMX.Width = Math.Abs(strSizeTMX.Width - 5)
-        End While
-        ' The offsets center the picture. For the 50x10 case they give 0 and 20.
+        ' Both sides take the same factor until both fit: a 100x60 picture in a 50x50 frame ends at
+        ' 50x30. A picture that fits keeps its size.
+        Dim f As Double = Math.Min(1, Math.Min(pSize.Width / strSizeTMX.Width, pSize.Height / strSizeTMX.Height))
+        strSizeTMX = New Size(CInt(strSizeTMX.Width * f), CInt(strSizeTMX.Height * f))
+        ' The offsets center the picture. For the 50x30 case they give 0 and 10.
         LK = Math.Abs((pSize.Width - strSizeTMX.Width) / 2)
         LH = Math.Abs((pSize.Height - strSizeTMX.Height) / 2)
         Canvas.DrawImage(pBitmap, LK, LH, strSizeTMX.Width, strSizeTMX.Height)

@@ -254,9 +254,7 @@ Partial Public Module MyPrint
                     buscarTemplate(col)
                     xID = latt(col, "id")
                     Prop = New zProp.zCel
-                    ' When a col has no titulo, xKey keeps the value from the previous col,
-                    ' because it is only reset once per call.
-                    If latt(col, "titulo") <> "" Then xKey = latt(col, "titulo")
+                    xKey = latt(col, "titulo")
                     Prop._Mostrar = ToBool(latt(col, "mostrar"))
                     Prop._Formato = latt(col, "formato")
 

@@ -6,8 +6,8 @@ Partial Public Module MyPrint
         
         ''' <summary>
         ''' Only the top call reads into oView itself, so each top-level "vista" overwrites its id.
-        ''' Deeper levels create a new zView per node and add it to oView. The recursion passes
-        ''' oView, not the new view, so every descendant is added to that same oView.
+        ''' Deeper levels create a new zView per node and add it to oView; its own nested views go
+        ''' into it.
         ''' </summary>
         Private Sub leerVistaAnidada(ByRef vista As XmlNode, ByRef oView As zView, Optional InsertView As Boolean = False)
             Dim ListaNodos As XmlNodeList = vista.SelectNodes("vista")
@@ -24,7 +24,7 @@ Partial Public Module MyPrint
                     oView.IDvista = latt(Nodo, "id")
                     leerVistaXML(Nodo, oView)
                 End If
-                Me.leerVistaAnidada(Nodo, oView, True)
+                Me.leerVistaAnidada(Nodo, If(InsertView, xNuevaVista, oView), True)
             Next Nodo
         End Sub
         
@@ -150,10 +150,9 @@ Partial Public Module MyPrint
         
         ''' <summary>
         ''' Matches only views exactly n levels below xV. With n = 0 only xV itself is compared, and
-        ''' with n = 1 only the views held directly in its xDatos. n is ByRef and is decremented in
-        ''' place.
+        ''' with n = 1 only the views held directly in its xDatos.
         ''' </summary>
-        Private Function BuscarIDVista(ByRef xIDVista As String, ByRef xV As zView, ByRef n As Integer) As zView
+        Private Function BuscarIDVista(ByRef xIDVista As String, ByRef xV As zView, ByVal n As Integer) As zView
             If n = 0 Then
                 If xV.IDvista = xIDVista Then
                     Return xV

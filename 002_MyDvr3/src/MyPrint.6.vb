@@ -447,7 +447,7 @@ Partial Public Module MyPrint
             End Sub
 
             ''' <summary>
-            ''' This overload marks the column as an image and never sets xPropTit.
+            ''' This overload marks the column as an image.
             ''' </summary>
             Public Sub Add(ByVal xKey As String, ByVal xPath As String, ByVal xTitulo As String, Optional ByVal xPropiedades As zProp.zCel = Nothing, Optional ByVal xPropTitulo As zProp.zCel = Nothing, Optional ByVal Mostrar As eCel = eCel.Ninguno)
                 Me.xKey = xKey
@@ -457,6 +457,9 @@ Partial Public Module MyPrint
                     xProp = New zProp.zCel
                 Else
                     xProp = xPropiedades
+                End If
+                If Not IsNothing(xPropTitulo) Then
+                    xPropTit = xPropTitulo
                 End If
                 op = Mostrar
                 esImg = True

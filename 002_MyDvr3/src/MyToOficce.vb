@@ -906,13 +906,13 @@ Public Class MyToOficce
                 oCell.VertJustify = 2
             Case 256
                 oCell.HoriJustify = 1
-                oCell.VertJustify = 2
+                oCell.VertJustify = 3
             Case 512
                 oCell.HoriJustify = 2
-                oCell.VertJustify = 2
+                oCell.VertJustify = 3
             Case 1024
                 oCell.HoriJustify = 3
-                oCell.VertJustify = 2
+                oCell.VertJustify = 3
             ' 0 is NotSet and leaves the cell's alignment untouched. Unknown values are centred.
             Case 0
             Case Else
