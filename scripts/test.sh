@@ -5,6 +5,8 @@ cd "$(dirname "$0")/.."
 # A large nursery: the collector doesn't run between two calls, so a file left open is still open.
 export MONO_GC_PARAMS=nursery-size=64m MONO_IOMAP=all LANG=C.UTF-8 LC_ALL=C.UTF-8 PATH="$PWD/stubs/Viewers:$PATH"
 bash scripts/install.sh
+# Mono's file dialog falls back to ~/Desktop when its last folder is gone, and says so in a box that stops the run.
+mkdir -p "$HOME/Desktop"
 bash db/mariadb.sh start
 trap 'bash scripts/servers.sh stop; bash db/mariadb.sh stop' EXIT
 bash scripts/servers.sh start
