@@ -50,13 +50,13 @@ INSERT INTO agente.hadacom (oid_serv, tipo_serv, alias, cuenta, pass, host, port
   (1, 'mail', 'SMTP local', 'auditoria@localhost', 'xjhwjy', '127.0.0.1', 2525, 0, 10);
 
 INSERT INTO emp1.svcue (oid_cue, cod_cue, cuenta, oid_tcue) VALUES
-  (601, '4720000', 'H.P. IVA soportado', 564), (602, '4720100', 'H.P. IVA soportado recargo equivalencia', 564),
+  (601, '4720000', 'H.P. IVA soportado', 563), (602, '4720100', 'H.P. IVA soportado recargo equivalencia', 563),
   (603, '4770000', 'H.P. IVA repercutido', 564), (604, '4770100', 'H.P. IVA repercutido recargo equivalencia', 564),
   (605, '4751000', 'H.P. acreedora por retenciones practicadas', 564),
   (606, '4751100', 'H.P. acreedora por retenciones IRPF profesionales', 564),
   (607, '4300001', 'Cliente de prueba', 560), (608, '4000001', 'Proveedor de prueba', 561);
 INSERT INTO emp2.svcue (oid_cue, cod_cue, cuenta, oid_tcue) VALUES
-  (611, '472000000', 'H.P. IVA soportado', 564), (612, '472000100', 'H.P. IVA soportado recargo equivalencia', 564),
+  (611, '472000000', 'H.P. IVA soportado', 563), (612, '472000100', 'H.P. IVA soportado recargo equivalencia', 563),
   (613, '477000000', 'H.P. IVA repercutido', 564), (614, '477000100', 'H.P. IVA repercutido recargo equivalencia', 564),
   (615, '475100000', 'H.P. acreedora por retenciones practicadas', 564),
   (617, '430000001', 'Cliente de prueba', 560), (618, '400000001', 'Proveedor de prueba', 561);

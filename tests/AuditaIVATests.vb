@@ -88,11 +88,11 @@ Public Class AuditaIVAInicioTests
             Assert.Contains(Textos, Function(m) m.Contains("copia" & Environment.NewLine & "de seguridad"))
             Assert.Contains("4770000-H.P. IVA repercutido", Cbo(f, "cboCtaIVAGRepercutido").Items.Cast(Of String))
             Assert.Equal(4, Cbo(f, "cboIVARepercutidoEmp").Items.Count)
-            Assert.Equal(6, Cbo(f, "cboCuentaRetencion").Items.Count)
+            Assert.Equal(4, Cbo(f, "cboCuentaRetencion").Items.Count)
 
             Cbo(f, "cboEmpImp").SelectedIndex = 1
-            Assert.Contains("477000000-H.P. IVA repercutido", Cbo(f, "cboCtaIVAGSoportado").Items.Cast(Of String))
-            Assert.Equal(5, Cbo(f, "cboCuentaRetencion").Items.Count)
+            Assert.Contains("472000000-H.P. IVA soportado", Cbo(f, "cboCtaIVAGSoportado").Items.Cast(Of String))
+            Assert.Equal(3, Cbo(f, "cboCuentaRetencion").Items.Count)
             Pestana(f, 3)
             Dim lst As ListView = Ui.Control(Of ListView)(f, "lstRetenciones")
             Assert.Equal("IRPF15|475100000-H.P. acreedora por retenciones practicadas", lst.Items(0).SubItems(1).Text & "|" & lst.Items(0).SubItems(4).Text)

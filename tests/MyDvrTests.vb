@@ -101,7 +101,7 @@ Public Class MyDvrConnectionTests
         o.aOpenCnxExtra("emp1")
         Assert.True(o.aIsConected())
         Assert.Equal("emp1", Uno(o, "SELECT DATABASE()"))
-        Assert.Equal(2, o.LDT("SELECT * FROM svcue WHERE oid_tcue <> 564").Rows.Count)
+        Assert.Equal(2, o.LDT("SELECT * FROM svcue WHERE oid_tcue < 563").Rows.Count)
         o.CerrarConexion()
     End Sub
 

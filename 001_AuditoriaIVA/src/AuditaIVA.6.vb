@@ -69,7 +69,7 @@ Partial Public Class AuditaIVA
                 End If
 
                 ' IVA SOPORTADO EXTRANJERO (imp-proveedor-exp)
-                If cboIVASoportadoEmp.Items.Count > 0 Then
+                If cboIVASoportadoE.Items.Count > 0 Then
                     For i = 0 To cboIVASoportadoE.Items.Count - 1
                         If cboIVASoportadoE.Items.Item(i).ToString.Trim = rs.Rows(0).Item("impuestoproexp").ToString.Trim Then
                             cboIVASoportadoE.SelectedIndex = i
@@ -190,11 +190,11 @@ Partial Public Class AuditaIVA
         cboCtaIVASRReSoportado.Items.Clear()
 
 
-        ' Only one query runs, filtered on account type '564'. All twelve account combos,
-        ' repercutido and soportado alike, get the same list in cod_cue order.
-        sSql = "SELECT svcue.cod_cue, svcue.cuenta "
+        ' Only one query runs, for account types '564' and '563'. The repercutido combos get the
+        ' '564' accounts and the soportado combos the '563' accounts, in cod_cue order.
+        sSql = "SELECT svcue.cod_cue, svcue.cuenta, svcue.oid_tcue "
         sSql = sSql & "FROM " & ConE & "svcue "
-        sSql = sSql & "WHERE svcue.oid_tcue = '564' "
+        sSql = sSql & "WHERE svcue.oid_tcue IN ('564', '563') "
         sSql = sSql & "ORDER BY svcue.cod_cue "
 
         rs = oCone.LDT(sSql)
@@ -204,20 +204,24 @@ Partial Public Class AuditaIVA
                 For Each row As DataRow In rs.Rows
 
                     ' Repercutidos--
-                    cboCtaIVAGRepercutido.Items.Add(row("cod_cue") & "-" & row("cuenta"))
-                    cboCtaIVAGRERepercutido.Items.Add(row("cod_cue") & "-" & row("cuenta"))
-                    cboCtaIVARRepercutido.Items.Add(row("cod_cue") & "-" & row("cuenta"))
-                    cboCtaIVARReRepercutido.Items.Add(row("cod_cue") & "-" & row("cuenta"))
-                    cboCtaIVASRRepercutido.Items.Add(row("cod_cue") & "-" & row("cuenta"))
-                    cboCtaIVASRReRepercutido.Items.Add(row("cod_cue") & "-" & row("cuenta"))
+                    If row("oid_tcue").ToString.Trim = "564" Then
+                        cboCtaIVAGRepercutido.Items.Add(row("cod_cue") & "-" & row("cuenta"))
+                        cboCtaIVAGRERepercutido.Items.Add(row("cod_cue") & "-" & row("cuenta"))
+                        cboCtaIVARRepercutido.Items.Add(row("cod_cue") & "-" & row("cuenta"))
+                        cboCtaIVARReRepercutido.Items.Add(row("cod_cue") & "-" & row("cuenta"))
+                        cboCtaIVASRRepercutido.Items.Add(row("cod_cue") & "-" & row("cuenta"))
+                        cboCtaIVASRReRepercutido.Items.Add(row("cod_cue") & "-" & row("cuenta"))
+                    End If
 
                     ' Soportados--
-                    cboCtaIVAGSoportado.Items.Add(row("cod_cue") & "-" & row("cuenta"))
-                    cboCtaIVAGRESoportado.Items.Add(row("cod_cue") & "-" & row("cuenta"))
-                    cboCtaIVARSoportado.Items.Add(row("cod_cue") & "-" & row("cuenta"))
-                    cboCtaIVARReSoportado.Items.Add(row("cod_cue") & "-" & row("cuenta"))
-                    cboCtaIVASRSoportado.Items.Add(row("cod_cue") & "-" & row("cuenta"))
-                    cboCtaIVASRReSoportado.Items.Add(row("cod_cue") & "-" & row("cuenta"))
+                    If row("oid_tcue").ToString.Trim = "563" Then
+                        cboCtaIVAGSoportado.Items.Add(row("cod_cue") & "-" & row("cuenta"))
+                        cboCtaIVAGRESoportado.Items.Add(row("cod_cue") & "-" & row("cuenta"))
+                        cboCtaIVARSoportado.Items.Add(row("cod_cue") & "-" & row("cuenta"))
+                        cboCtaIVARReSoportado.Items.Add(row("cod_cue") & "-" & row("cuenta"))
+                        cboCtaIVASRSoportado.Items.Add(row("cod_cue") & "-" & row("cuenta"))
+                        cboCtaIVASRReSoportado.Items.Add(row("cod_cue") & "-" & row("cuenta"))
+                    End If
 
                 Next
             End If
@@ -526,8 +530,8 @@ Partial Public Class AuditaIVA
 
         sSql = "SELECT svcue.cod_cue, svcue.cuenta "
         ' Uses the same per-company prefix as CargarCombosCuentas, for example "EMP7.svcue", and
-        ' the same account type '564'. So the retention combo lists the same accounts as the IVA
-        ' account combos.
+        ' the same account type '564'. So the retention combo lists the same accounts as the
+        ' repercutido IVA account combos.
         sSql = sSql & "FROM EMP" & xOIDEmpActual & ".svcue "
         sSql = sSql & "WHERE svcue.oid_tcue = '564' "
         sSql = sSql & "ORDER BY svcue.cod_cue "
