@@ -162,7 +162,7 @@ Public Class MyCnet
         ' Local time to the second, in the text form MySQL reads as DATETIME.
         fyh = xDT.ToString("yyyy-MM-dd HH:mm:ss")
         With oCnx
-            .aSql = "INSERT INTO usuarios.sysloguser (oid_empresa, oid_user, hwnd, fyh, frm, accion, detalle, dato, tipo, oid, canal) VALUES (" & oCnx.cnx.aDatosSession.OidEmpr & ", " & oCnx.cnx.aDatosSession.OidUser & ", " & hWnd & ", '" & fyh & "', '" & MySqlHelper.EscapeString(xPathFrm) & "', '" & MySqlHelper.EscapeString(accion) & "', '" & MySqlHelper.EscapeString(detalle) & "', '" & MySqlHelper.EscapeString(dato) & "', '" & tipo & "', " & oid & ", " & canal & ")"
+            .aSql = "INSERT INTO usuarios.sysloguser (oid_empresa, oid_user, hwnd, fyh, frm, accion, detalle, dato, tipo, oid, canal) VALUES (" & oCnx.cnx.aDatosSession.OidEmpr & ", " & oCnx.cnx.aDatosSession.OidUser & ", " & hWnd & ", '" & fyh & "', '" & MySqlHelper.EscapeString(xPathFrm) & "', '" & MySqlHelper.EscapeString(accion) & "', '" & MySqlHelper.EscapeString(detalle) & "', '" & MySqlHelper.EscapeString(dato) & "', '" & tipo & "', " & oid & ", '" & canal & "')"
             oCnx.ESql(oCnx.aSql)
         End With
     End Sub
