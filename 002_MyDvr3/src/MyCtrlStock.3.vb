@@ -96,7 +96,7 @@ Partial Public Class MyCtrlStock
         xSTSQL &= " AND svldoc.oid_concefac=" & xTblArticulos & ".oid_concefac"
         xSTSQL &= " AND svldoc.oid_almacen =" & xTblArticulos & ".oid_almacen"
         xSTSQL &= " AND svdoc.fecha_doc >= '" & AFechaIni & "' "
-        xSTSQL &= " AND svdoc.fecha_doc < '" & AFechaFin & "' "
+        xSTSQL &= " AND svdoc.fecha_doc <= '" & AFechaFin & "' "
         xSTSQL &= " AND svdoc.tipo_doc = 'Z' "
         If Filtro <> "" Then xSTSQL &= " AND (" & Filtro & ")"
         oCone.ESql(xSTSQL)
@@ -273,6 +273,7 @@ Partial Public Class MyCtrlStock
             xSTSQL &= " AND svldoc.alq=0 "
         End If
         xSTSQL &= " AND svdoc.fecha_doc >= '" & AFechaIni & "'"
+        xSTSQL &= " AND svdoc.fecha_doc <= '" & AFechaFin & "'"
         If Filtros <> "" Then
             xSTSQL &= " AND (" & Filtros & ")"
         End If
@@ -310,6 +311,7 @@ Partial Public Class MyCtrlStock
                 xSTSQL &= " AND svldoc.alq=0 "
             End If
             xSTSQL &= " AND svdoc.Fecha_doc >= '" & AFechaIni & "'"
+            xSTSQL &= " AND svdoc.Fecha_doc <= '" & AFechaFin & "'"
             If Filtros <> "" Then
                 xSTSQL &= " AND (" & Filtros & ")"
             End If
