@@ -389,8 +389,8 @@ Partial Public Class MyCtrlStock
         xSTSQL = xSTSQL & "SELECT " & CStr(xOIDDoc) & ", " & cVt.ToDB(TipoDoc) & ", " & cVt.ToDBFyH(FechaDoc) & ", " & CStr(-1)
         ' The warehouse comes from the argument, not from svconcefacart.
         xSTSQL = xSTSQL & ",oid_art, oid_formafac, oid_concefac, " & cVt.ToDB(CLng(xOidAlmacen)) & ", " & _
-                            CStr(Convert.ToDouble(Cantidad)) & ", " & CStr(Convert.ToDouble(Precio)) & ", " & _
-                            CStr(Convert.ToDouble(ImporteDescuento)) & ", " & CStr(Convert.ToDouble(ImportePortes)) & " "
+                            Cantidad.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & Precio.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & _
+                            ImporteDescuento.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", " & ImportePortes.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         xSTSQL = xSTSQL & "FROM " & Me.xDBProyecto & ".svconcefacart "
         xSTSQL = xSTSQL & "WHERE oid_art = " & cVt.ToDB(CLng(xOIDArt)) & " "
         xSTSQL = xSTSQL & "AND oid_formafac = " & cVt.ToDB(CLng(xOidFormafac)) & " "
