@@ -214,6 +214,7 @@ Partial Public Class MyDAF
 
                     End If
                 End If
+                xmRTBAverLargo.Dispose()
 
                 ' Backslashes are doubled before quotes, as MySQL string literals read the
                 ' backslash as an escape. For example, a\b'c is sent as 'a\\b''c'.
