@@ -56,7 +56,7 @@ Partial Public Class MyDAF
                 Cursor.Current = Cursors.Default
                 ' These members are late bound under Option Strict Off, so their names must match
                 ' public members of the PreView type; a mismatch throws and the Catch below
-                ' discards it silently.
+                ' shows its message.
                 xForma.xFilePDF = xFilePDF
                 xForma.xFileTxT = xfileTxT
                 xForma.xOidDoc = xOid
@@ -69,7 +69,8 @@ Partial Public Class MyDAF
                 xForma.Show()
                 xForma = Nothing
             Catch ex As Exception
-                ex = ex
+                Cursor.Current = Cursors.Default
+                MessageBox.Show("Err. " & ex.Message)
             End Try
         End Sub
 
@@ -450,6 +451,7 @@ Partial Public Class MyDAF
             ' The dictionary entry is passed to the form before it is shown modally.
             oForm.aUdpLan(pDType, pPKey, pSkey)
             oForm.ShowDialog()
+            oForm.Dispose()
             oForm = Nothing
         End Sub
 
