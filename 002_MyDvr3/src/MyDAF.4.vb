@@ -53,8 +53,9 @@ Partial Public Class MyDAF
                 Return Me.oDrRta
 
             Catch ex As Exception
-                ' Any failure, in loading, showing or reading the result, gives Nothing. Callers
-                ' cannot tell it apart from a search that returned no row.
+                ' Any failure, in loading, showing or reading the result, is shown to the user and
+                ' gives Nothing.
+                MessageBox.Show(ex.Message, "Err... aFndQry")
                 Me.oDrRta = Nothing
                 Return Me.oDrRta
             End Try
@@ -291,7 +292,7 @@ Partial Public Class MyDAF
 
             Me.oCnx.qDF.aLoad("AgScnFeed")
 
-            ' Any error in creating or showing the sync form is swallowed silently. Only the aLoad
+            ' Any error in creating or showing the sync form is shown to the user. Only the aLoad
             ' above it can raise to the caller.
             Try
 
@@ -305,6 +306,7 @@ Partial Public Class MyDAF
                 frm5 = Nothing
 
             Catch ex As Exception
+                MessageBox.Show(ex.Message, "Err... aOpenSnc")
             End Try
 
         End Sub
