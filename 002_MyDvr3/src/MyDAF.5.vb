@@ -45,6 +45,7 @@ Partial Public Class MyDAF
                 System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
                 Dim oForm As Object = oGetObj("AgCnfSms")
                 oForm.ShowDialog()
+                oForm.Dispose()
                 oForm = Nothing
                 System.Windows.Forms.Cursor.Current = Cursors.Default
             End If
@@ -371,6 +372,7 @@ Partial Public Class MyDAF
             oForm.xVerCtas = xVerCtas
             oForm.xmascara = xPathFileMasc
             oForm.ShowDialog()
+            oForm.Dispose()
             oForm = Nothing
         End Sub
 
