@@ -168,6 +168,7 @@ Partial Public Class MyDAF
             Dim oFrm = oGetObj("AgGMCnf")
             Cursor.Current = Cursors.Default
             oFrm.ShowDialog(pFormFather)
+            oFrm.Dispose()
             oFrm = Nothing
             pFormFather.Focus()
         End Sub
@@ -178,6 +179,7 @@ Partial Public Class MyDAF
             Dim oFrm = oGetObj("TestMail")
             Cursor.Current = Cursors.Default
             oFrm.ShowDialog(pFormFather)
+            oFrm.Dispose()
             oFrm = Nothing
             pFormFather.Focus()
         End Sub
@@ -188,6 +190,7 @@ Partial Public Class MyDAF
             Dim oFrm = oGetObj("TestPop3")
             Cursor.Current = Cursors.Default
             oFrm.ShowDialog(pFormFather)
+            oFrm.Dispose()
             oFrm = Nothing
             pFormFather.Focus()
         End Sub
