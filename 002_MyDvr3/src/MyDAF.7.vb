@@ -112,9 +112,9 @@ Partial Public Class MyDAF
 
         Public Sub AddNewCaracteristicas(ByVal EsAddNew As Short, ByVal xNomTabla As String)
             Dim ofrm As Object = oGetObj("ArtCaracteristicas")
-            ' If oGetObj returned Nothing, the first member access throws and this empty Catch
-            ' swallows it, so no dialog appears. Exceptions raised while the dialog runs are
-            ' swallowed the same way.
+            ' If oGetObj returned Nothing, the first member access throws and this Catch
+            ' shows its message, so no dialog appears. Exceptions raised while the dialog runs
+            ' are shown the same way.
             Try
                 With ofrm
                     .xTabla = xNomTabla
@@ -128,7 +128,7 @@ Partial Public Class MyDAF
                 End With
                 ofrm = Nothing
             Catch ex As Exception
-
+                MessageBox.Show("Err. " & ex.Message)
             End Try
         End Sub
 
@@ -280,6 +280,7 @@ Partial Public Class MyDAF
                 End With
                 FrmArtAsignaAlmacen = Nothing
             Catch ex As Exception
+                MessageBox.Show("Err. " & ex.Message)
             End Try
         End Sub
 
