@@ -33,9 +33,9 @@ Partial Public Class MyDAF
                 w._xTipoCons = pTipo : w._OidSean = pOidSean
                 w.AccessibleDescription = "Edición de líneas de texto de Secciones Analíticas "
                 w.StartPosition = FormStartPosition.CenterScreen : w.ShowInTaskbar = False : w.Tag = ""
-                w.ShowDialog() : w = Nothing
+                w.ShowDialog() : w.Dispose() : w = Nothing
             Catch ex As Exception
-
+                MessageBox.Show(ex.Message, "Err... EditarLineasTextoSecciones")
             End Try
         End Sub
 
@@ -88,7 +88,7 @@ Partial Public Class MyDAF
                 ' The same IntroDescuentos form serves three uses selected by MiTipoPantalla: 0
                 ' for header discounts, 1 for the discount breakdown and 2 for the tax breakdown.
                 w.sNomTabla = xTabla : w.MiTipoPantalla = 0
-                w.StartPosition = FormStartPosition.CenterParent : w.ShowInTaskBar = False : w.ShowDialog() : w = Nothing
+                w.StartPosition = FormStartPosition.CenterParent : w.ShowInTaskBar = False : w.ShowDialog() : w.Dispose() : w = Nothing
             Catch ex As Exception
 
             End Try
@@ -98,7 +98,7 @@ Partial Public Class MyDAF
             Dim w = oGetObj("IntroDescuentos")
             Try
                 w.sNomTabla = xTabla : w.MiTipoPantalla = 1
-                w.StartPosition = FormStartPosition.CenterParent : w.ShowInTaskBar = False : w.ShowDialog() : w = Nothing
+                w.StartPosition = FormStartPosition.CenterParent : w.ShowInTaskBar = False : w.ShowDialog() : w.Dispose() : w = Nothing
             Catch ex As Exception
 
             End Try
@@ -108,7 +108,7 @@ Partial Public Class MyDAF
             Dim w = oGetObj("IntroDescuentos")
             Try
                 w.sNomTabla = xTabla : w.MiTipoPantalla = 2
-                w.StartPosition = FormStartPosition.CenterParent : w.ShowInTaskBar = False : w.ShowDialog() : w = Nothing
+                w.StartPosition = FormStartPosition.CenterParent : w.ShowInTaskBar = False : w.ShowDialog() : w.Dispose() : w = Nothing
             Catch ex As Exception
 
             End Try
@@ -153,7 +153,7 @@ Partial Public Class MyDAF
             Dim w = oGetObj("EditPrevisionDoc")
             Try
                 w._Canal = pEsCanal : w._OidDoc = pOidDoc
-                w.AccessibleDescription = "Consulta general de cuentas (F9) "
+                w.AccessibleDescription = "Edición de previsiones del documento "
                 w.StartPosition = FormStartPosition.CenterScreen : w.ShowInTaskbar = False : w.Tag = ""
                 w.ShowDialog() : w = Nothing
             Catch ex As Exception
