@@ -236,8 +236,10 @@ Partial Public Class MyDAF
                 xFrmTo.ShowInTaskbar = False
                 xFrmTo.Tag = ""
                 xFrmTo.ShowDialog()
+                xFrmTo.Dispose()
                 xFrmTo = Nothing
             Catch ex As Exception
+                MessageBox.Show(ex.Message)
             End Try
         End Sub
         Public Sub CargaFrmModalCtasF9Otras(ByVal xOid_cta As Long)
@@ -256,8 +258,10 @@ Partial Public Class MyDAF
                 xFrmTo.ShowInTaskbar = False
                 xFrmTo.Tag = ""
                 xFrmTo.ShowDialog()
+                xFrmTo.Dispose()
                 xFrmTo = Nothing
             Catch ex As Exception
+                MessageBox.Show(ex.Message)
             End Try
         End Sub
     End Class
