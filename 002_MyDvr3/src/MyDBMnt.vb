@@ -39,9 +39,9 @@ Public Class MyDBMnt
 				Case "D"
 					If strDet.Length > 1 Then CtrlEDB(strDet(1))
 				Case "F"
-					If strDet.Length > 4 Then CtrlETblFld(Reg.Trim)
+					If strDet.Length > 5 Then CtrlETblFld(Reg.Trim)
 				Case "I"
-					If strDet.Length > 3 Then CtrlETblIndx(Reg.Trim)
+					If strDet.Length > 4 Then CtrlETblIndx(Reg.Trim)
 			End Select
 		Next
 	End Sub
