@@ -142,13 +142,13 @@ Public Class MyEcommVM
         ' Delete before insert keeps a single row per company, key and option, so saving twice
         ' does not duplicate.
         xConeMyDvr.aSql = " DELETE FROM usuarios.syscnfempresa " _
-                        & " WHERE oid_empr = " & xConeMyDvr.cnx.aDatosSession.OidEmpr _
+                        & " WHERE oid_empr = " & aOisEmpr _
                         & " AND clave = '" & aSqlTxt(aKeyToCnfVM.Trim) & "'" _
                         & " AND opcion = '" & aSqlTxt(pOpcion.Trim) & "'"
         xConeMyDvr.ESql(xConeMyDvr.aSql)
 
         xConeMyDvr.aSql = "INSERT INTO usuarios.syscnfempresa (oid_empr, clave, opcion, valor) " _
-                        & "VALUES  ('" & xConeMyDvr.cnx.aDatosSession.OidEmpr & "', '" & aSqlTxt(aKeyToCnfVM.Trim) & "', '" & aSqlTxt(pOpcion.Trim) & "', '" & aSqlTxt(pValue.Trim) & "') "
+                        & "VALUES  ('" & aOisEmpr & "', '" & aSqlTxt(aKeyToCnfVM.Trim) & "', '" & aSqlTxt(pOpcion.Trim) & "', '" & aSqlTxt(pValue.Trim) & "') "
 
         xConeMyDvr.ESql(xConeMyDvr.aSql)
 
@@ -162,7 +162,7 @@ Public Class MyEcommVM
 
         vDrowPat = Nothing
         xConeMyDvr.aSql = " SELECT * FROM usuarios.syscnfempresa " _
-                        & " WHERE oid_empr = " & xConeMyDvr.cnx.aDatosSession.OidEmpr _
+                        & " WHERE oid_empr = " & aOisEmpr _
                         & " AND clave = '" & aSqlTxt(aKeyToCnfVM.Trim) & "'"
 
         oDTVM = xConeMyDvr.LDT(xConeMyDvr.aSql)
@@ -238,7 +238,7 @@ Public Class MyEcommVM
 
     Sub aDellAllCnf()
         xConeMyDvr.aSql = " DELETE FROM usuarios.syscnfempresa " _
-                        & " WHERE oid_empr = " & xConeMyDvr.cnx.aDatosSession.OidEmpr _
+                        & " WHERE oid_empr = " & aOisEmpr _
                         & " AND clave = '" & aSqlTxt(aKeyToCnfVM.Trim) & "' "
         xConeMyDvr.ESql(xConeMyDvr.aSql)
     End Sub
