@@ -30,7 +30,7 @@ Public Class MyGrafBin
             Case TypeGrafBin.GBDllsys
                 aNameFileBin = aPathNow & "GBDllsys.bgb"
             Case TypeGrafBin.GBDllpartes
-                aNameFileBin = aPathNow & "GBDllsys.bgb"
+                aNameFileBin = aPathNow & "GBDllpartes.bgb"
             Case TypeGrafBin.GBDllart
                 aNameFileBin = aPathNow & "GBDllart.bgb"
             Case TypeGrafBin.GBDllDoc
@@ -123,6 +123,11 @@ Public Class MyGrafBin
             Directory.Delete(NewPathBin, True)
         Catch ex As Exception
             ' On failure aNroImgs keeps its previous value.
+            If ZipBin IsNot Nothing Then ZipBin.Dispose()
+            Try
+                If Directory.Exists(NewPathBin) Then Directory.Delete(NewPathBin, True)
+            Catch
+            End Try
             Exit Sub
         End Try
         aNroImgs = oDBasic.Count
@@ -151,24 +156,31 @@ Public Class MyGrafBin
     End Function
     Public Function aGetBitMapSize(ByVal pKeyNameImg As String, ByVal pNewSize As Size) As Bitmap
         ' The Bitmap constructor stretches to pNewSize without keeping proportions.
-        Return New Bitmap(aGetBitMap(pKeyNameImg.ToLower), pNewSize)
+        Using tmpBmp As Bitmap = aGetBitMap(pKeyNameImg.ToLower)
+            Return New Bitmap(tmpBmp, pNewSize)
+        End Using
     End Function
     Public Function aGetIcon(ByVal pKeyNameImg As String) As Icon
         Dim tmpRetIcon As Icon = Nothing
         If oDBasic.ContainsKey(pKeyNameImg.ToLower) Then
-            tmpRetIcon = Icon.FromHandle(oDBasic(pKeyNameImg.ToLower).Clone.GetHicon)
+            Using tmpBmp As Bitmap = CType(oDBasic(pKeyNameImg.ToLower).Clone, Bitmap)
+                tmpRetIcon = CType(Icon.FromHandle(tmpBmp.GetHicon).Clone, Icon)
+            End Using
         Else
-            Dim strTmpImg As Bitmap = New Bitmap(1, 1)
-            tmpRetIcon = Icon.FromHandle(strTmpImg.GetHicon)
+            Using strTmpImg As Bitmap = New Bitmap(1, 1)
+                tmpRetIcon = CType(Icon.FromHandle(strTmpImg.GetHicon).Clone, Icon)
+            End Using
         End If
         Return tmpRetIcon
     End Function
     Public Function aGetIconSize(ByVal pKeyNameImg As String, ByVal pNewSize As Size) As Icon
-        Return New Icon(aGetIcon(pKeyNameImg.ToLower), pNewSize)
+        Using tmpIcon As Icon = aGetIcon(pKeyNameImg.ToLower)
+            Return New Icon(tmpIcon, pNewSize)
+        End Using
     End Function
     Public Function aGetImage(ByVal pKeyNameImg As String) As Image
         Dim tmpRetImg As Image = Nothing
-        tmpRetImg = CType(aGetBitMap(pKeyNameImg.ToLower).Clone, Image)
+        tmpRetImg = aGetBitMap(pKeyNameImg.ToLower)
         Return tmpRetImg
     End Function
     Public Function aGetImageSize(ByVal pKeyNameImg As String, ByVal pNewSize As Size) As Image
