@@ -26,12 +26,15 @@ Public Class MyGraph
             Dim xBseRSw As Bitmap = Bse(kSzP, xCSw, xCSw, xCSw, 4)
             gr.DrawImage(xBseRSw, pMg.Left * 2, pMg.Top * 2, Math.Abs(pSze.Width - (pMg.Right + (pMg.Left * 2))), _
                          Math.Abs(pSze.Height - (pMg.Bottom + (pMg.Top * 2))))
+            xBseRSw.Dispose()
         End If
         ' The button is shrunk by pWSw so the shadow shows at the right and bottom. With margins 2
         ' and pWSw 3 on 100x40 it is drawn at (2,2) with size 93x33. Abs keeps sizes non-negative
         ' when the margins exceed the size.
         gr.DrawImage(xBseR, pMg.Left, pMg.Top, Math.Abs(pSze.Width - (pMg.Right + pMg.Left + pWSw)), _
                      Math.Abs(pSze.Height - (pMg.Bottom + pMg.Top + pWSw)))
+        xBseR.Dispose()
+        gr.Dispose()
         Return xBseF
     End Function
     '---------------------------------------
@@ -74,6 +77,9 @@ Public Class MyGraph
             ' A start angle of 360 is the same as 0, so this arc covers the bottom-right corner.
             gr.DrawArc(xPenR, New Rectangle(xW - (xPMg + 10), xH - (xPMg + 10), 10, 10), 360, 90)
             gr.Flush()
+            xPenR.Dispose()
+            xBseditor.Dispose()
+            gr.Dispose()
             Return xBmp
         Catch ex As Exception
             Return New Bitmap(1, 1)
@@ -173,6 +179,12 @@ Public Class MyGraph
             ' On error a message box is shown, and the partly drawn bitmap is still returned.
             MessageBox.Show("err: " & ex.Message)
         End Try
+        pLc.Dispose()
+        pLs.Dispose()
+        fn.Dispose()
+        sbShdTF.Dispose()
+        sbShdTB.Dispose()
+        g.Dispose()
         Return xBmp
     End Function
     '-------------------------------------------------------------------------------------
@@ -213,6 +225,9 @@ Public Class MyGraph
         xRectF.X = xRectF.X - 1
         xRectF.Y = xRectF.Y - 1
         g.DrawString(xTxt, xFont, xBshadowT, xRectF, xStFormat)
+        xFont.Dispose()
+        xBMark.Dispose()
+        xBshadowT.Dispose()
         xFont = New Font("Arial", 11, FontStyle.Bold)
         ' The date rectangle starts 2 px below the middle, and its text gets the same
         ' gray-then-xCB shadow.
@@ -224,6 +239,12 @@ Public Class MyGraph
         xRectF.Y = xRectF.Y - 1
         g.DrawString(xTxtDate, xFont, xBshadowT, xRectF, xStFormat)
         g.Flush()
+        xBmpCabBU.Dispose()
+        xFont.Dispose()
+        xBMark.Dispose()
+        xBshadowT.Dispose()
+        xStFormat.Dispose()
+        g.Dispose()
         Return xBmp
     End Function
     '-------------------------------------------------------------------------------------
@@ -279,6 +300,8 @@ Public Class MyGraph
         Dim xBr As Brush = New SolidBrush(xC)
         g.Clear(Color.Transparent)
         g.FillRectangle(xBr, 0, 0, xBmp.Width, xBmp.Height)
+        xBr.Dispose()
+        g.Dispose()
         Return xBmp
     End Function
     '----------------------------------------------------------------------------
@@ -340,6 +363,9 @@ Public Class MyGraph
             g.DrawArc(xPenR, New Rectangle(xPMg, xH - (xPMg + 10), 10, 10), 90, 90)
             g.DrawArc(xPenR, New Rectangle(xW - (xPMg + 10), xH - (xPMg + 10), 10, 10), 360, 90)
             g.Flush()
+            xPenR.Dispose()
+            xBaseBtn.Dispose()
+            g.Dispose()
 
             ' The shadow is a transparent button with only a border, drawn 8 px down and right.
             ' The real button is then drawn over it, shrunk by xWSombra.
@@ -355,12 +381,16 @@ Public Class MyGraph
                 ' This call leaves xConSombra False, so the recursion goes only one level deep.
                 ' The border colour is xCB only when xColorSombraBorde is set, otherwise it is
                 ' Gainsboro.
+                xBmpDShadowBrd.Dispose()
                 xBmpDShadowBrd = BTColorDeg(xW, xH, xCol, Color.Transparent, Color.Transparent, True, 0, 6)
                 gSh.Clear(Color.Transparent)
                 gSh.DrawImage(xBmpDShadowBrd, 8, 8, xBmpDest.Width - 8, xBmpDest.Height - 8)
                 gSh.Flush()
                 gSh.DrawImage(xBmpDest, 0, 0, xBmpDest.Width - xWSombra, xBmpDest.Height - xWSombra)
                 gSh.Flush()
+                xBmpDShadowBrd.Dispose()
+                gSh.Dispose()
+                xBmpDest.Dispose()
                 Return xBmpDShadow
             Else
                 Return xBmpDest
@@ -408,6 +438,7 @@ Public Class MyGraph
         g.DrawImage(xBmpInside, xWB, xHB, xiW, xiH)
 
         xBmpBrd.Dispose()
+        xBmpInside.Dispose()
         g.Dispose()
         Return xBmp
     End Function
