@@ -116,8 +116,8 @@ Public Class MySMS
             Return xcreditos
         End Get
         Set(value As Integer)
-            oCnx.ESql("DELETE FROM usuarios.syscnfempresa WHERE oid_empr=" & oCnx.cnx.aDatosSession.OidEmpr & " AND clave='CnfAgUssms' AND opcion='AgUsCreditos'")
-            oCnx.ESql("INSERT INTO usuarios.syscnfempresa (oid_empr,clave,opcion,valor) VALUES (" & oCnx.cnx.aDatosSession.OidEmpr & ",'CnfAgUssms','AgUsCreditos'," & value.ToString & ")")
+            oCnx.ESql("DELETE FROM usuarios.syscnfempresa WHERE oid_empr=" & xOidEmpr & " AND clave='CnfAgUssms' AND opcion='AgUsCreditos'")
+            oCnx.ESql("INSERT INTO usuarios.syscnfempresa (oid_empr,clave,opcion,valor) VALUES (" & xOidEmpr & ",'CnfAgUssms','AgUsCreditos'," & value.ToString & ")")
             xcreditos = value
         End Set
     End Property
@@ -209,6 +209,8 @@ Public Class MySMS
 
     Private Function creditosPendientes() As Integer
         Dim objReq As System.Net.HttpWebRequest
+        Dim objResp As System.Net.WebResponse = Nothing
+        Dim objSR As System.IO.StreamReader = Nothing
         Try
 
             Dim xCadena As String = stringMensaje(MySMSPeticion.ncreditos)
@@ -225,11 +227,11 @@ Public Class MySMS
             obStream.Write(bytedata, 0, bytedata.Length)
             obStream.Close()
             'Aquí se envía la solicitud
-            Dim objResp As System.Net.WebResponse = objReq.GetResponse()
+            objResp = objReq.GetResponse()
 
             ' Obtiene la respuesta
             Dim encode As System.Text.Encoding = System.Text.Encoding.GetEncoding("utf-8")
-            Dim objSR = New System.IO.StreamReader(objResp.GetResponseStream, encode)
+            objSR = New System.IO.StreamReader(objResp.GetResponseStream, encode)
             xRespuestaSrv = objSR.ReadToEnd() 'lee la respuesta cadena
             If xRespuestaSrv.Contains("OK") Then
                 Dim nCreditos As Integer = CInt(xRespuestaSrv.Substring(xRespuestaSrv.IndexOf(":") + 1, xRespuestaSrv.Length - (xRespuestaSrv.IndexOf(":") + 1)))
@@ -241,6 +243,8 @@ Public Class MySMS
             objSR.Close()
 
         Catch ex As Exception
+            If Not objSR Is Nothing Then objSR.Close()
+            If Not objResp Is Nothing Then objResp.Close()
             objReq = Nothing
             Return 0
         End Try
@@ -268,13 +272,15 @@ Public Class MySMS
         End If
         dtRes = Nothing
 
-        xQrySMS = "SELECT distinct(trim(msg)) as mensaje FROM " & oCnx.aDB.Agente & "texsms WHERE oid_empr = " & cVt.ToDB(oCnx.cnx.aDatosSession.OidEmpr) & " ORDER BY msg"
+        xQrySMS = "SELECT distinct(trim(msg)) as mensaje FROM " & oCnx.aDB.Agente & "texsms WHERE oid_empr = " & cVt.ToDB(xOidEmpr) & " ORDER BY msg"
         xDTSMS = oCnx.LDT(xQrySMS)
     End Sub
 
     Public Function SendSMS(ByVal xDest As String, ByVal xMsg As String) As Boolean
         Dim OH As System.Net.HttpWebRequest
         Dim xsend As Boolean = False
+        Dim objResp As System.Net.HttpWebResponse = Nothing
+        Dim objSR As System.IO.StreamReader = Nothing
         Try
 
             Dim xCadena As String = stringMensaje(MySMSPeticion.envio, xDest, xMsg)
@@ -291,10 +297,10 @@ Public Class MySMS
             obStream.Write(bytedata, 0, bytedata.Length)
             obStream.Close()
             'Aquí se envía la solicitud
-            Dim objResp As System.Net.HttpWebResponse = CType(OH.GetResponse(), HttpWebResponse)
+            objResp = CType(OH.GetResponse(), HttpWebResponse)
             ' Obtiene la respuesta
             Dim encode As System.Text.Encoding = System.Text.Encoding.GetEncoding("utf-8")
-            Dim objSR = New System.IO.StreamReader(objResp.GetResponseStream, encode)
+            objSR = New System.IO.StreamReader(objResp.GetResponseStream, encode)
             xRespuestaSrv = objSR.ReadToEnd() 'lee la respuesta cadena
             If xRespuestaSrv.Contains("OK") Then
                 xsend = True
@@ -304,11 +310,15 @@ Public Class MySMS
             Return xsend
 
         Catch ex As Exception
+            If Not objSR Is Nothing Then objSR.Close()
+            If Not objResp Is Nothing Then objResp.Close()
             OH = Nothing
             xsend = False
             Return xsend
         Finally
-            creditosPendientes()
+            Dim xRespEnvio As String = xRespuestaSrv
+            xcreditopdteempresa = creditosPendientes()
+            xRespuestaSrv = xRespEnvio
         End Try
     End Function
 
