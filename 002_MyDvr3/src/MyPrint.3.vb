@@ -214,9 +214,9 @@ Partial Public Module MyPrint
                     ' "notepad" in any letter case is run by name. Any other value must be an
                     ' existing program file.
                     If xOpen.ToLower = "notepad" Then
-                        Shell("""notepad"" " & xFile, vbMaximizedFocus)
+                        Shell("""notepad"" """ & xFile & """", vbMaximizedFocus)
                     ElseIf System.IO.File.Exists(xOpen) = True Then
-                        Shell("""" & xOpen & """ " & xFile, vbMaximizedFocus)
+                        Shell("""" & xOpen & """ """ & xFile & """", vbMaximizedFocus)
                     ElseIf System.IO.File.Exists(xOpen) = False Then
                         MsgBox("El programa que abre el archivo de text no existe")
                     End If
