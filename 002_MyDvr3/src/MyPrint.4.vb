@@ -210,9 +210,9 @@ Partial Public Module MyPrint
                         'A partir del primer espacio comienzo a rellenar
                         While xPDF.AnchoTxt(AuxTxt) < xC._PDF.Ancho And i < 500
                             If xC._Aling = zProp.zCel.tAlings.aDerecha Then
-                                AuxTxt = "." & AuxTxt
+                                AuxTxt = xC._PDF.Relleno & AuxTxt
                             ElseIf xC._Aling = zProp.zCel.tAlings.aIzquierda Then
-                                AuxTxt = AuxTxt & "."
+                                AuxTxt = AuxTxt & xC._PDF.Relleno
                             End If
                             i += 1
                         End While
@@ -360,7 +360,7 @@ Partial Public Module MyPrint
                 LanzarEventoIni(tEventDesc1.eImprimiendoXLS, "Iniciando")
                 ' The workbook is saved to its path first. Close(True) then writes the filled data
                 ' to that same file.
-                libro.SaveAs(xFile, FileFormat:=18)
+                libro.SaveAs(xFile, FileFormat:=56)
                 ProcesarVistaXLS(Me, libro, xVistaInd)
                 LanzarEventoFin(tEventDesc1.eImprimiendoXLS, "Finalizando")
                 libro.Close(True)
