@@ -141,7 +141,7 @@ Public Class MyPrintExportTests
         Dim f = System.IO.Path.Combine(MyPrintUso.Carpeta(), "ventas.xls")
         Assert.Equal(f, Vista().ImpViewXLS(f))
         Dim l = System.IO.File.ReadAllLines(f).Select(Function(x) x.Split(vbTab)).ToArray
-        Assert.Equal("Ventas", l(0)(0))
+        Assert.Equal("Ventas", l(1)(0))
         Assert.Equal("Filtro", l(2)(0))
         Assert.Equal({"Cliente", "A", "F"}, l(3).Take(3))
         Assert.Equal({"", "Codigo", "Nombre", "Importe"}, l(5))

@@ -129,7 +129,7 @@ Partial Public Module MyPrint
                     If IsNothing(xCel) Then
                         xCel = xVista.heredaCol(r.xKey)
                     End If
-                    If xCel._Mostrar Then
+                    If xCel._Mostrar AndAlso Not IsNothing(col) Then
                         ''Calculamos la siguiente xCol libre para escribir (mirando en esa fila y columna)
                         xLng = col.xNum + 1 + xLin
                         xVista.ImpDatoRowXLS(r.xDato, xSheet.Cells(iDatos + xCol, xLng), xCel)
@@ -166,24 +166,24 @@ Partial Public Module MyPrint
             ''Añadiendo información adicional (titulos)
             ''Añadiendo la info adicional de la Vista (titulos y características
             If xVista.xTitulo <> "" Then
-                xSheet.Cells(xCol, xLin).Value = xVista.xTitulo
-                xSheet.Cells(xCol, xLin).font.size = xVista.xTituloTamano
+                xSheet.Cells(xCol + IndiceAcumFila, xLin).Value = xVista.xTitulo
+                xSheet.Cells(xCol + IndiceAcumFila, xLin).font.size = xVista.xTituloTamano
                 Select Case xVista.xTituloEstilo
                     Case zCel.tStilo.Bold
-                        xSheet.Cells(xCol, xLin).font.Bold = True
+                        xSheet.Cells(xCol + IndiceAcumFila, xLin).font.Bold = True
                     Case zCel.tStilo.BoldItalic
-                        xSheet.Cells(xCol, xLin).font.Bold = True
-                        xSheet.Cells(xCol, xLin).font.Italic = True
+                        xSheet.Cells(xCol + IndiceAcumFila, xLin).font.Bold = True
+                        xSheet.Cells(xCol + IndiceAcumFila, xLin).font.Italic = True
                     Case zCel.tStilo.Italic
-                        xSheet.Cells(xCol, xLin).font.Italic = True
+                        xSheet.Cells(xCol + IndiceAcumFila, xLin).font.Italic = True
                     Case zCel.tStilo.Regular
-                        xSheet.Cells(xCol, xLin).Font.Bold = False
-                        xSheet.Cells(xCol, xLin).font.Italic = False
+                        xSheet.Cells(xCol + IndiceAcumFila, xLin).Font.Bold = False
+                        xSheet.Cells(xCol + IndiceAcumFila, xLin).font.Italic = False
                 End Select
                 IndiceAcumFila += 1
             End If
 
-            If (xVista.xIF > 0) And (xProp._XLS.MostrarFiltros) Then
+            If (xVista.xIF > 0) And (xProp._XLS.MostrarFiltros Or xProp._ALL.MostrarFiltros) Then
                 xSheet.Cells(xCol + IndiceAcumFila, xLin).Value = "Filtro"
                 IndiceAcumFila += 1
                 'ponemos el filtro que se ha utilizado
