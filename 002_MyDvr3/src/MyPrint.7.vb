@@ -173,7 +173,9 @@ Partial Public Module MyPrint
             MyTxt = New PdfSharp.Drawing.Layout.XTextFormatter(MyGfx)
             cx = ini
             cy = Margen.Sup
+            Dim xFuente As XFont = MyFont
             iniciaPag()
+            MyFont = xFuente
         End Sub
         ''' <summary>
         ''' Revisits an existing page to stamp its footer. The footer band sits below the bottom
@@ -210,7 +212,7 @@ Partial Public Module MyPrint
             addTextTo(xT, cx, cy)
 
             xT.Alin = MyEnums.alinParagrafo.der
-            xT.Text = Format(Now, "dd/MM/yyyy hh:mm:ss")
+            xT.Text = Format(Now, "dd/MM/yyyy HH:mm:ss")
             xT.Ancho = AnchoUtil
             addTextTo(xT, cx, cy)
         End Sub
@@ -324,6 +326,7 @@ Partial Public Module MyPrint
                     ' The logo is placed at 0.5, 0.5 (x from the margin), 2 units wide.
                     addImg(Logo, 0.5, 0.5, 2)
                     addSalto()
+                    Logo.Dispose()
                 End If
             End If
 
@@ -409,7 +412,7 @@ Partial Public Module MyPrint
                     Process.Start(Arch)
                 End If
             Catch ex As PdfSharp.PdfSharpException
-
+                Throw
             End Try
 
         End Sub
@@ -564,9 +567,10 @@ Partial Public Module MyPrint
             ImpRect(xRec, 1)
 
             MyGfx.DrawImage(iI, xRec)
+            iI.Dispose()
             ReDim Preserve AnchosLin(UBound(AnchosLin) + 1)
             AnchosLin.SetValue(xAlto, UBound(AnchosLin))
-            cx = cx + xRec.Width
+            cx = cx + xAncho
         End Sub
         Public Sub addImg(ByVal path As String, ByVal x As Double, Optional ByVal y As Double = -1, Optional ByVal ancho As Integer = -1)
             Dim xAncho As Double
@@ -584,6 +588,7 @@ Partial Public Module MyPrint
             ImpRect(xRec, 1)
 
             MyGfx.DrawImage(iI, xRec)
+            iI.Dispose()
         End Sub
         ''' <summary>
         ''' The PictureBox only holds width and height in points. With ancho 2 cm on a 200x100
@@ -605,10 +610,14 @@ Partial Public Module MyPrint
                 HeigthI = img.Height
                 aI.Width = toPoint(ancho)
                 aI.Height = aI.Width * HeigthI / WidthI
+            Else
+                aI.Width = iI.PointWidth
+                aI.Height = iI.PointHeight
             End If
 
             xAncho = aI.Width
             xAlto = aI.Height
+            aI.Dispose()
 
             '    aqui aplica margenes
             Dim nx = x + Margen.Izq
