@@ -136,7 +136,7 @@ Partial Public Module MyPrint
             ' compared, so a change in text length alone is not reported.
             hayCambios = xIF <> xIFO
             If Not hayCambios Then
-                For g = 0 To UBound(xFiltroOld)
+                For g = 0 To xIF - 1
                     For d = 0 To UBound(xFiltro)
                         hayCambios = xFiltroOld(g)(0) <> xFiltro(g)(0) Or xFiltroOld(g)(1) <> xFiltro(g)(1) Or xFiltroOld(g)(2) <> xFiltro(g)(2)
                         If hayCambios Then Exit For
