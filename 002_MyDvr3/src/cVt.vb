@@ -57,10 +57,10 @@ Public Class cVt
     ''' </summary>
     Public Shared Function ToBool(ByVal o As Object) As Boolean
         If EsNumerico(o) Then
-            Return Convert.ToInt32(o) <> 0
+            Return Convert.ToDouble(o) <> 0
         Else
             Dim b As Boolean
-            If Boolean.TryParse(o.ToString(), b) Then Return b
+            If o IsNot Nothing AndAlso Boolean.TryParse(o.ToString(), b) Then Return b
             Return False
         End If
     End Function
