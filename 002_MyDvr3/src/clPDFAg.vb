@@ -50,12 +50,12 @@ Public Class MyPDF
     'Insert text pPhatTxtToPDF in aPhatPDF, into PDF File related with Text.
     Public Sub aInsTXTIntoPDF(ByVal pPhatTxtToPDF As String, Optional ByVal pImpLogo As Byte = 1)
         Try
-            ' The call is resolved by name at run time. On any failure aNamePDF keeps its previous
-            ' value.
+            ' The call is resolved by name at run time. On any failure aNamePDF is cleared.
             aNamePDF = oPDFAG.aInsTxtIntoPDF(aFtoPg, pPhatTxtToPDF, pImpLogo)
         Catch ex As Exception
             ' Errors are shown but not rethrown, so a caller can only detect failure through
             ' aNamePDF.
+            aNamePDF = ""
             MessageBox.Show(ex.Message, "Err.", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
