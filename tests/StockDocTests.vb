@@ -71,7 +71,7 @@ Public Class StockDocCtrlTests
 
     <Fact>
     Public Sub ControlPostsOnlyWhenNoLineIsShort()
-        Dim c = StockDocDb.Abrir()
+        Dim c = StockDocDb.Abrir(), antes = Threading.Thread.CurrentThread.CurrentCulture
         Try
             Dim s As New MyCtrlStock(c, 1)
             Dim msn As String = Nothing
@@ -91,8 +91,16 @@ Public Class StockDocCtrlTests
             Assert.Equal("", msn)
             Assert.Equal("0@5", StockDocDb.Stock(c, 801, 901))
             Assert.Equal("4@0", StockDocDb.Stock(c, 802, 901))
+
+            ' A fractional quantity under a culture with a decimal comma.
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+            s.CtrlStockIniciar(0)
+            s.CtrlStockAgregaArtDoc(5004, "R", "2024-02-01", 801, 1, 1, 901, 2.5)
+            Assert.True(s.Control(New MyDoc(c), msn))
+            Assert.Equal("2.5@5", StockDocDb.Stock(c, 801, 901))
             s.CtrlStockTerminar()
         Finally
+            Threading.Thread.CurrentThread.CurrentCulture = antes
             StockDocDb.Restaurar(c)
         End Try
     End Sub
@@ -293,6 +301,13 @@ Public Class StockDocRecalculoTests
                     Assert.Equal(If(fin.StartsWith("2024"), 20.0, 16.0), ls.Stock.Stock)
                     Assert.Equal(6.315, ls.Stock.premed, 6)
                 Next
+                ' Saved with the entries of each change of the average cost.
+                c.ESql("UPDATE emp1.hsffcfstock SET stock = 0, precio_m_coste = 0 WHERE oid_almacen = 902")
+                Dim g As New MyCtrlStock.tGStock With {.oid_art = 801, .oid_ff = 1, .oid_cf = 1, .oid_alm = 902}
+                s.CalcularStock2(g, "2999-12-31 23:59:59", True)
+                s.Graba_HSFFCFSTOCK(g)
+                Assert.Equal("16@6.315", StockDocDb.Stock(c, 801, 902))
+                Assert.Equal(2, c.LDT("SELECT * FROM emp1.hsffcfentrada WHERE oid_almacen = 902").Rows.Count)
                 s.CtrlStockTerminar()
             Next
         Finally

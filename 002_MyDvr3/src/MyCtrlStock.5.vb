@@ -70,9 +70,9 @@ Partial Public Class MyCtrlStock
                     xSTSQL = xSTSQL & "stock               = " & oCone.cVT.ToDB(Math.Round(0 + r("stock"), oCone.aMyDAF.oEmpresa.decimalesCantidad)) & ", "
                     xSTSQL = xSTSQL & "stock_min           = " & 0 & ", "
                     xSTSQL = xSTSQL & "stock_max           = " & 99999999 & ", "
-                    xSTSQL = xSTSQL & "stock_reservado_cli = " & Math.Round(0 + r("res_cli"), oCone.aMyDAF.oEmpresa.decimalesCantidad) & ", "
-                    xSTSQL = xSTSQL & "stock_reservado_pro = " & Math.Round(0 + r("res_pro"), oCone.aMyDAF.oEmpresa.decimalesCantidad) & ", "
-                    xSTSQL = xSTSQL & "stock_reservado_fab = " & Math.Round(0 + r("res_fab"), oCone.aMyDAF.oEmpresa.decimalesCantidad) & ", "
+                    xSTSQL = xSTSQL & "stock_reservado_cli = " & oCone.cVT.ToDB(Math.Round(0 + r("res_cli"), oCone.aMyDAF.oEmpresa.decimalesCantidad)) & ", "
+                    xSTSQL = xSTSQL & "stock_reservado_pro = " & oCone.cVT.ToDB(Math.Round(0 + r("res_pro"), oCone.aMyDAF.oEmpresa.decimalesCantidad)) & ", "
+                    xSTSQL = xSTSQL & "stock_reservado_fab = " & oCone.cVT.ToDB(Math.Round(0 + r("res_fab"), oCone.aMyDAF.oEmpresa.decimalesCantidad)) & ", "
                     xSTSQL = xSTSQL & "precio_m_coste      = " & 0 & ", "
                     xSTSQL = xSTSQL & "ubicacion           = '' "
                     oCone.ESql(xSTSQL)
@@ -80,10 +80,10 @@ Partial Public Class MyCtrlStock
                     ' The grouped sums are added to the stored values. For example, stored stock
                     ' 10 and a sale of 3 (type 'F', stored as -3) give 7.
                     xSTSQL = "UPDATE " & xDBProyecto & ".hsffcfstock SET "
-                    xSTSQL = xSTSQL & "stock = stock + " & Convert.ToDouble(r("stock")) & ", "
-                    xSTSQL = xSTSQL & "stock_reservado_cli = stock_reservado_cli + " & Convert.ToDouble(r("res_cli")) & ", "
-                    xSTSQL = xSTSQL & "stock_reservado_pro = stock_reservado_pro + " & Convert.ToDouble(r("res_pro")) & ", "
-                    xSTSQL = xSTSQL & "stock_reservado_fab = stock_reservado_fab + " & Convert.ToDouble(r("res_fab")) & " "
+                    xSTSQL = xSTSQL & "stock = stock + " & Convert.ToDouble(r("stock")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+                    xSTSQL = xSTSQL & "stock_reservado_cli = stock_reservado_cli + " & Convert.ToDouble(r("res_cli")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+                    xSTSQL = xSTSQL & "stock_reservado_pro = stock_reservado_pro + " & Convert.ToDouble(r("res_pro")).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+                    xSTSQL = xSTSQL & "stock_reservado_fab = stock_reservado_fab + " & Convert.ToDouble(r("res_fab")).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
                     xSTSQL = xSTSQL & "WHERE oid_art    = " & Convert.ToDouble(r("oid_art")) & " "
                     xSTSQL = xSTSQL & "AND oid_formafac = " & Convert.ToDouble(r("oid_formafac")) & " "
                     xSTSQL = xSTSQL & "AND oid_concefac = " & Convert.ToDouble(r("oid_concefac")) & " "

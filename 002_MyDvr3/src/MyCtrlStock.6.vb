@@ -14,12 +14,12 @@ Partial Public Class MyCtrlStock
     Public Sub Graba_HSFFCFSTOCK(ByVal ls As tGStock)
 
         xSTSQL = "UPDATE " + xDBProyecto + ".hsffcfstock SET "
-        xSTSQL += "stock               = " & System.Convert.ToDouble(ls.Stock.Stock) & ", "
-        xSTSQL += "stock_reservado_cli = " & System.Convert.ToDouble(ls.Stock.ResCli) & ", "
-        xSTSQL += "stock_reservado_pro = " & System.Convert.ToDouble(ls.Stock.ResPro) & ", "
-        xSTSQL += "stock_reservado_fab = " & System.Convert.ToDouble(ls.Stock.ResFab) & ", "
-        xSTSQL += "stock_pdte_tras     = " & System.Convert.ToDouble(ls.Stock.PdteTras) & ", "
-        xSTSQL += "precio_m_coste      = " & System.Convert.ToDouble(ls.Stock.premed) & " "
+        xSTSQL += "stock               = " & System.Convert.ToDouble(ls.Stock.Stock).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        xSTSQL += "stock_reservado_cli = " & System.Convert.ToDouble(ls.Stock.ResCli).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        xSTSQL += "stock_reservado_pro = " & System.Convert.ToDouble(ls.Stock.ResPro).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        xSTSQL += "stock_reservado_fab = " & System.Convert.ToDouble(ls.Stock.ResFab).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        xSTSQL += "stock_pdte_tras     = " & System.Convert.ToDouble(ls.Stock.PdteTras).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        xSTSQL += "precio_m_coste      = " & System.Convert.ToDouble(ls.Stock.premed).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
         xSTSQL += "WHERE oid_art    = " & cVt.ToDB(ls.oid_art) & "  "
         xSTSQL += "AND oid_formafac = " & cVt.ToDB(ls.oid_ff) & " "
         xSTSQL += "AND oid_concefac = " & cVt.ToDB(ls.oid_cf) & " "

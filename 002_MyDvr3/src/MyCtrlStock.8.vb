@@ -332,11 +332,11 @@ Partial Public Class MyCtrlStock
         xSTSQL = xSTSQL & cVt.ToDB(ls.oid_alm) & ", "
         xSTSQL = xSTSQL & cVt.ToDBFyH(ls.Fecha) & ", "
         xSTSQL = xSTSQL & cVt.ToDBFyH(ls.Fecha) & ", "
-        xSTSQL = xSTSQL & Convert.ToDouble(ls.Stock.Stock) & ", "
-        xSTSQL = xSTSQL & Convert.ToDouble(ls.Mov.Cantidad) & ", "
-        xSTSQL = xSTSQL & Convert.ToDouble(ls.Mov.Precio) & ", "
-        xSTSQL = xSTSQL & Convert.ToDouble(ls.Stock.premedant) & ", "
-        xSTSQL = xSTSQL & Convert.ToDouble(ls.Stock.premed) & ")"
+        xSTSQL = xSTSQL & Convert.ToDouble(ls.Stock.Stock).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        xSTSQL = xSTSQL & Convert.ToDouble(ls.Mov.Cantidad).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        xSTSQL = xSTSQL & Convert.ToDouble(ls.Mov.Precio).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        xSTSQL = xSTSQL & Convert.ToDouble(ls.Stock.premedant).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+        xSTSQL = xSTSQL & Convert.ToDouble(ls.Stock.premed).ToString(System.Globalization.CultureInfo.InvariantCulture) & ")"
 
         oCone.ESql(xSTSQL)
 
