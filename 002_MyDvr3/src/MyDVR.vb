@@ -1407,7 +1407,7 @@ Public Class MyDVR
                 SQL = SQL & " tipo = '" & MySqlHelper.EscapeString(TipoFich) & "',"
             End If
             SQL = SQL & " nombre = '" & MySqlHelper.EscapeString(NombreArchivo) & "',"
-            SQL = SQL & " fecha = '" & Format(Now, "yyyy-MM-d hh:mm:ss") & "',"
+            SQL = SQL & " fecha = '" & Format(Now, "yyyy-MM-d HH:mm:ss") & "',"
             SQL = SQL & " tamano = '" & Suma & "'"
             cmd.CommandText = SQL
             cmd.ExecuteNonQuery()
@@ -1512,7 +1512,7 @@ Public Class MyDVR
                     SQL = SQL & " tipo = '" & MySqlHelper.EscapeString(TipoFich) & "',"
                 End If
                 SQL = SQL & " nombre = '" & MySqlHelper.EscapeString(InfoF.Name) & "',"
-                SQL = SQL & " fecha = '" & Format(Now, "yyyy-MM-d hh:mm:ss") & "',"
+                SQL = SQL & " fecha = '" & Format(Now, "yyyy-MM-d HH:mm:ss") & "',"
                 SQL = SQL & " tamano = '" & InfoF.Length & "'"
                 cmd.CommandText = SQL
                 cmd.ExecuteNonQuery()
@@ -1934,7 +1934,7 @@ Public Class MyDVR
 
         xEscritor.WriteLine("=============")
         xEscritor.WriteLine("Conexión   : " & ".NET")
-        xEscritor.WriteLine("Fecha/Hora : " & Date.Now.ToString("dd.MM.yyyy hh:mm:ss"))
+        xEscritor.WriteLine("Fecha/Hora : " & Date.Now.ToString("dd.MM.yyyy HH:mm:ss"))
         xEscritor.WriteLine("Error      : " & xSQLError.Trim)
         xEscritor.WriteLine("Cadena     : " & xConsulta.Trim)
         xEscritor.WriteLine("=============")
