@@ -400,7 +400,8 @@ Public Class MyDvrSystemTests
         Assert.Equal({"PRIMARY", "ix_b", "ix_b"}, o.LDT("SHOW KEYS FROM mydvrmnt.t1").Rows.Cast(Of DataRow).Select(Function(x) x("Key_name").ToString).ToArray)
         Assert.Equal("x", Uno(o, "SELECT b FROM mydvrmnt.t1 WHERE a = 1"))
 
-        m.aCtrlStd({"F;mydvrmnt;t1;b;varchar(40);y", "I;mydvrmnt;t1;ix_b;b"})
+        ' A field line without its default and an index line without its fields are passed over.
+        m.aCtrlStd({"F;mydvrmnt;t1;c;int(11)", "I;mydvrmnt;t1;ix_c", "F;mydvrmnt;t1;b;varchar(40);y", "I;mydvrmnt;t1;ix_b;b"})
         Assert.Equal("varchar(40)|y", o.LDT("SHOW COLUMNS FROM mydvrmnt.t1 LIKE 'b'").Rows.Cast(Of DataRow).Select(Function(x) x("Type") & "|" & x("Default")).Single)
         Assert.Equal(2, o.LDT("SHOW KEYS FROM mydvrmnt.t1").Rows.Count)
         Assert.Equal(1, o.LDT("SELECT * FROM mydvrmnt.t1").Rows.Count)
@@ -439,9 +440,12 @@ Public Class MyDvrCnetTests
         Assert.Equal({"ancho"}, o.LDT("SELECT opcion FROM usuarios.syscnfuser WHERE clave = 'FrmMyDvr'").Rows.Cast(Of DataRow).Select(Function(x) x(0).ToString).ToArray)
         o.ESql("DELETE FROM usuarios.syscnfuser WHERE clave = 'FrmMyDvr'")
 
+        o.ESql("DELETE FROM usuarios.sysloguser WHERE hwnd = 12345")
         c.LogUser(12345, "Frm\MyDvr", "Iniciar", "Abrir formulario", "O'Brien", "0"c, 9, "0"c)
         Dim l As DataRow = o.LDT("SELECT * FROM usuarios.sysloguser WHERE hwnd = 12345").Rows(0)
         Assert.Equal({"2", "1", "Frm\MyDvr", "O'Brien", "9"}, {l("oid_empresa").ToString, l("oid_user").ToString, l("frm"), l("dato"), l("oid").ToString})
+        c.LogUser(12345, "Frm\MyDvr", "Cerrar", "", "", "0"c, 9, "W"c)
+        Assert.Equal("0W", Uno(o, "SELECT GROUP_CONCAT(canal ORDER BY id SEPARATOR '') FROM usuarios.sysloguser WHERE hwnd = 12345"))
         o.ESql("DELETE FROM usuarios.sysloguser WHERE hwnd = 12345")
     End Sub
 
@@ -457,7 +461,7 @@ Public Class MyDvrValueTests
         Assert.Equal({"'3.25'", "'-3.25'", "'-0.5'", "'7'", "'0.3'"}, {cVt.ToDB(3.25), cVt.ToDB(-3.25), cVt.ToDB(-0.5), cVt.ToDB(7.0), cVt.ToDB(0.3)})
         Dim d As New DateTime(2024, 1, 31, 22, 5, 9)
         Assert.Equal({"'2024-01-31'", "'2024-01-31 22:05:09'", "'22:05:09'"}, {cVt.ToDBFecha(d), cVt.ToDBFyH(d), cVt.ToDBHora(d)})
-        Assert.Equal({True, False, True, False, True}, {cVt.ToBool("1"), cVt.ToBool("0"), cVt.ToBool("True"), cVt.ToBool("si"), cVt.ToBool(-1)})
+        Assert.Equal({True, False, True, False, True, True, False}, {cVt.ToBool("1"), cVt.ToBool("0"), cVt.ToBool("True"), cVt.ToBool("si"), cVt.ToBool(-1), cVt.ToBool(0.4), cVt.ToBool(Nothing)})
         Assert.Equal({True, False, False}, {cVt.EsNumerico("12.5"), cVt.EsNumerico("x"), cVt.EsNumerico(Nothing)})
         Assert.Equal(Color.FromArgb(255, 128, 0), cVt.ToColor_IsHexa("#FF8000"))
         Assert.Equal(Color.Empty, cVt.ToColor_IsHexa("#F8"))

@@ -247,6 +247,7 @@ Public Class MyPrintLayoutTests
         v.clearFiltros()
         v.addFiltro("Cliente", "A", "G", 7)
         Assert.True(v.comparaFiltros())
+        Assert.False(New zView().comparaFiltros())
     End Sub
 
     <Fact>
@@ -356,6 +357,7 @@ Public Class MyPrintWriterTests
         Assert.True(p.AltoTxt("X") > 0.2 AndAlso p.AltoTxt("X") < 0.6)
         p.addText(New zToPdf.WordsProp With {.Text = "Flujo", .Ancho = 3, .Alin = MyEnums.alinParagrafo.izq})
         p.addImg(img, 2)
+        p.addText(New zToPdf.WordsProp With {.Text = "Tras", .Ancho = 2, .Alin = MyEnums.alinParagrafo.izq})
         p.addSalto()
         p.addToLine(New zToPdf.WordsProp With {.Text = "En linea", .Ancho = 4, .Alin = MyEnums.alinParagrafo.izq}, 0)
         p.addToLine(img, 5, 1)
@@ -373,6 +375,7 @@ Public Class MyPrintWriterTests
         For Each s In {"Titulo", "Filtro uno", "Flujo", "En linea", "En el marco", "Pag. 1 de 2"}
             Assert.Contains(s, t(0))
         Next
+        Assert.Equal(PosX("Flujo") + p.toPoint(5), PosX("Tras"), 1) ' after the text's 3 cm and the image's 2 cm
         Assert.Matches("-{20,}", t(0))
         Assert.DoesNotContain("Titulo", t(1))
         Assert.Contains("Segunda", t(1))
