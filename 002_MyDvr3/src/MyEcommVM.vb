@@ -59,7 +59,7 @@ Public Class MyEcommVM
     ''' All options are stored under this "clave". Changing it hides every previously saved row.
     ''' </summary>
     Friend aKeyToCnfVM As String = "ec_tiendas"
-    Friend aOisEmpr As Long = 0
+    Friend aOidEmpr As Long = 0
 
 #Region "Manejor Valor DFLT "
 
@@ -142,13 +142,13 @@ Public Class MyEcommVM
         ' Delete before insert keeps a single row per company, key and option, so saving twice
         ' does not duplicate.
         xConeMyDvr.aSql = " DELETE FROM usuarios.syscnfempresa " _
-                        & " WHERE oid_empr = " & aOisEmpr _
+                        & " WHERE oid_empr = " & aOidEmpr _
                         & " AND clave = '" & aSqlTxt(aKeyToCnfVM.Trim) & "'" _
                         & " AND opcion = '" & aSqlTxt(pOpcion.Trim) & "'"
         xConeMyDvr.ESql(xConeMyDvr.aSql)
 
         xConeMyDvr.aSql = "INSERT INTO usuarios.syscnfempresa (oid_empr, clave, opcion, valor) " _
-                        & "VALUES  ('" & aOisEmpr & "', '" & aSqlTxt(aKeyToCnfVM.Trim) & "', '" & aSqlTxt(pOpcion.Trim) & "', '" & aSqlTxt(pValue.Trim) & "') "
+                        & "VALUES  ('" & aOidEmpr & "', '" & aSqlTxt(aKeyToCnfVM.Trim) & "', '" & aSqlTxt(pOpcion.Trim) & "', '" & aSqlTxt(pValue.Trim) & "') "
 
         xConeMyDvr.ESql(xConeMyDvr.aSql)
 
@@ -162,7 +162,7 @@ Public Class MyEcommVM
 
         vDrowPat = Nothing
         xConeMyDvr.aSql = " SELECT * FROM usuarios.syscnfempresa " _
-                        & " WHERE oid_empr = " & aOisEmpr _
+                        & " WHERE oid_empr = " & aOidEmpr _
                         & " AND clave = '" & aSqlTxt(aKeyToCnfVM.Trim) & "'"
 
         oDTVM = xConeMyDvr.LDT(xConeMyDvr.aSql)
@@ -187,7 +187,7 @@ Public Class MyEcommVM
     ''' ignored.
     ''' </summary>
     Sub aLoadCnfToEmpr(ByVal pOid_empr As Long)
-        aOisEmpr = pOid_empr
+        aOidEmpr = pOid_empr
         aLoadDFLValuesVM()
         If Not aLoadCnfToEmpr() Then
             aLoadCnfToEmpr()
@@ -238,7 +238,7 @@ Public Class MyEcommVM
 
     Sub aDellAllCnf()
         xConeMyDvr.aSql = " DELETE FROM usuarios.syscnfempresa " _
-                        & " WHERE oid_empr = " & aOisEmpr _
+                        & " WHERE oid_empr = " & aOidEmpr _
                         & " AND clave = '" & aSqlTxt(aKeyToCnfVM.Trim) & "' "
         xConeMyDvr.ESql(xConeMyDvr.aSql)
     End Sub
