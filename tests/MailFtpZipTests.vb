@@ -345,6 +345,10 @@ Public Class MailFtpZipZip
         z.salvarFile()
         Assert.Equal({"a.txt", "b.txt", "c.txt"}, Entradas("a.zip"))
         Assert.Equal({"Comprimiendo 0", "InicioGuardado a.zip 3", "FinalGuardado a.zip 3"}, eventos)
+        Dim z0 = Zip("sin/a.zip")   ' a folder that does not exist, then a file for a folder: the save fails and says so
+        Assert.Equal("", z0.añadeEnZip(New List(Of String) From {Fich("a.txt", "uno")}))
+        Assert.ThrowsAny(Of Exception)(Sub() z0.salvarFile())
+        Assert.ThrowsAny(Of Exception)(Sub() Zip("a.zip").salvarFile(Path.Combine(d, "a.zip", "a.exe"), True))
 
         Dim z2 = Zip("a.zip")
         Assert.Equal(3, z2._NumFiles)

@@ -141,6 +141,10 @@ Public Class MyDvrQueryTests
         Assert.Null(o.LDT("SELECT * FROM usuarios.noexiste"))
         Assert.Contains("noexiste", o.DTError)
         Assert.True(o.aIsConected())
+        ' An empty query leaves the connection free for other threads.
+        Assert.Null(o.LDT(""))
+        Assert.Null(o.LDTdef("", "builders.dicsys"))
+        Assert.True(Threading.Tasks.Task.Run(Function() o.LDT("SELECT 1")).Wait(5000))
 
         ' LDTdef takes the table's defaults, as MyDBMnt creates every column with one.
         Dim r As DataRow = o.LDTdef("SELECT * FROM builders.dicsys WHERE 1 = 0", "builders.dicsys").NewRow

@@ -381,6 +381,8 @@ Public Class StockDocNumerosTests
         Dim c = StockDocDb.Abrir()
         Try
             Dim d As New MyDoc(c)
+            ' A reservation left by a connection that has closed, whose id is past 32767.
+            c.ESql("INSERT INTO emp1.sysnumerodoc (id_conexion, oid_conta, num_doc) VALUES (40000, 11, 2)")
             Assert.Equal(2, d.PedirNro(11, N))
             Assert.Equal(2, d.PedirYReservarNro(11, N, "svdoc", "num_doc"))
             Assert.Equal(3, d.PedirNro(11, N))

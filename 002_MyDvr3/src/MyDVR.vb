@@ -809,6 +809,7 @@ Public Class MyDVR
 
         If xConsulta = "" Then
             DTError = "La consulta es vacia..."
+            System.Threading.Monitor.Exit(Me) 'para los threads
             Return Nothing
         End If
 
@@ -822,17 +823,15 @@ Public Class MyDVR
             'Liberar 
             MyAdapta.Dispose()
             MyAdapta = Nothing
-            System.Threading.Monitor.Exit(Me) 'para los threads
             Return datTemp
 
         Catch myerror As MySql.Data.MySqlClient.MySqlException
             DTError = String.Format(Date.Now, "DD/MM/YYYY HH:MM:SS") & ", DB Error: (" & myerror.Number & ") " & myerror.Message
             If datTemp Is Nothing = False Then datTemp = Nothing
-            System.Threading.Monitor.Exit(Me) 'para los threads
             Return Nothing
 
         Finally
-
+            System.Threading.Monitor.Exit(Me) 'para los threads
         End Try
 
     End Function
@@ -848,6 +847,7 @@ Public Class MyDVR
 
         If xConsulta = "" Then
             DTError = "La consulta es vacia..."
+            System.Threading.Monitor.Exit(Me)
             Return Nothing
         End If
         Try

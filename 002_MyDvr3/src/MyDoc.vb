@@ -393,7 +393,7 @@ Public Class MyDoc
         ' appears in it belong to closed connections.
         Dim oDatosConexionesPosgres As DataTable = ocone.LDT("SHOW PROCESSLIST")
         Dim Resp() As DataRow, oConx As DataTable
-        Dim idconex As Short
+        Dim idconex As Long
         Dim lcEmpr As String = ""
         If xEmpr <> "" Then
             lcEmpr = xEmpr

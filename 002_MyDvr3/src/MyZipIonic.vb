@@ -141,12 +141,13 @@ Public Class MyZipIonic
                     Throw New Exception("No existe nombre de para guardar el fichero de compresión.")
                 End If
                 RaiseEvent InicioGuardado(oZ.Name, oZ.Count)
-                ' FinalGuardado fires only after Save returns. Any exception is caught below, and
-                ' then neither an error nor FinalGuardado reaches the caller.
+                ' FinalGuardado fires only after Save returns. A failed save reaches the caller
+                ' as its exception, without FinalGuardado.
                 oZ.Save()
                 RaiseEvent FinalGuardado(oZ.Name, oZ.Count)
             End Using
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -176,6 +177,7 @@ Public Class MyZipIonic
                 RaiseEvent FinalGuardado(oZ.Name, oZ.Count)
             End Using
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
