@@ -189,7 +189,10 @@ Public Class StockDocRecalculoTests
             s.CtrlStockIniciar(0)
             s.CtrlStockAgregaArtDoc(1001, "R", "2024-01-10", 801, 1, 1, 901, 10, 5)
             s.CtrlStockAgregaArtDoc(1002, "A", "2024-01-15", 801, 1, 1, 901, 3)
+            Dim bloqueos = Function() CInt(c.LDT("SHOW SESSION STATUS LIKE 'Com_lock_tables'").Rows(0)(1))
+            Dim antes = bloqueos()
             s.CtrlStockRecalcularPMC(0, , "1001,1002")
+            Assert.InRange(bloqueos() - antes, 1, 10)   ' the claim is tried again after a pause, not at once
             Assert.Equal("7@5", StockDocDb.Stock(c, 801, 901))
             Assert.Equal("5", Valor(c, "SELECT precio_m_ent FROM emp1.hsffcfentrada WHERE oid_art = 801").ToString)
             Assert.Equal("inicio", eventos.First())
@@ -215,6 +218,15 @@ Public Class StockDocRecalculoTests
             s.CalcularExistencias(1002, "2999-12-31 23:59:59", "", "A")
             Assert.Equal("7@5", StockDocDb.Stock(c, 801, 901))
             Assert.Equal(0, c.LDT("SELECT * FROM emp1.varffcf").Rows.Count)
+
+            ' The connection is lost before the update is claimed: the error reaches the caller.
+            s.CtrlStockIniciar(0)
+            s.InsertarArticuloStock(801, 1, 1, 901)
+            c.CerrarConexion()
+            Assert.ThrowsAny(Of Exception)(Sub() s.CalcularExistencias(0, "2999-12-31 23:59:59", "VARIOS", "", False))
+            Application.OpenForms.OfType(Of ActualizaStock).ToList().ForEach(Sub(f) f.Close())
+            c.aOpenCnx()
+            s.CtrlStockTerminar()
         Finally
             StockDocDb.Restaurar(c)
         End Try

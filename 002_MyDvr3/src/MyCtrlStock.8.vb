@@ -411,13 +411,14 @@ Partial Public Class MyCtrlStock
     ''' <summary>
     ''' Claims the stock update for this connection. The LOCK TABLES ... WRITE makes the read and
     ''' the write one step across connections. While the row reads OCUPADO, the table is unlocked
-    ''' and the claim retried.
+    ''' and the claim retried half a second later. An error reaches the caller.
     ''' </summary>
     Private Sub AsignarOrden()
 
         Dim xSQL_Upd As String = ""
         Dim xSQL_Ins As String = ""
         Dim t As DataTable
+        Dim ocupado As Boolean
 
         Try
             xSQL_Upd = "UPDATE " & xDBProyecto & ".sysactualizastock SET "
@@ -427,22 +428,26 @@ Partial Public Class MyCtrlStock
             xSQL_Ins = "INSERT INTO " & xDBProyecto & ".sysactualizastock ( "
             xSQL_Ins = xSQL_Ins & "estado, id_conexion ) VALUES ( 'OCUPADO', " & oCone.aGetIdConextion & " )"
 
-            oCone.ESql("LOCK TABLES " & xDBProyecto & ".sysactualizastock WRITE")
-            t = oCone.LDT("SELECT * FROM " & xDBProyecto & ".sysactualizastock")
-            If Not t Is Nothing AndAlso t.Rows.Count > 0 Then
-                If t.Rows(0)("estado").ToString.ToUpper = "OCUPADO" Then
-                    oCone.ESql("UNLOCK TABLES")
-                    t = Nothing
-                    AsignarOrden()
+            Do
+                oCone.ESql("LOCK TABLES " & xDBProyecto & ".sysactualizastock WRITE")
+                t = oCone.LDT("SELECT * FROM " & xDBProyecto & ".sysactualizastock")
+                ocupado = False
+                If Not t Is Nothing AndAlso t.Rows.Count > 0 Then
+                    If t.Rows(0)("estado").ToString.ToUpper = "OCUPADO" Then
+                        oCone.ESql("UNLOCK TABLES")
+                        t = Nothing
+                        ocupado = True
+                        System.Threading.Thread.Sleep(500)
+                    Else
+                        oCone.ESql(xSQL_Upd)
+                    End If
                 Else
-                    oCone.ESql(xSQL_Upd)
+                    oCone.ESql(xSQL_Ins)
                 End If
-            Else
-                oCone.ESql(xSQL_Ins)
-            End If
+            Loop While ocupado
 
         Catch ex As Exception
-            AsignarOrden()
+            Throw
         Finally
             ' Runs on every path, so the table lock is always released.
             oCone.ESql("UNLOCK TABLES")
@@ -462,7 +467,7 @@ Partial Public Class MyCtrlStock
             oCone.ESql("UPDATE " & xDBProyecto & ".sysactualizastock SET estado = '' WHERE id_conexion = " & oCone.aGetIdConextion)
         Catch ex As Exception
             oCone.ESql("UNLOCK TABLES")
-            DesbloquearOrden()
+            Throw
         Finally
             oCone.ESql("UNLOCK TABLES")
         End Try
