@@ -412,7 +412,7 @@ Public Class MyPrintWriterTests
 End Class
 
 ' zMascXml: a mask with a template, a view with a framed section of two fields, a box and a fixed text, and a
-' second view (not printed: one flow) with a column and an image.
+' second view with a column and an image.
 Public Class MyPrintMascTests
 
     Private Const Mascara As String =
@@ -443,6 +443,8 @@ Public Class MyPrintMascTests
             m.aDat("fac.lin.b_des", x.Split("|"c)(1))
         Next
         m.fdf()
+        m.aDat("otra.cab.col1", "9,95")   ' a second flow prints the second view: a column, and an image with no data
+        m.fdf()
         System.IO.Directory.CreateDirectory(System.IO.Path.Combine(d, "c:"))
         Environment.CurrentDirectory = d
         Try
@@ -454,6 +456,7 @@ Public Class MyPrintMascTests
         Dim t = TextoPdf(System.IO.Path.Combine(d, "c:", "pepe1.pdf"))
         Assert.Single(t)
         Assert.StartsWith("A1 Tornillo A2 Tuerca A3 Arandela", t(0))
+        Assert.Contains("Arandela 9,95 ", t(0))
     End Sub
 
     <Fact>

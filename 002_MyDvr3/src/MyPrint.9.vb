@@ -373,8 +373,8 @@ Partial Public Module MyPrint
                 PreparaSecc(o, pa) 'DtCampos
                 e.Pop()
             Next
-            Dim ca As eCampo
-            sql = sql_base & " AND tipo=" & cVt.ToDB(ele.Campo) 'Campos
+            Dim ca As eBase
+            sql = sql_base & " AND tipo IN (" & cVt.ToDB(ele.Campo) & "," & cVt.ToDB(ele.Col) & "," & cVt.ToDB(ele.Img) & ")" 'Campos, columnas e imagenes
             filas = Me.v.Select(sql, "id")
             Dim it As Int16
             For it = 0 To filas.Length - 1
@@ -386,7 +386,7 @@ Partial Public Module MyPrint
             Dim i As Int16 = 0
             Dim fila As DataRow
             ' Adds rows until an index is reached where no field has a value. That last, empty row
-            ' is removed. A field with fewer values than the others leaves its cells empty.
+            ' is removed. A field with fewer values than the others gets empty texts in its cells.
             While temp
                 temp = False
                 fila = s._Dt.Rows.Add()
@@ -398,6 +398,8 @@ Partial Public Module MyPrint
                         ' sets the row's flow.
                         fila("num_flujo") = ca._dats.d.Rows(i)("num_flujo")
                         temp = True
+                    Else
+                        fila(EspacioActual(ca.Id)) = ""
                     End If
                 Next
                 i += 1
