@@ -258,6 +258,7 @@ Public Class MyPrintLayoutTests
         Assert.Equal("  abc   ", v.AlinearTexto("abc", 8, 1))
         Assert.Equal("abcd…", v.AlinearTexto("abcdefg", 5, 0, "", True))
         Assert.Equal("3.14 ", v.AlinearTexto(3.14159, 5, 0, "", False, MyEnums.decimales.d2))
+        Assert.Equal(CStr(#3/5/2024#), v.AlinearTexto(#3/5/2024#, 10, 0, "", False, MyEnums.decimales.d2))   ' a date isn't rounded
         Assert.Equal("003", v.AlinearTexto(3, 3, 0, "000"))
     End Sub
 
@@ -295,6 +296,16 @@ Public Class MyPrintLayoutTests
         Dim x = XDocument.Load(v.ImpViewXML(System.IO.Path.Combine(d, "v.xml"))).Root.Element("rows")
         Assert.Equal({"Codigo", "Importe", "Codigo", "Importe", "rows"}, x.Elements.Select(Function(e) e.Name.LocalName))
         Assert.Equal("Tornillo", x.Element("rows").Element("Articulo").Value)
+
+        ' A row whose key has no column, after a row of a column never shown: its new column shows.
+        Dim h As New zView(Nothing, Nothing, "h")
+        h.Col().Add("a", "A", Nothing, Nothing, zView.eCel.nomostrar)
+        h.Cel().Add("a", "oculto")
+        h.Cel().Add("b", "visible")
+        h.addSimbolRow(zView.tSimbol.sImprimir)
+        Dim ht = System.IO.File.ReadAllText(h.ImpViewTXT(System.IO.Path.Combine(d, "h.txt")))
+        Assert.DoesNotContain("oculto", ht)
+        Assert.Contains("visible", ht)
     End Sub
 
     ' A long report breaks pages: title and filters on page 1 only, the footer counts every page, and the
@@ -407,6 +418,11 @@ Public Class MyPrintWriterTests
         ' An existing output file is left as it was.
         Call New zToPDFCom().plantillaDocs({a}, System.IO.Path.Combine(d, "plantilla.pdf"), o)
         Assert.Equal(t.Count, TextoPdf(o).Count)
+        ' Without a width and height the template keeps its size, and is still placed in centimetres.
+        Dim o2 = System.IO.Path.Combine(d, "salida2.pdf")
+        Call New zToPDFCom().plantillaDocs({a}, System.IO.Path.Combine(d, "plantilla.pdf"), o2, "2:3:0:0")
+        Dim c0 = PdfReader.Open(o2, PdfDocumentOpenMode.Import).Pages(0).Contents.Elements.GetDictionary(0)
+        Assert.Contains(" 1 0 0 1 56.6929 -85.0394 cm ", Text.Encoding.ASCII.GetString(c0.Stream.UnfilteredValue))
     End Sub
 
 End Class

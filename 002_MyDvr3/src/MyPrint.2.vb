@@ -49,6 +49,7 @@ Partial Public Module MyPrint
                     R = xV.xDatos(i)
                     If Not IsNothing(R.xProp) Then sP = R.xProp.copyMe Else sP = Nothing
                     xCol = Nothing
+                    OpCol = eCel.Ninguno
                     xCol = xV.BuscKeyCol(R.xKey, xV.xCols)
                     If Not IsNothing(xCol) Then
                         OpCol = xCol.op
@@ -218,9 +219,9 @@ Partial Public Module MyPrint
                         If FormatoF = decimales.Empresa Then
                             formatTo = texto
                         Else
-                            If FormatoF <> decimales.Ninguno Then
+                            If FormatoF <> decimales.Ninguno And Not TypeOf texto Is Date Then
                                 ' FormatoF is used as the digit count, so 2 turns 3.14159 into
-                                ' "3.14".
+                                ' "3.14". A date is never rounded.
                                 formatTo = Math.Round(texto, FormatoF)
                             Else
                                 formatTo = texto

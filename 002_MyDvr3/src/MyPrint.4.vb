@@ -114,7 +114,7 @@ Partial Public Module MyPrint
                                 xUltPagImpreso(0) = i
                             Case tSimbol.sSaltoPagina
                                 'Realizar NuevaPagina (MargenSup)
-                                xPDF.PreparaNuevaPag(PaginaPDF.A4)
+                                xPDF.PreparaNuevaPag(xConfigP._Papel)
                         End Select
                         LanzarEvento(tEventDesc1.eImprimiendoPDF, "Imprimiendo dato", True)
                     ElseIf TypeOf xVista.xDatos(i) Is zRow Then

@@ -235,7 +235,7 @@ Partial Public Module MyPrint
                             xGfx.DrawImage(PdfSharp.Drawing.XPdfForm.FromFile(plantilla), New XRect(Cm2Point(x), Cm2Point(y), Cm2Point(w), Cm2Point(t)))
 
                         Else
-                            xGfx.DrawImage(PdfSharp.Drawing.XPdfForm.FromFile(plantilla), x, y)
+                            xGfx.DrawImage(PdfSharp.Drawing.XPdfForm.FromFile(plantilla), Cm2Point(x), Cm2Point(y))
                         End If
 
 
