@@ -78,6 +78,10 @@ Public Class StockDocCtrlTests
             s.CtrlStockIniciar(0)
             s.CtrlStockAgregaArtDoc(5001, "A", "2024-02-01", 801, 1, 1, 901, 9)
             s.CtrlStockAgregaArtDoc(5001, "A", "2024-02-01", 802, 1, 1, 901, 1)
+            Dim desglose As Object = Nothing
+            s.CtrlStockValidar("5001", desglose)
+            Assert.Equal(2, CType(desglose, String()).Length)
+            Assert.Contains(" -2", desglose(0) & desglose(1))
             Assert.False(s.Control(New MyDoc(c), msn))
             Assert.Contains("ART001", msn)
             Assert.Contains("FALTAN: 2", msn)
@@ -316,7 +320,11 @@ Public Class StockDocRecalculoTests
                 ' Saved with the entries of each change of the average cost.
                 c.ESql("UPDATE emp1.hsffcfstock SET stock = 0, precio_m_coste = 0 WHERE oid_almacen = 902")
                 Dim g As New MyCtrlStock.tGStock With {.oid_art = 801, .oid_ff = 1, .oid_cf = 1, .oid_alm = 902}
+                ' A closing on 7 March takes the totals of that date.
+                g.Cierre.NumCierres = 1 : g.Cierre.registros = {New MyCtrlStock.tRegistroCierreArt With {.Fecha = "2024-03-07 00:00:00"}}
                 s.CalcularStock2(g, "2999-12-31 23:59:59", True)
+                Assert.Equal(20.0, g.Cierre.registros(0).Stock)
+                Assert.Equal(6.315, g.Cierre.registros(0).PMC, 6)
                 s.Graba_HSFFCFSTOCK(g)
                 Assert.Equal("16@6.315", StockDocDb.Stock(c, 801, 902))
                 Assert.Equal(2, c.LDT("SELECT * FROM emp1.hsffcfentrada WHERE oid_almacen = 902").Rows.Count)

@@ -202,6 +202,7 @@ Partial Public Class MyCtrlStock
         xSTSQL &= " AND fablinord.oid_concefac=" & xTblArticulos & ".oid_concefac"
         xSTSQL &= " AND fablinord.oid_almacen =" & xTblArticulos & ".oid_almacen"
         xSTSQL &= " AND faborden.fecha_prev >= '" & AFechaIni & "'"
+        xSTSQL &= " AND faborden.fecha_prev <= '" & AFechaFin & "'"
         If Almacenes <> "" Then xSTSQL &= " AND (fablinord.oid_almacen IN (" & Almacenes & ")) "
         If Filtro <> "" Then xSTSQL &= " AND (" & Filtro & ")"
         oCone.ESql(xSTSQL)
@@ -222,6 +223,7 @@ Partial Public Class MyCtrlStock
         xSTSQL &= " AND faborden.oid_concefac=" & xTblArticulos & ".oid_concefac"
         xSTSQL &= " AND faborden.oid_almacen =" & xTblArticulos & ".oid_almacen"
         xSTSQL &= " AND faborden.fecha_prev >= '" & AFechaIni & "'"
+        xSTSQL &= " AND faborden.fecha_prev <= '" & AFechaFin & "'"
         If Almacenes <> "" Then xSTSQL &= " AND (faborden.oid_almacen IN (" & Almacenes & ")) "
         If Filtro <> "" Then xSTSQL &= " AND (" & Filtro & ")"
         oCone.ESql(xSTSQL)

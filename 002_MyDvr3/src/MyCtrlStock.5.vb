@@ -259,12 +259,12 @@ Partial Public Class MyCtrlStock
                 ' string comparison of two "yyyy-MM-dd HH:mm:ss" dates.
                 If FechaFin < ls.Fecha Then Exit For
 
-                ' Each closing dated on or after this movement takes a snapshot of the totals
-                ' before CalStock applies the movement. The index then moves on, so each closing
-                ' is filled only once.
+                ' Each closing dated before this movement takes a snapshot of the totals before
+                ' CalStock applies the movement. The index then moves on, so each closing is
+                ' filled only once.
                 If bGrabarEntradas And ls.Cierre.Indice < ls.Cierre.NumCierres Then
                     Do While ls.Cierre.Indice < ls.Cierre.NumCierres
-                        If ls.Fecha <= ls.Cierre.registros(ls.Cierre.Indice).Fecha Then
+                        If ls.Cierre.registros(ls.Cierre.Indice).Fecha < ls.Fecha Then
                             ls.Cierre.registros(ls.Cierre.Indice).PMC = ls.Stock.premed
                             ls.Cierre.registros(ls.Cierre.Indice).ResCli = ls.Stock.ResCli
                             ls.Cierre.registros(ls.Cierre.Indice).ResPro = ls.Stock.ResPro

@@ -11,7 +11,7 @@ Partial Public Class MyCtrlStock
     ''' or an empty text when none. The closing check runs first. The last-regularization check runs
     ''' only if closing passed. The shortage check runs only if both passed.
     ''' </summary>
-    Public Function CtrlStockValidar(ByVal documentos As String, Optional ByVal DesgloseArticulos As Object = Nothing, Optional ByVal ValidarCierre As Boolean = True, Optional ByVal ValidarStockNeg As Boolean = True, Optional ByVal ValidarRegularizacion As Boolean = True) As Object
+    Public Function CtrlStockValidar(ByVal documentos As String, Optional ByRef DesgloseArticulos As Object = Nothing, Optional ByVal ValidarCierre As Boolean = True, Optional ByVal ValidarStockNeg As Boolean = True, Optional ByVal ValidarRegularizacion As Boolean = True) As Object
         Dim Msg$, Msg01$, utmp$
         Dim desglso As ArrayList, xPos As Short
         Dim dt As DataTable, dtt As DataTable, dta As DataTable, dttA As DataTable, dttAx As DataTable
@@ -218,8 +218,9 @@ Partial Public Class MyCtrlStock
                 DesgloseArticulos = Nothing
             Else
                 CtrlStockValidar = "No hay stock disponible para las siguientes líneas: " & Environment.NewLine & Msg01
+                DesgloseArticulos = New String(desglso.Count - 1) {}
                 For pos As Integer = 0 To desglso.Count - 1
-                    DesgloseArticulos = desglso(pos)
+                    DesgloseArticulos(pos) = desglso(pos)
                 Next
             End If
 
