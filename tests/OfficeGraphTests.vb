@@ -41,6 +41,13 @@ Public Class OfficeGraphOfficeTests
         Assert.EndsWith(".xls", aPath)
         Assert.Equal({"Código" & vbTab & "Importe" & vbTab & "Fecha", "A-1" & vbTab & "12.5" & vbTab & #3/5/2024#.ToString, "B-2" & vbTab & "3" & vbTab & #12/31/2024#.ToString}, IO.File.ReadAllLines(aPath))
         IO.File.Delete(aPath)
+        ' A name asked for, in a folder with a dot in its name: only the file name loses its dots.
+        Dim d = IO.Path.Combine(IO.Path.GetTempPath(), "i9.v" & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(d)
+        Using Ui.ElegirArchivos(IO.Path.Combine(d, "hoja.xls"), IO.Path.Combine(d, "calc.ods"))
+            Assert.Equal(IO.Path.Combine(d, "hojaxls.xls"), oOff.ExportarGridToExcel(Rejilla(), "", False))
+            Assert.Equal(IO.Path.Combine(d, "calcods.ods"), oOff.ExportarGridToCalc(Rejilla(), "", False))
+        End Using
     End Sub
 
     ' Opens documents on the stand-in's desktop and keeps the last one, so its cells can be read once closed.

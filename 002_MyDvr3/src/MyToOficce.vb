@@ -589,8 +589,8 @@ Public Class MyToOficce
                 SaveFileDialog1.ValidateNames = True
                 SaveFileDialog1.ShowDialog()
                 xPathNN = SaveFileDialog1.FileName.Trim
-                ' Dots are removed so the name has no extension and Excel applies its own.
-                xPathNN = xPathNN.Replace(".", "")
+                ' Dots are removed from the file name so it has no extension and Excel applies its own.
+                xPathNN = xPathNN.Substring(0, xPathNN.Length - Path.GetFileName(xPathNN).Length) & Path.GetFileName(xPathNN).Replace(".", "")
             End If
         End If
         If xPathNN.Trim = "" Then Return xRet
@@ -753,7 +753,7 @@ Public Class MyToOficce
                 SaveFileDialog1.ValidateNames = True
                 SaveFileDialog1.ShowDialog()
                 xPathNN = SaveFileDialog1.FileName.Trim
-                xPathNN = xPathNN.Replace(".", "")
+                xPathNN = xPathNN.Substring(0, xPathNN.Length - Path.GetFileName(xPathNN).Length) & Path.GetFileName(xPathNN).Replace(".", "")
             End If
         End If
         If xPathNN.Trim = "" Then Return xRet
