@@ -73,12 +73,14 @@ Public Class MyFTP
             Try
                 Dim FF_u As FtpWebResponse = DirectCast(iReq.GetResponse, FtpWebResponse)
                 DataRta.DateFile = FF_u.LastModified
+                FF_u.Close()
 
                 iReq = DirectCast(WebRequest.Create(New Uri(DataRta.PathFile)), System.Net.FtpWebRequest)
                 iReq.Credentials = New NetworkCredential(Me.xUserFTP, Me.xPassW)
                 iReq.Method = WebRequestMethods.Ftp.GetFileSize
                 FF_u = DirectCast(iReq.GetResponse, FtpWebResponse)
                 DataRta.SizeBytes = FF_u.ContentLength
+                FF_u.Close()
                 ' For example, 1536 bytes gives 1.5.
                 DataRta.SizeKb = DataRta.SizeBytes / 1024
             Catch ex As Exception
@@ -141,6 +143,7 @@ Public Class MyFTP
             req.UsePassive = Not Me.xConexionActiva
 
             Dim Sel_FF_uu As System.Net.FtpWebResponse = DirectCast(req.GetResponse, System.Net.FtpWebResponse)
+            Sel_FF_uu.Close()
             Return True
         Catch ex As Exception
             MessageBox.Show(ex.Message)
