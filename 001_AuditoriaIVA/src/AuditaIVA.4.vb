@@ -357,8 +357,8 @@ Partial Public Class AuditaIVA
         Mensaje = ValidarGrabacionIVA(True)
         If Mensaje = "" Then
             If chkIVAGeneralPro.Checked = True Then
-                ' These are the same OID fields the repercutido handler uses. Whichever handler
-                ' sets them first decides whether the other one inserts new records.
+                ' These are the same OID fields the repercutido handler uses. ValidarGrabacionIVA
+                ' resets them and fills them only from the soportado taxes it finds.
                 If xOIDLinIvaG < 1 Then
                     xOIDIVAGeneral = oCone.ObtenerOid(1)
                     InsertarCabeceraImpuesto(xTipoImpuesto.eTipoIVASoportado, xOIDIVAGeneral, "21SOP", txtIVAGeneralSop.Text.Trim)
