@@ -44,10 +44,15 @@ Public Class OfficeGraphOfficeTests
         ' A name asked for, in a folder with a dot in its name: only the file name loses its dots.
         Dim d = IO.Path.Combine(IO.Path.GetTempPath(), "i9.v" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(d)
-        Using Ui.ElegirArchivos(IO.Path.Combine(d, "hoja.xls"), IO.Path.Combine(d, "calc.ods"))
-            Assert.Equal(IO.Path.Combine(d, "hojaxls.xls"), oOff.ExportarGridToExcel(Rejilla(), "", False))
-            Assert.Equal(IO.Path.Combine(d, "calcods.ods"), oOff.ExportarGridToCalc(Rejilla(), "", False))
-        End Using
+        Ui.Pausado = True
+        Try
+            Using Ui.ElegirArchivos(IO.Path.Combine(d, "hoja.xls"), IO.Path.Combine(d, "calc.ods"))
+                Assert.Equal(IO.Path.Combine(d, "hojaxls.xls"), oOff.ExportarGridToExcel(Rejilla(), "", False))
+                Assert.Equal(IO.Path.Combine(d, "calcods.ods"), oOff.ExportarGridToCalc(Rejilla(), "", False))
+            End Using
+        Finally
+            Ui.Pausado = False
+        End Try
     End Sub
 
     ' Opens documents on the stand-in's desktop and keeps the last one, so its cells can be read once closed.
