@@ -66,6 +66,7 @@ Public Class MailFtpZipEmail
         Assert.Equal("0", oCone.LDT("SELECT * FROM emp1.svdoc WHERE oid_doc = 880001").Rows(0)("estado_mail").ToString)
 
         Assert.Equal("", m.EnviarMail(oid))
+        Using New FileStream(Path.Combine(d, "nota.txt"), FileMode.Open, FileAccess.ReadWrite, FileShare.None) : End Using   ' no longer held open
 
         Dim t = Recibido(asunto)
         Assert.NotNull(t)
@@ -386,6 +387,8 @@ Public Class MailFtpZipZip
         Dim z1 = Zip("c.zip") : z1._PasswordFile = "clave"
         Assert.Equal("", z1.descomprimir(MyZipIonic.TExtratZip.Sobreescribe, sal))
         Assert.Equal("ye", File.ReadAllText(Path.Combine(sal, "carpeta", "sub", "y.txt")))
+        Assert.Equal("", z1.descomprimir(MyZipIonic.TExtratZip.Sobreescribe, sal))   ' the encrypted entries overwrite too
+        Assert.Equal("", z1.extraeFile(New List(Of String) From {"carpeta/x.txt"}, MyZipIonic.TExtratZip.Sobreescribe, sal))
         Assert.StartsWith("Ya existe el fichero", Zip("c.zip").añadeEnZip(New List(Of String) From {Fich("z.txt", "zeta")}, "otra"))
 
         Dim z2 = Zip("d.zip")

@@ -255,6 +255,7 @@ Public Class MyDvrFileTests
         AddHandler fp.finProgress, Sub(e) fin = e.bytesAct
         Assert.Equal(datos, Leer(fp.ToStream()))
         Assert.Equal(20000L, fin)
+        Assert.Equal(datos, New IO.BinaryReader(o.getFile(oid).ToStream()).ReadBytes(datos.Length))   ' read where it is handed over
         Assert.Equal(datos, Leer(o.GetOfOIDToStream(oid)))
 
         o.delFile(oid)

@@ -212,6 +212,13 @@ Public Class MyPrintExportTests
         Assert.Equal(" Nombre         Euros       ", l(5))
         Assert.Equal(" Dos             20.5 2     ", l(7))
         Assert.Equal("Torni L1234  L123456789 ", l(8))
+        ' A layout with no templates, whose first column gives its xls and pdf parts no sizes, still titles the next.
+        System.IO.File.WriteAllText(System.IO.Path.Combine(d, "cols2.xml"),
+            "<vistas><vista id='v1'><col id='imp' titulo='Euros' mostrar='true'><xls><expandir>true</expandir></xls><pdf/></col>" &
+            "<col id='nom' titulo='Cliente' mostrar='true'/></vista></vistas>")
+        f = Vista().ImpViewLanzar(zView.tArchivo.TXT, System.IO.Path.Combine(d, "ventas2.txt"), System.IO.Path.Combine(d, "cols2.xml"))
+        Assert.Contains(" Cliente ", System.IO.File.ReadAllText(f))
+        Assert.Contains(" Euros ", System.IO.File.ReadAllText(f))
     End Sub
 
     ' With Mail the dispatcher writes each format and hands it to the (empty) mail step instead of a viewer.
@@ -473,6 +480,33 @@ Public Class MyPrintMascTests
         Assert.Single(t)
         Assert.StartsWith("A1 Tornillo A2 Tuerca A3 Arandela", t(0))
         Assert.Contains("Arandela 9,95 ", t(0))
+    End Sub
+
+    ' Ids that begin with another's ("v" and "v2", "s" and "s2") keep their own elements, and a section 100 cm
+    ' down lands on the fourth page.
+    <Fact>
+    Public Sub ImprimirKeepsPrefixedIdsApartAndPagesByHeight()
+        MyPrintUso.Sesion()
+        Dim d = MyPrintUso.Carpeta(), antes = Environment.CurrentDirectory
+        System.IO.File.WriteAllText(System.IO.Path.Combine(d, "masc.xml"),
+            "<vistas><vista id='v' x='0' y='0' h='1' w='17'>" &
+            "<seccion id='s' x='0' y='0' h='1' w='17' min='0' max='5'><campo id='a' x='0' y='0' h='1' w='3'/></seccion>" &
+            "<seccion id='s2' x='0' y='100' h='1' w='17' min='0' max='5'><campo id='b' x='0' y='0' h='1' w='3'/></seccion></vista>" &
+            "<vista id='v2' x='0' y='0' h='1' w='17'><seccion id='t' x='0' y='0' h='1' w='17' min='0' max='5'><campo id='c' x='0' y='0' h='1' w='3'/></seccion></vista></vistas>")
+        Dim m As New zMascXml
+        m.CargaXml(System.IO.Path.Combine(d, "masc.xml"))
+        m.aDat("v.s.a", "Cerca") : m.aDat("v.s2.b", "Lejos")
+        m.fdf()
+        System.IO.Directory.CreateDirectory(System.IO.Path.Combine(d, "c:"))
+        Environment.CurrentDirectory = d
+        Try
+            Dim ex = Record.Exception(Sub() m.Imprimir())
+            Assert.True(ex Is Nothing OrElse TypeOf ex Is ComponentModel.Win32Exception, ex?.ToString)
+        Finally
+            Environment.CurrentDirectory = antes
+        End Try
+        Dim t = TextoPdf(System.IO.Path.Combine(d, "c:", "pepe1.pdf"))
+        Assert.Equal({"Cerca [", "[", "[", "Lejos ["}, t.Select(Function(x) x.Substring(0, x.IndexOf("[") + 1)))
     End Sub
 
     <Fact>

@@ -393,6 +393,17 @@ End Class
 
 Public Class StockDocNumerosTests
 
+    ' A document class locks its number through MyDoc's protected BloquearNroDoc.
+    Private Class DocConBloqueo
+        Inherits MyDoc
+        Sub New(c As MyDVR)
+            MyBase.New(c)
+        End Sub
+        Sub Bloquear(n As Long)
+            BloquearNroDoc(n, 11, MyEnums.CanalDoc.Normal)
+        End Sub
+    End Class
+
     Private Const N As MyEnums.CanalDoc = MyEnums.CanalDoc.Normal
     Private Const X As MyEnums.CanalDoc = MyEnums.CanalDoc.Exportacion
 
@@ -409,6 +420,7 @@ Public Class StockDocNumerosTests
             Assert.Equal(3, d.FindNumConta(11, N))
             Assert.True(d.ReservaNro(5, 11, N))
             Assert.False(d.ReservaNro(5, 11, N))
+            Assert.Throws(Of ExcepcionDoc)(Sub() Call New DocConBloqueo(c).Bloquear(5))   ' reserved already
             Assert.False(d.ComprobarYReservarNro(1, 11, N))
             Assert.True(d.ComprobarYReservarNro(7, 11, N))
             Assert.Equal(8, d.PedirNro(11, N))
@@ -469,6 +481,7 @@ Public Class StockDocNumerosTests
             Assert.Equal(3, d.PedirNroApunte(N, "OTRO"))
             c.cnx.aDatosSession.Recupera_Num_Conta = True
             Assert.Equal(4, d.PedirNroApunte(N, "TST"))
+            Assert.ThrowsAny(Of Exception)(Function() d.PedirNroApunte(N, "TST", True, "nada."))   ' a failed query hands out no number
             Assert.Equal(2, d.PedirYReservarNro(11, N, "svdoc", "num_doc"))
             Assert.Equal(3, d.PedirYReservarNro(11, N, "svdoc", "num_doc"))
             d.LiberaNro(2, 11, N)

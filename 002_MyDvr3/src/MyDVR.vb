@@ -1147,6 +1147,7 @@ Public Class MyDVR
                 evt.descripcion = "Fin del proceso"
                 RaiseEvent finProgress(evt)
 
+                Strm.Position = 0
                 Return Strm
 
             Catch ex As Exception
@@ -2214,7 +2215,7 @@ Public Class MyDVR
 
             For I As Integer = CInt(xNroFilaInicio) To xArrRw.Length - 1
 
-                xArrCl = xArrRw(I).Split(";")
+                xArrCl = xArrRw(I).Split(",")
                 If xArrCl.Length > clFilasxTable Then
                     ReDim Preserve xArrCl(clFilasxTable - 2)
                 End If
@@ -2270,7 +2271,7 @@ Public Class MyDVR
         Dim nCol As Integer
         CrearTblTmpXls = False
         Try
-            xArrCl = xFields.Split(";")
+            xArrCl = xFields.Split(",")
             xStr = ""
             i = 0
             If xArrCl.Length > clFilasxTable Then

@@ -174,11 +174,12 @@ Public Class MyDoc
 
 
         Catch ex As Exception
-
+            datorecepcion = -1
+            Throw
         Finally
             ' Entry-number reservations are stored under oid_conta -999, the value the UNION at
-            ' 127 reads back. False stops ReservaNro from issuing its own LOCK or UNLOCK. Errors
-            ' above are swallowed, so the start number is still returned and reserved.
+            ' 127 reads back. False stops ReservaNro from issuing its own LOCK or UNLOCK. An error
+            ' above reserves nothing and goes on to the caller after the unlock.
             If Reserva = True And datorecepcion > -1 Then ReservaNro(datorecepcion, "-999", xCanal, xEmpr, False)
             ocone.ESql("UNLOCK TABLES")
         End Try
@@ -375,14 +376,14 @@ Public Class MyDoc
             ' Numbers below 1 are refused before anything is reserved or released.
             If Numero < 1 Then Throw New ExcepcionDoc(ExcepcionDoc.Ex.General, "No existe número de documento")
             If bloqueo Then
-                ReservaNro(Numero, oid_contador, xCanal)
+                If Not ReservaNro(Numero, oid_contador, xCanal) Then Throw New ExcepcionDoc(ExcepcionDoc.Ex.General, "Número reservado")
             Else
                 LiberaNro(Numero, oid_contador, xCanal)
             End If
 
         Catch ex As Exception
-            ' Any failure, including the check above, reaches the caller as this generic error.
-            ' The ReservaNro result is not checked.
+            ' Any failure, including the checks above (a number ReservaNro did not reserve), reaches
+            ' the caller as this generic error.
             Throw New ExcepcionDoc(ExcepcionDoc.Ex.General, "Error al bloquear documento")
         End Try
     End Sub
@@ -486,10 +487,12 @@ Public Class MyDoc
 
 
         Catch ex As Exception
-            If TypeOf ex Is ExcepcionDoc Then Throw
+            datorecepcion = -1
+            Throw
         Finally
-            ' False stops ReservaNro from locking again. A negative start number is never reserved;
-            ' its ExcepcionDoc goes on to the caller after the unlock.
+            ' False stops ReservaNro from locking again. After an error, such as the ExcepcionDoc
+            ' of a negative start number, nothing is reserved; it goes on to the caller after the
+            ' unlock.
             If Reserva = True And datorecepcion > -1 Then ReservaNro(datorecepcion, oid_contador, xCanal, xEmpr, False)
             ocone.ESql("UNLOCK TABLES")
         End Try

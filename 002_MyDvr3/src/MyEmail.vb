@@ -552,6 +552,7 @@ Public Class MyEmail
                             xSMTPEx = xerror
                             xIncidencia = xSMTPEx.Message
                         End Try
+                        xMsg.Attachments.Dispose()
                         ' Waits one second after every attempt, which spaces out consecutive sends
                         ' in EnviaMailing.
                         Threading.Thread.Sleep(1000)

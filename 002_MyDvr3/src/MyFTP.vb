@@ -213,6 +213,7 @@ Public Class MyFTP
             reqFTP.Method = System.Net.WebRequestMethods.Ftp.ListDirectoryDetails
             Dim stReader As New StreamReader(reqFTP.GetResponse.GetResponseStream())
             Dim xls As String = stReader.ReadToEnd
+            stReader.Close()
 
             ' CChar of Environment.NewLine keeps only its first character, the carriage return, so
             ' each row after the first still starts with a line feed until the Trim below removes
@@ -232,9 +233,9 @@ Public Class MyFTP
 
                 row = row.Trim
                 If row.Trim <> "" Then
-                    ' Only rows beginning with "d" count as folders. Every other non-empty row
-                    ' goes to GetFileFtp.
-                    If row.Substring(0, 1).ToLower = "d" Then
+                    ' Rows beginning with "d", or DOS rows holding "<DIR>", count as folders. Every
+                    ' other non-empty row goes to GetFileFtp.
+                    If row.Substring(0, 1).ToLower = "d" OrElse row.Contains("<DIR>") Then
                         [iN] = row.Split(New Char() {" "c})
                         p2 = [iN]([iN].Length - 1).Trim
                         folder = p2
@@ -520,6 +521,7 @@ Public Class MyFTP
             reqFTP.Method = System.Net.WebRequestMethods.Ftp.ListDirectoryDetails
             Dim stReader As New StreamReader(reqFTP.GetResponse.GetResponseStream())
             Dim xls As String = stReader.ReadToEnd
+            stReader.Close()
 
             Dim xRlist() As String = xls.Split(CChar(Environment.NewLine))
             Dim X_File As MyFTPFiles = Nothing

@@ -280,12 +280,12 @@ Partial Public Module MyPrint
                     For Each txt In colNodes
                         buscarTemplate(txt)
 
-                        Prop._XLS.AnchoPixel = Convert.ToDouble(ldat(txt, "ancho"))
-                        Prop._XLS.GrosorLinea = Convert.ToDouble(ldat(txt, "grosorlinea"))
+                        If ldat(txt, "ancho") <> "" Then Prop._XLS.AnchoPixel = Convert.ToDouble(ldat(txt, "ancho"))
+                        If ldat(txt, "grosorlinea") <> "" Then Prop._XLS.GrosorLinea = Convert.ToDouble(ldat(txt, "grosorlinea"))
                         Prop._XLS.Expandir = ToBool(ldat(txt, "expandir"))
                         Prop._XLS.ColorInterior = ToType(ldat(txt, "colorinterior"), Prop._XLS.ColorInterior)
-                        Prop._XLS.EstiloLinea = ToType(Of tXLSColor)(ldat(txt, "colorinterior"), Prop._XLS.EstiloLinea)
-                        Prop._XLS.ColorLinea = ToType(ldat(txt, "colorinterior"), Prop._XLS.ColorLinea)
+                        Prop._XLS.EstiloLinea = ToType(ldat(txt, "estilolinea"), Prop._XLS.EstiloLinea)
+                        Prop._XLS.ColorLinea = ToType(ldat(txt, "colorlinea"), Prop._XLS.ColorLinea)
 
                         leerFormatoLinXml(txt, "bordesup", Prop)
                         leerFormatoLinXml(txt, "bordeinf", Prop)
@@ -297,9 +297,9 @@ Partial Public Module MyPrint
                     colNodes = col.SelectNodes("pdf")
                     For Each txt In colNodes
                         buscarTemplate(txt)
-                        Prop._PDF.Ancho = Convert.ToDouble(ldat(txt, "ancho"))
-                        Prop._PDF.MargenDer = Convert.ToDouble(ldat(txt, "margender"))
-                        Prop._PDF.MargenIzq = Convert.ToDouble(ldat(txt, "margenizq"))
+                        If ldat(txt, "ancho") <> "" Then Prop._PDF.Ancho = Convert.ToDouble(ldat(txt, "ancho"))
+                        If ldat(txt, "margender") <> "" Then Prop._PDF.MargenDer = Convert.ToDouble(ldat(txt, "margender"))
+                        If ldat(txt, "margenizq") <> "" Then Prop._PDF.MargenIzq = Convert.ToDouble(ldat(txt, "margenizq"))
                         Prop._PDF.PuntosSuspensivos = ToBool(ldat(txt, "puntossuspensivos"))
                         Prop._PDF.LinHIzq = ToBool(ldat(txt, "linhizq"))
                         Prop._PDF.LinHDer = ToBool(ldat(txt, "linhder"))
@@ -370,7 +370,7 @@ Partial Public Module MyPrint
 
                 ' An empty fuente leaves the current font unchanged.
                 If ldat(col, "fuente") <> "" Then xF.fuente = ldat(col, "fuente")
-                xF.tamano = Convert.ToDouble(ldat(col, "tamano"))
+                If ldat(col, "tamano") <> "" Then xF.tamano = Convert.ToDouble(ldat(col, "tamano"))
                 xF.alineacion = ToType(ldat(col, "alin"), xF.alineacion)
                 xF.estilo = ToType(ldat(col, "estilo"), xF.estilo)
                 xF.colorXLS = ToType(ldat(col, "color"), xF.colorXLS)
@@ -385,11 +385,11 @@ Partial Public Module MyPrint
             If Not IsNothing(n2) Then
                 xR.ColorBorde = ToType(ldat(n2, "colorborde"), xR.ColorBorde)
                 xR.ColorInterior = ToType(ldat(n2, "colorinterior"), xR.ColorInterior)
-                xR.Grosor = Convert.ToDouble(ldat(n2, "grosor"))
-                xR.x = Convert.ToDouble(ldat(n2, "x"))
-                xR.y = Convert.ToDouble(ldat(n2, "y"))
-                xR.Ancho = Convert.ToDouble(ldat(n2, "ancho"))
-                xR.Alto = Convert.ToDouble(ldat(n2, "alto"))
+                If ldat(n2, "grosor") <> "" Then xR.Grosor = Convert.ToDouble(ldat(n2, "grosor"))
+                If ldat(n2, "x") <> "" Then xR.x = Convert.ToDouble(ldat(n2, "x"))
+                If ldat(n2, "y") <> "" Then xR.y = Convert.ToDouble(ldat(n2, "y"))
+                If ldat(n2, "ancho") <> "" Then xR.Ancho = Convert.ToDouble(ldat(n2, "ancho"))
+                If ldat(n2, "alto") <> "" Then xR.Alto = Convert.ToDouble(ldat(n2, "alto"))
             End If
 
         End Sub
@@ -412,7 +412,7 @@ Partial Public Module MyPrint
                     ' Templates come from the first vistas element that has them, and are read
                     ' before any view so lookups during reading can use them.
                     For Each elem In vistas
-                        If Not IsNothing(elem.SelectNodes("templates")) Then
+                        If elem.SelectNodes("templates").Count > 0 Then
                             templatesXML = elem.SelectNodes("templates").Item(0).SelectNodes("template")
                             Exit For
                         End If

@@ -346,7 +346,7 @@ Partial Public Module MyPrint
             Dim vEsp As String = EspacioActual()
             ' Selects only the direct child sections: the path lies under the view, excludes the
             ' view itself, and sits exactly one level deeper.
-            Dim sql As String = "tipo=" & cVt.ToDB(ele.Secc) & " AND src LIKE " & cVt.ToDB(vEsp & "%") & " AND NOT src = " & cVt.ToDB(vEsp) & " AND level=" & cVt.ToDB(v._level + 1)
+            Dim sql As String = "tipo=" & cVt.ToDB(ele.Secc) & " AND src LIKE " & cVt.ToDB(vEsp & ".%") & " AND NOT src = " & cVt.ToDB(vEsp) & " AND level=" & cVt.ToDB(v._level + 1)
             Dim filas() As DataRow = Me.v.Select(sql)
             Dim s As eSecc
             For i As Int16 = 0 To filas.Length - 1
@@ -363,7 +363,7 @@ Partial Public Module MyPrint
         ''' </summary>
         Private Sub PreparaSecc(ByRef s As eSecc, ByRef pa As ProArg)
             Dim sEsp As String = EspacioActual()
-            Dim sql_base As String = "src LIKE " & cVt.ToDB(sEsp & "%") & " AND NOT src = " & cVt.ToDB(sEsp) & " AND level=" & cVt.ToDB(s._level + 1)
+            Dim sql_base As String = "src LIKE " & cVt.ToDB(sEsp & ".%") & " AND NOT src = " & cVt.ToDB(sEsp) & " AND level=" & cVt.ToDB(s._level + 1)
             Dim sql As String = sql_base & " AND tipo=" & cVt.ToDB(ele.Secc) 'Subsecc
             Dim filas() As DataRow = Me.v.Select(sql)
             ' Subsections are prepared first, each with its own id pushed.
@@ -426,7 +426,7 @@ Partial Public Module MyPrint
 
         Private Sub ProcesaVista(ByRef v As eVista, ByRef pa As ProArg)
             Dim vEsp As String = EspacioActual()
-            Dim sql As String = "tipo=" & cVt.ToDB(ele.Secc) & " AND src LIKE " & cVt.ToDB(vEsp & "%") & " AND NOT src = " & cVt.ToDB(vEsp) & " AND level=" & cVt.ToDB(v._level + 1)
+            Dim sql As String = "tipo=" & cVt.ToDB(ele.Secc) & " AND src LIKE " & cVt.ToDB(vEsp & ".%") & " AND NOT src = " & cVt.ToDB(vEsp) & " AND level=" & cVt.ToDB(v._level + 1)
             Dim filas() As DataRow = Me.v.Select(sql)
             ' Stacks views vertically. Example: with h = 10, y = 1 and the second view
             ' (ActualVista = 2), the result is 10*1 + 1*2 = 12. ActualY is Int16, so a fractional
@@ -445,7 +445,7 @@ Partial Public Module MyPrint
 
         Private Sub ProcesaSecc(ByRef s As eSecc, ByRef pa As ProArg)
             Dim sEsp As String = EspacioActual()
-            Dim sql_base As String = "src LIKE " & cVt.ToDB(sEsp & "%") & " AND NOT src = " & cVt.ToDB(sEsp) & " AND level=" & cVt.ToDB(s._level + 1)
+            Dim sql_base As String = "src LIKE " & cVt.ToDB(sEsp & ".%") & " AND NOT src = " & cVt.ToDB(sEsp) & " AND level=" & cVt.ToDB(s._level + 1)
             Dim sql As String
             ' Section offsets are relative to the parent's Y. The offset is undone at the end so
             ' sibling sections start from the same base.
@@ -508,19 +508,13 @@ Partial Public Module MyPrint
             Dim pdf As New zToPdf(PaginaPDF.A4)
             pdf.unidad = Uni.cm
             pdf.InicializarDoc(2, 2, 2, 2)
-            ' Each flag lets a new page start only once, when the first item falls in the second
-            ' or third page band.
-            Dim f1 As Boolean = True
-            Dim f2 As Boolean = True
+            ' Pages are started until the page band of the item, Int(y / 29.7), is reached.
+            Dim pag As Integer = 0
             For i As Int16 = 0 To emi.Rows.Count - 1
-                If emi.Rows(i)("y") \ 29.7 = 1 And f1 Then
+                While Int(emi.Rows(i)("y") / 29.7) > pag
                     pdf.InicializarDoc(2, 2, 2, 2)
-                    f1 = False
-                End If
-                If emi.Rows(i)("y") \ 29.7 = 2 And f2 Then
-                    pdf.InicializarDoc(2, 2, 2, 2)
-                    f2 = False
-                End If
+                    pag += 1
+                End While
                 ' An item whose dat is "rect" is a frame. It is drawn with the height and width of
                 ' the element at its src.
                 If emi.Rows(i)("dat").ToString = "rect" Then

@@ -259,10 +259,9 @@ Public Class MyZipIonic
                     If Not RutaDentroDe(xExtratRuta, ee.FileName) Then
                         Throw New Exception("Entrada no válida en el fichero: " & ee.FileName)
                     End If
-                    ' The tModo overwrite choice reaches only unencrypted entries. Encrypted ones
-                    ' go through ExtractWithPassword, which is not given it.
+                    ' The tModo overwrite choice reaches encrypted and unencrypted entries alike.
                     If ee.UsesEncryption Then
-                        ee.ExtractWithPassword(xExtratRuta, _PasswordFile)
+                        ee.ExtractWithPassword(xExtratRuta, tModo, _PasswordFile)
                     Else
                         ee.Extract(xExtratRuta, tModo)
                     End If
@@ -302,7 +301,7 @@ Public Class MyZipIonic
                     End If
                     If lExr.UsesEncryption Then
                         lExr.Password = xPswFichero
-                        lExr.ExtractWithPassword(xExtratRuta, _PasswordFile)
+                        lExr.ExtractWithPassword(xExtratRuta, tModo, _PasswordFile)
                     Else
                         lExr.Extract(xExtratRuta, tModo)
                     End If

@@ -1,7 +1,7 @@
 ' Stands for Microsoft Excel's automation object (ProgId "Excel.Application"), which the code drives late-bound.
 ' No COM here: VB's CreateObject("Excel.Application") makes the class below. It keeps the workbooks, sheets,
 ' cells and cell formats it is given. Workbook.SaveAs writes the cells as plain text, one row per line from
-' A1, cells separated by tabs (by ";" for the CSV formats 6, 22, 23, 24, the list separator the code reads);
+' A1, cells separated by tabs (by "," for the CSV formats 6, 22, 23, 24, as a program's SaveAs writes them);
 ' a second and later sheet starts with a line holding Chr(12) and its name. Workbooks.Open reads such a file.
 Imports System.Runtime.InteropServices
 
@@ -67,7 +67,7 @@ Namespace Excel
             Dim aName = Filename.Substring(Math.Max(Filename.LastIndexOf("\"c), Filename.LastIndexOf("/"c)) + 1)
             If Not aName.Contains(".") Then Filename &= If(IsCsv(), ".csv", ".xls")
             _FullName = Filename
-            Dim aSep = If(IsCsv(), ";", vbTab)
+            Dim aSep = If(IsCsv(), ",", vbTab)
             Dim sb As New System.Text.StringBuilder
             For Each sh As Worksheet In Worksheets.oList
                 If sh.Index > 1 Then sb.Append(Chr(12) & sh.Name & vbCrLf)
